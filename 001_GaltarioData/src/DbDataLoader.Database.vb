@@ -39,7 +39,7 @@ Public Class DbDataLoader
     ''' <param name="commandText">The command text.</param>
     ''' <returns></returns>
     Public Overrides Function ExecuteNonQuery(ByVal commandText As String, ByVal infoMessageHandler As EventHandler(Of DbInfoMessageEventArgs)) As Boolean
-        DbSqlConnect.DbExecute(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, Nothing, Nothing, infoMessageHandler)
+        DbSqlConnect.DbExecute(Of Object)(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, Nothing, Nothing, Nothing, infoMessageHandler, Connection.Encrypt, Connection.Trust)
         ' The result comes from the last status that DbExecute recorded, so this depends on
         ' DbExecute updating that status on every run.
         Return DbLastExecuteStatus.LastStatus = DbExecuteStatus.Ok
@@ -64,7 +64,7 @@ Public Class DbDataLoader
         End If
 
         Dim context As Object = Nothing
-        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, AddressOf DbSqlConnect.DbDataReaderToArrayWithRowNum, context) Then
+        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, AddressOf DbDataReaders.DbDataReaderToArrayWithRowNumbers, context) Then
             Return False
         End If
 
@@ -91,7 +91,7 @@ Public Class DbDataLoader
         End If
 
         ' The table is filled in place by the reader callback.
-        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, AddressOf DbSqlConnect.DbDataReaderToDataTable, dt)
+        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, commandText, AddressOf DbDataReaders.DbDataReaderToDataTable, dt)
     End Function
 
     ''' <summary>
@@ -407,7 +407,7 @@ Public Class DbDataLoader
     ''' Recursion ends because each retry nulls more arguments, and the call with all of them empty
     ''' returns False on an SQL error.
     ''' </summary>
-    Private Function LoadFields(Of T As IDbFieldInfo)(ByVal schema As String, ByVal name As String, ByVal objectType As DbObjectType, ByVal fields As ICollection(Of T), ByVal columnTranslation As String, ByVal language As String, ByVal valueQuery As String) As Boolean
+    Private Overloads Function LoadFields(Of T As IDbFieldInfo)(ByVal schema As String, ByVal name As String, ByVal objectType As DbObjectType, ByVal fields As ICollection(Of T), ByVal columnTranslation As String, ByVal language As String, ByVal valueQuery As String) As Boolean
         Dim query As String
         If objectType.IsDbRoutine Then
             query = DbConfigQuery.GetProcedureFields(Connection, schema, name, columnTranslation, language)
@@ -512,7 +512,7 @@ Public Class DbDataLoader
         If String.IsNullOrEmpty(query) Then Return True
 
         Dim result As Object = Nothing
-        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbSqlConnect.DbDataReaderToObject, result) Then Return False
+        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbDataReaders.DbDataReaderToObject, result) Then Return False
         ' A null scalar means the routine has no parameter list.
         If result Is Nothing Then
             hasParameters = False
@@ -529,7 +529,7 @@ Public Class DbDataLoader
     ''' Uses the same retry sequence as LoadFields, and the information schema object is passed
     ''' unchanged on every attempt.
     ''' </summary>
-    Private Function LoadParameters(Of T As IDbParameterInfo)(ByVal schema As String, ByVal name As String, ByVal parameters As ICollection(Of T), ByVal columnTranslation As String, ByVal language As String, ByVal valueQuery As String, ByVal informationSchemaObject As String) As Boolean
+    Private Overloads Function LoadParameters(Of T As IDbParameterInfo)(ByVal schema As String, ByVal name As String, ByVal parameters As ICollection(Of T), ByVal columnTranslation As String, ByVal language As String, ByVal valueQuery As String, ByVal informationSchemaObject As String) As Boolean
         Dim query As String = DbConfigQuery.GetParameters(Connection, schema, name, columnTranslation, language, valueQuery, informationSchemaObject)
         ' Cleared before every attempt for the same reason as in LoadFields.
         parameters.Clear()
@@ -797,7 +797,7 @@ Public Class DbDataLoader
 
         Dim query As String = DbConfigQuery.GetObjectFormat(Connection, Connection.DbFormatLoadQuery, schema, name)
         Dim result As Object = Nothing
-        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbSqlConnect.DbDataReaderToObject, result) Then Return False
+        If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbDataReaders.DbDataReaderToObject, result) Then Return False
         ' With no stored format, format keeps its incoming value and the method still returns
         ' True.
         If result IsNot Nothing Then format = result.ToString
@@ -835,7 +835,7 @@ Public Class DbDataLoader
     Public Overrides Function TestConnection() As Boolean
         Dim query As String = DbConfigQuery.GetDatabases(Connection)
         ' No reader callback is given; success only means the query ran.
-        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, Nothing, Nothing)
+        Return DbSqlConnect.DbExecuteReader(Of Object)(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, Nothing, Nothing)
     End Function
 
     ''' <summary>
@@ -858,7 +858,7 @@ Public Class DbDataLoader
     ''' <returns></returns>
     Public Overrides Function LoadDatabases(ByVal databaseList As ICollection(Of String)) As Boolean
         Dim query As String = DbConfigQuery.GetDatabases(Connection)
-        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbSqlConnect.DbDataReaderToStringList, databaseList)
+        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbDataReaders.DbDataReaderToStringList, databaseList)
     End Function
 
     ''' <summary>
@@ -871,7 +871,7 @@ Public Class DbDataLoader
         ' Cleared before the query check, so a missing query yields an empty list and True.
         schemaList.Clear()
         If String.IsNullOrEmpty(query) Then Return True
-        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbSqlConnect.DbDataReaderToStringList, schemaList)
+        Return DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, query, AddressOf DbDataReaders.DbDataReaderToStringList, schemaList)
     End Function
 
 End Class ' DbDataLoader

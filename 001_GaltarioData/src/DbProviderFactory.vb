@@ -374,11 +374,11 @@ Public NotInheritable Class DbProviderFactory
                 ' Versioned OLE DB keys such as "Provider=SQLOLEDB.1" are linked to
                 ' "Provider=SQLOLEDB" and hidden from the wizard, but only when that generic key
                 ' exists.
-                If p.Provider.EndsWith(".1", StringComparison.Ordinal) OrElse
-                   p.Provider.EndsWith(".2", StringComparison.Ordinal) Then
-                    provider = p.Provider.Substring(0, p.Provider.Length - 2)
+                If p.ProviderID.EndsWith(".1", StringComparison.Ordinal) OrElse
+                   p.ProviderID.EndsWith(".2", StringComparison.Ordinal) Then
+                    provider = p.ProviderID.Substring(0, p.ProviderID.Length - 2)
                     If _ProviderInfoList.ContainsKey(provider) Then
-                        p.ProviderGeneric = provider
+                        p.ProviderGenericID = provider
                         p.ShowInConnectionWizard = False
                     End If
                 End If

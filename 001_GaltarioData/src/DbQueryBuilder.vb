@@ -27,6 +27,11 @@ End Interface
 
 Public Interface IDbFieldBaseInfo
 
+    Property Name() As String
+    Property DataType() As String
+    Property MaxLength() As String
+    Property Precision() As String
+    Property Scale() As String
     Property OrdinalPosition() As String
     Property ParameterMode() As String
     Property TranslatedName() As String
@@ -152,6 +157,13 @@ End Interface
 
 Public Interface IDbQueryBuilderField
 
+    ReadOnly Property Name() As String
+    ReadOnly Property DataType() As String
+    ReadOnly Property DataTypeProperties() As DbDataTypeProperties
+    ReadOnly Property IsNullable() As Boolean
+    ReadOnly Property IsPrimaryKey() As Boolean
+    ReadOnly Property IsIdentity() As Boolean
+    ReadOnly Property IsComputed() As Boolean
     ReadOnly Property IsContextParameter() As Boolean
     ReadOnly Property IsOutputParameter() As Boolean
     Property SkipSelect() As Boolean

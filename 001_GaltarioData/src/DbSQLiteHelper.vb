@@ -23,7 +23,7 @@ Public NotInheritable Class DbSQLiteHelper
   Public Shared Function CreateDatabase(providerName As String, fileName As String,
     ByRef message As String) As Boolean
     Dim _connection As Type = Nothing
-    Dim _factory As DbProviderFactory = Nothing
+    Dim _factory As System.Data.Common.DbProviderFactory = Nothing
     Try
       ' An unregistered provider name fails here and ends in the ArgumentException or
       ' ConfigurationException handlers.

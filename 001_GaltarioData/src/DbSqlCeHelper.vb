@@ -33,7 +33,7 @@ Public NotInheritable Class DbSqlCeHelper
 
     Dim _engine As Type = Nothing
     Dim _controller As Object = Nothing
-    Dim _factory As DbProviderFactory = Nothing
+    Dim _factory As System.Data.Common.DbProviderFactory = Nothing
     Try
       _factory = DbProviderFactories.GetFactory(providerName)
       ' If the type is missing, _engine stays Nothing. CreateInstance then throws

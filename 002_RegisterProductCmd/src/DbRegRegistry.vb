@@ -2,6 +2,7 @@ Imports System.Globalization
 Imports System.Security
 Imports System.Runtime.InteropServices
 
+Namespace SaveToDB.AppReg
 ''' <summary>
 ''' Registry routines
 ''' </summary>
@@ -11,11 +12,11 @@ Friend NotInheritable Class DbRegRegistry
 
 	Private Shared Property GetKeyName As String
 	Shared Sub New()
+		RegCompanyKey = "Galtario\"
+		_ProductAndVersion = "SaveToDB\5.0"
 		UserKeyName = "HKEY_CURRENT_USER\Software\" & RegCompanyKey & _ProductAndVersion & "\Registration"
 		MachineKeyName = "HKEY_LOCAL_MACHINE\Software\" & RegCompanyKey & _ProductAndVersion & "\Registration"
 		DbRegRegistry.GetKeyName = UserKeyName
-		RegCompanyKey = "Galtario\"
-		_ProductAndVersion = "SaveToDB\5.0"
 	End Sub
 
 	Friend Shared Property UserKeyName As String
@@ -424,3 +425,4 @@ Friend NotInheritable Class DbRegRegistry
 	End Sub
 
 End Class
+End Namespace

@@ -32,26 +32,26 @@ Public Class DbPublishColumnInfo
             Return "row number"
          End If
          Select Case ExcelDataType
-            Case Galtario.Data.DbExcelType.string
+            Case Galtario.Data.DbExcelType.StringType
                Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ({1})", "string", _ExcelMaxLength)
-            Case Galtario.Data.DbExcelType.double
+            Case Galtario.Data.DbExcelType.DoubleType
                Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ({1},{2})", "double", _ExcelMaxLength, _ExcelMaxScale)
-            Case Galtario.Data.DbExcelType.integer
+            Case Galtario.Data.DbExcelType.IntegerType
                Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ({1})", "integer", _ExcelMaxLength)
-            Case Galtario.Data.DbExcelType.datetime
+            Case Galtario.Data.DbExcelType.DateTimeType
                Return "datetime"
-            Case Galtario.Data.DbExcelType.datetimetz
+            Case Galtario.Data.DbExcelType.DateTimeOffsetType
                Return "datetime with timezone"
-            Case Galtario.Data.DbExcelType.date
+            Case Galtario.Data.DbExcelType.DateType
                Return "date"
-            Case Galtario.Data.DbExcelType.time
+            Case Galtario.Data.DbExcelType.TimeType
                Return "time"
-            Case Galtario.Data.DbExcelType.boolean
+            Case Galtario.Data.DbExcelType.BooleanType
                Return "boolean"
-            Case Galtario.Data.DbExcelType.guid
+            Case Galtario.Data.DbExcelType.GuidType
                Return "guid"
             ' An untyped column shows as an empty string.
-            Case Galtario.Data.DbExcelType.none
+            Case Galtario.Data.DbExcelType.Unknown
                Return ""
             ' Types not listed here show as their enum name.
             Case Else
@@ -60,7 +60,7 @@ Public Class DbPublishColumnInfo
       End Get
    End Property
    <Reflection.Obfuscation(Feature:="-rename")>
-   Public Property ExcelDataType As Galtario.Data.DbExcelType = Galtario.Data.DbExcelType.none
+   Public Property ExcelDataType As Galtario.Data.DbExcelType = Galtario.Data.DbExcelType.Unknown
    <Reflection.Obfuscation(Feature:="-rename")>
    Public Property ExcelMaxLength As Integer
    <Reflection.Obfuscation(Feature:="-rename")>
@@ -96,7 +96,7 @@ Public Class DbPublishColumnInfo
 #End Region
 #Region "Database"
    <Reflection.Obfuscation(Feature:="-rename")>
-   Public Property FieldName As String Implements Galtario.Data.IDbCreateTableFieldInfo.ColumnName
+   Public Property FieldName As String Implements Galtario.Data.IDbCreateTableFieldInfo.FieldName
    <Reflection.Obfuscation(Feature:="-rename")>
    Public Property DbDataType As String
    Public Property [IsPrimaryKey] As Boolean Implements Galtario.Data.IDbCreateTableFieldInfo.IsPrimaryKey
@@ -117,7 +117,7 @@ Public Class DbPublishColumnInfo
    ''' <summary>
    ''' The base type without the definition of length
    ''' </summary>
-   Friend Property [DataType] As String
+   Friend Property [DataType] As String Implements Galtario.Data.IDbCreateTableFieldInfo.DataType
       Get
          ' Null or empty values are returned unchanged.
          If String.IsNullOrEmpty(DbDataType) Then Return DbDataType
@@ -148,6 +148,8 @@ Public Class DbPublishColumnInfo
          End If
       End Get
    End Property
+   ''' <summary>Server of the publish data: set by DbPublishData.Server, gives the designer types</summary>
+   Friend Shared Property Server As Galtario.Data.DbServer
    Friend Shared Function GetIdColumnDataTypes() As Object()
       Return Server.GetDesignerIdTypes()
    End Function

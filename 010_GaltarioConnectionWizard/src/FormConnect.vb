@@ -315,7 +315,7 @@ Public Class FormConnect
 
       Case ConnectDialogMode.ConfigureHttpQuery, ConnectDialogMode.LogOnHttpQuery
         'show configuration page
-        If ConnectionData.Connection.Provider.ProviderClassType <> DbProviderClassType.Http Then
+        If ConnectionData.Connection.Provider.ProviderClassType <> DbProviderClassType.Web Then
           ' If the provider is still not HTTP, the connection string is reset to the web provider
           ' name and the connect page is chosen again for it.
           ConnectionData.Connection.ExcelConnectionString = DbProviders.WebProvider.ProviderName
@@ -650,14 +650,10 @@ Public Class FormConnect
     If Me.SelectedPage.Name = PageConnect.Name Then
       'return ID of topic with specific information for this provider
       Select Case ConnectionData.Connection.Provider.Server.ServerType
-        Case DbServerType.SqlServerOleDb : Return "1021"
-        Case DbServerType.SqlServerOdbc : Return "1022"
-        Case DbServerType.SqlServerNativeClient : Return "1023"
-        Case DbServerType.OracleOleDb : Return "1024"
-        Case DbServerType.CustomIsam : Return "1025"
+        Case DbServerType.SqlServer : Return "1021"
+        Case DbServerType.Oracle : Return "1024"
         Case DbServerType.Text : Return "1026"
-        Case DbServerType.Web : Return "1028"
-        Case DbServerType.WebOData : Return "1029"
+        Case DbServerType.OData : Return "1029"
 
         Case Else
           Throw New UnsupportedDbFeaturesException(ConnectionData.Connection.Provider.Server.ServerType)

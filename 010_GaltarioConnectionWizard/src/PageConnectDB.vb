@@ -630,13 +630,13 @@ Partial Public Class PageConnectDB
         UpdateTestedConnectionStatus(ConnectionData.Connection)
     End Sub
     Private Sub UpdateTestedConnectionStatus(ByVal connection As DbObjectConnection)
-        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NoProgress
+        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NotInitialized
 
         ' Only a cache lookup, with no live test. StepComplete is True only for credentials that
         ' are complete and a string cached as Complete.
         StepComplete = connection.IsDatabaseCredentialsOk _
                        AndAlso Me.TestedConnectionStrings.TryGetValue(connection.ExcelConnectionString, testStatus) _
-                       AndAlso (testStatus = DbExecuteStatus.Complete)
+                       AndAlso (testStatus = DbExecuteStatus.Ok)
     End Sub
 
     ''' <summary>
@@ -646,12 +646,12 @@ Partial Public Class PageConnectDB
         ' The cache is checked first. A cached result other than Complete makes StepComplete False
         ' with no new test. An empty connection string also makes it False but falls through to
         ' the credentials check.
-        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NoProgress
+        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NotInitialized
 
         If String.IsNullOrEmpty(ConnectionData.Connection.ExcelConnectionString) Then
             StepComplete = False
         ElseIf TestedConnectionStrings.TryGetValue(ConnectionData.Connection.ExcelConnectionString, _
-                                                   testStatus) AndAlso testStatus <> DbExecuteStatus.Complete Then
+                                                   testStatus) AndAlso testStatus <> DbExecuteStatus.Ok Then
             StepComplete = False
             Return
         End If
@@ -664,7 +664,7 @@ Partial Public Class PageConnectDB
         ' TestedConnectionStrings by TestConnection.
         testStatus = TestConnection(False, 5)
 
-        StepComplete = ConnectionData.Connection.IsDatabaseCredentialsOk AndAlso testStatus = DbExecuteStatus.Complete
+        StepComplete = ConnectionData.Connection.IsDatabaseCredentialsOk AndAlso testStatus = DbExecuteStatus.Ok
 
         'Add server name to ComboBoxServer if it is abset there 
         If StepComplete AndAlso Not String.IsNullOrEmpty(ConnectionData.Connection.Server) Then
@@ -692,9 +692,9 @@ Partial Public Class PageConnectDB
         ' An empty connection string returns ConnectionError without a test, a cursor change or a
         ' cache entry.
         If String.IsNullOrEmpty(ConnectionData.Connection.ExcelConnectionString) Then
-            Return DbExecuteStatus.ConnectionError
+            Return DbExecuteStatus.BadConnectionString
         End If
-        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NoProgress
+        Dim testStatus As DbExecuteStatus = DbExecuteStatus.NotInitialized
         ' The cursor is restored in Finally even if the test throws. In that case no result is
         ' cached.
         Me.Cursor = Cursors.WaitCursor
@@ -720,16 +720,16 @@ Partial Public Class PageConnectDB
         statusMessage = New StringBuilder()
         statusMessage.AppendLine(DbLoader.LastMessage())
         Select Case DbLoader.LastStatus()
-            Case DbExecuteStatus.SysDBA
+            Case DbExecuteStatus.SysNotSupported
                 statusMessage.AppendLine()
                 statusMessage.AppendLine(LocalizationManager.GetString("Microsoft Excel does not support connection as SYS with SYSDBA or SYSOPER.\r\nYou may connect as SYSTEM."))
-            Case DbExecuteStatus.OracleProviderIssue
+            Case DbExecuteStatus.BracketsNotSupported
                 statusMessage.AppendLine()
                 statusMessage.AppendLine(LocalizationManager.GetString("Microsoft Excel has the brackets in the installation path:\r\n{0}\r\n\r\nThe Oracle Database provider does not work in this environment.\r\nSee the help to fix this issue.", DbLoader.ExecutablePath))
-            Case DbExecuteStatus.InternalError
+            Case DbExecuteStatus.SqlError
                 statusMessage.AppendLine()
                 statusMessage.AppendLine(LocalizationManager.GetString("Please contact SaveToDB developers about this issue."))
-            Case DbExecuteStatus.SqlServerException
+            Case DbExecuteStatus.GeneralError
                 statusMessage.AppendLine()
                 statusMessage.AppendLine(LocalizationManager.GetString("Please contact SaveToDB developers about this issue."))
         End Select
@@ -896,14 +896,14 @@ Partial Public Class PageConnectDB
         End If
         Dim testStatus As DbExecuteStatus = TestConnection(True, ConnectionData.ConnectionTimeout)
         ' After an expired password is changed, the test is repeated once, forced.
-        If testStatus = DbExecuteStatus.ExpiredPassword AndAlso RunFormChangePassword() Then
+        If testStatus = DbExecuteStatus.PasswordExpired AndAlso RunFormChangePassword() Then
             testStatus = TestConnection(True, ConnectionData.ConnectionTimeout)
         End If
         ' The button result also needs complete credentials, as in the cached check.
         StepComplete = ConnectionData.Connection.IsDatabaseCredentialsOk _
-            AndAlso testStatus = DbExecuteStatus.Complete
+            AndAlso testStatus = DbExecuteStatus.Ok
 
-        If testStatus = DbExecuteStatus.Complete Then
+        If testStatus = DbExecuteStatus.Ok Then
             MsgBox(LocalizationManager.GetString("Test connection succeeded."), _
                    MsgBoxStyle.Information, _
                    Me.ParentForm.Text)
@@ -1060,7 +1060,7 @@ Partial Public Class PageConnectDB
         ' A timeout of -1 is passed on every test in this method. A failed test with a database
         ' name is retried once with an empty name. SQL Azure goes on to the query even when both
         ' tests fail.
-        If TestConnection(False, -1) <> DbExecuteStatus.Complete Then
+        If TestConnection(False, -1) <> DbExecuteStatus.Ok Then
             'It means server error or no appropriate SQL user or database is incorrect
             If String.IsNullOrEmpty(ConnectionData.Connection.Database) AndAlso _
                 Not ConnectionData.Connection.IsSqlAzure Then
@@ -1070,7 +1070,7 @@ Partial Public Class PageConnectDB
 
             'Retry with the empty database name
             ConnectionData.Connection.Database = ""
-            If TestConnection(False, -1) <> DbExecuteStatus.Complete AndAlso _
+            If TestConnection(False, -1) <> DbExecuteStatus.Ok AndAlso _
                 Not ConnectionData.Connection.IsSqlAzure Then
                 'If the test is failed then nothing is going to be done
                 Return
@@ -1097,7 +1097,7 @@ Partial Public Class PageConnectDB
             For i As Integer = DatabaseList.Count - 1 To 0 Step -1
 
                 ConnectionData.Connection.Database = DatabaseList.Item(i)
-                If TestConnection(False, -1) = DbExecuteStatus.InvalidCatalog Then
+                If TestConnection(False, -1) = DbExecuteStatus.DatabaseNotFound Then
                     DatabaseList.Remove(DatabaseList.Item(i))
 
                 End If
@@ -1175,7 +1175,7 @@ Partial Public Class PageConnectDB
         If ConnectionData.Connection.Provider.Server.IsDatabaseDiscoverable Then
             FillDatabaseList()
             If ComboBoxDatabase.Items.Count = 0 AndAlso _
-                DbLoader.LastStatus() <> DbExecuteStatus.Complete Then
+                DbLoader.LastStatus() <> DbExecuteStatus.Ok Then
                 ' Posted with BeginInvoke so the message appears after the DropDown event has
                 ' returned, not from inside it.
                 ComboBoxDatabase.BeginInvoke(New InvokeDelegate(AddressOf DatabaseError))
@@ -1184,7 +1184,7 @@ Partial Public Class PageConnectDB
     End Sub
 
     Private Sub DatabaseError()
-        If DbLoader.LastStatus() = DbExecuteStatus.ExpiredPassword Then
+        If DbLoader.LastStatus() = DbExecuteStatus.PasswordExpired Then
             ' After a successful password change, no message is shown and focus is not moved.
             If RunFormChangePassword() Then
                 Return

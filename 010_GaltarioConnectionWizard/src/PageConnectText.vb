@@ -85,7 +85,7 @@ Public Class PageConnectText
             Finally
                 .Cursor = Cursors.Default
             End Try
-            StepComplete = (result = DbExecuteStatus.Executed)
+            StepComplete = (result = DbExecuteStatus.Ok)
             Return result
         End With
     End Function
@@ -176,7 +176,7 @@ Public Class PageConnectText
     Private Sub ButtonTestConnection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonTestConnection.Click
         Dim status As DbExecuteStatus = TestConnection()
 
-        If status = DbExecuteStatus.Executed Then
+        If status = DbExecuteStatus.Ok Then
             MsgBox(LocalizationManager.GetString("Test connection succeeded."), MsgBoxStyle.Information, Me.ParentForm.Text)
         Else
             MsgBox(DbLoader.LastMessage(), MsgBoxStyle.Exclamation, Me.ParentForm.Text)

@@ -619,7 +619,7 @@ Partial Public Class PageConnectWeb
 
         Public ReadOnly Property IsScopeSupported As Boolean
             Get
-                Return (Me.Provider IsNot Nothing) AndAlso (Me.Provider.Version <> OAuthVersion.OAuth10a)
+                Return (Me.Provider IsNot Nothing) AndAlso (Me.Provider.Version <> OAuthVersion.V1)
             End Get
         End Property
 
@@ -633,13 +633,13 @@ Partial Public Class PageConnectWeb
             Get
                 ' AndAlso stops at IsOAuthProviderConfigurable, so Provider is not Nothing when
                 ' read.
-                Return Me.IsOAuthProviderConfigurable AndAlso ((Not String.IsNullOrEmpty(Me.Provider.AuthorizationUrl)) OrElse (Me.Provider.ProviderType <> OAuthProviderType.Consumer))
+                Return Me.IsOAuthProviderConfigurable AndAlso ((Not String.IsNullOrEmpty(Me.Provider.AuthorizationUrl)) OrElse (Me.Provider.ProviderType <> OAuthProviderType.Unknown))
             End Get
         End Property
 
         Public ReadOnly Property ClientIdText As String
             Get
-                If Me.Provider IsNot Nothing AndAlso Me.Provider.Version = OAuthVersion.OAuth2 Then
+                If Me.Provider IsNot Nothing AndAlso Me.Provider.Version = OAuthVersion.V2 Then
                     Return "Client Id:"
                 Else
                     Return "Consumer Key:"
@@ -649,7 +649,7 @@ Partial Public Class PageConnectWeb
 
         Public ReadOnly Property ClientSecretText As String
             Get
-                If Me.Provider IsNot Nothing AndAlso Me.Provider.Version = OAuthVersion.OAuth2 Then
+                If Me.Provider IsNot Nothing AndAlso Me.Provider.Version = OAuthVersion.V2 Then
                     Return "Client Secret:"
                 Else
                     Return "Consumer Secret:"

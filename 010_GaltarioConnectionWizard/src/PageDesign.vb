@@ -101,9 +101,9 @@ Public Class PageDesign
                     For i As Integer = 0 To PublishData.ColumnInfoList.Count - 1
                         Dim Info As DbPublishColumnInfo = PublishData.ColumnInfoList.Item(i)
                         If Info.IsPrimaryKey Then
-                            If PublishData.Server.DataTypes.GetDataTypeProperties(Info.BaseDbDataType).ExcelType = DbExcelType.Id Then
+                            If PublishData.Server.DataTypes.GetDataTypeProperties(Info.BaseDbDataType).ExcelType = DbExcelType.IntegerType Then
                                 Info.IsIdentity = True
-                            ElseIf PublishData.Server.DataTypes.GetDataTypeProperties(Info.BaseDbDataType).ExcelType = DbExcelType.Guid Then
+                            ElseIf PublishData.Server.DataTypes.GetDataTypeProperties(Info.BaseDbDataType).ExcelType = DbExcelType.GuidType Then
                                 Info.IsRowGuidCol = True
                             End If
                         End If

@@ -192,7 +192,7 @@ Public Class PageNames
         If ComboBoxTableSchema.Items.Count = 0 Then
             ComboBoxTableSchema.Enabled = False
             Select Case ConnectionData.Connection.Provider.Server.ServerType
-                Case DbServerType.Access
+                Case DbServerType.SqlServerCE
                     ComboBoxTableSchema.Items.Add("dbo")
                 Case DbServerType.SQLServer
                     ComboBoxTableSchema.Items.Add("")
@@ -202,7 +202,7 @@ Public Class PageNames
                     ComboBoxTableSchema.Items.Add(ConnectionData.Connection.UserName)
                 Case DbServerType.MySQL
                     ComboBoxTableSchema.Items.Add(ConnectionData.Connection.Database)
-                Case DbServerType.SQLAnywhere
+                Case DbServerType.SQLite
                     ComboBoxTableSchema.Items.Add(ConnectionData.Connection.Database)
                 Case Else
                     Throw New UnsupportedDbFeaturesException(ConnectionData.Connection.Provider.Server.ServerType)

@@ -8,4 +8,9 @@ Friend Interface IParser
     ''' </summary>
     Sub ParseText(ByVal text As String, ByRef arr(,) As Object, ByRef nextUrl As String)
 
+    ''' <summary>
+    ''' Sets nextUrl, the address of the page read, to the page that follows text; Nothing when none.
+    ''' </summary>
+    Sub GetNextUrl(ByVal text As String, ByRef nextUrl As String)
+
 End Interface

@@ -742,6 +742,10 @@ Public Class ParserHtml : Implements IParser
     ParseText(text, arr, nextUrl)
   End Sub
 
+  ' These tables have no paging: the page address stays, which ends the loading.
+  Private Sub GetNextUrl_(ByVal text As String, ByRef nextUrl As String) Implements IParser.GetNextUrl
+  End Sub
+
 #End Region
 
 End Class

@@ -509,4 +509,8 @@ Friend Class ParserXml
 
     End Sub
 
+    Private Sub IParser_GetNextUrl(text As String, ByRef nextUrl As String) Implements IParser.GetNextUrl
+        Call New ParserXml().ParseText(text, Nothing, nextUrl)
+    End Sub
+
 End Class

@@ -17,8 +17,8 @@ Public NotInheritable Class WebDataLoad
             Return New ParserXml()
         ElseIf ParserHtml.IsHtml(text) Then
             Return New ParserHtml()
-        ElseIf ParserCsv.IsCSV(text) Then
-            Return New ParserCsv()
+        ElseIf ParserCsv.IsCSV(text, Nothing) Then
+            Return New ParserCsv(Nothing)
         Else
             Return Nothing
         End If

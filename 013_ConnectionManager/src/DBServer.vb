@@ -853,4 +853,40 @@ Public Class DbServer
     End Sub
 
 
+	''' <summary>The CREATE TABLE script of a new table (after CREATE SCHEMA when isNewSchema, after DROP TABLE when not isNewTable), quoted by ObjectNameFormat and ColumnNameFormat.</summary>
+	Public Overridable Function GenerateCreateTableSql(schema As String, name As String, isNewSchema As Boolean, isNewTable As Boolean, fields As IEnumerable(Of IDbCreateTableFieldInfo), seed As Integer) As String
+		If fields Is Nothing Then Throw New ArgumentNullException("fields")
+		Dim sb As New StringBuilder
+		Dim table = GetCanonicObject(schema, name)
+		If isNewSchema AndAlso IsSchemaSupported AndAlso Not String.IsNullOrEmpty(schema) Then
+			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "CREATE SCHEMA " & ObjectNameFormat & ";", schema))
+			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Schema {1} has been created;", ScriptPrintCommand, schema)).AppendLine()
+		End If
+		If Not isNewTable Then
+			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "DROP TABLE {0};", table))
+			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been dropped;", ScriptPrintCommand, table)).AppendLine()
+		End If
+		Dim columns As New List(Of String), keys As New List(Of String)
+		For Each field In fields
+			If String.IsNullOrEmpty(field.FieldName) Then Continue For
+			Dim column = String.Format(CultureInfo.InvariantCulture, ColumnNameFormat, field.FieldName)
+			columns.Add("    " & column & " " & field.DataType & If(field.IsPrimaryKey OrElse field.IsIdentity OrElse field.IsRowGuidCol, " NOT NULL", ""))
+			If field.IsPrimaryKey Then keys.Add(column)
+		Next
+		If keys.Count > 0 Then columns.Add("    PRIMARY KEY (" & String.Join(", ", keys) & ")")
+		sb.AppendLine("CREATE TABLE " & table & " (").AppendLine(String.Join("," & vbCrLf, columns)).AppendLine(");")
+		sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been created;", ScriptPrintCommand, table)).AppendLine()
+		Return sb.ToString()
+	End Function
+
+	''' <summary>The column types offered for a table key (none where the server does not say).</summary>
+	Public Overridable Function GetDesignerIdTypes() As Object()
+		Return New Object() {}
+	End Function
+
+	''' <summary>The column types offered for a spreadsheet column of the given type and extent (none where the server does not say).</summary>
+	Public Overridable Function GetDesignerTypes(dataType As DbExcelType, dataMaxLength As Integer, dataMaxScale As Integer, dataMaxValue As Double, dataMinValue As Double) As Object()
+		Return New Object() {}
+	End Function
+
 End Class

@@ -608,6 +608,8 @@ Public NotInheritable Class DbConnectionStrings
                 If (Not String.IsNullOrEmpty(server)) Then b.AppendFormat(CultureInfo.InvariantCulture, ";Server={0}", server)
                 If (Not String.IsNullOrEmpty(database)) Then b.AppendFormat(CultureInfo.InvariantCulture, ";Database={0}", database)
                 b.Append(credentials)
+            Case DbProviderType.SQLiteNet ' Data Source=mydb.sqlite
+                b.AppendFormat(CultureInfo.InvariantCulture, "Data Source={0}", fileName)
             ' Nothing provider-specific is written; only specific and extended follow.
             Case DbProviderType.NotInitialized, DbProviderType.Unknown
                 ' called directly - connection string is returned from dialog 

@@ -297,7 +297,7 @@ Public Class DbObjectConnection
                     Case "integrated security", "trusted_connection"
                         IntegratedSecurity = DbConnectionStrings.GetBooleanValue(CStr(sourceValue))
                         hasIntegratedSecurity = True
-                    Case "uid", "user id", "userid", "user", "uic"
+                    Case "uid", "user id", "userid", "user", "uic", "username"
                         UserName = CStr(sourceValue)
                     Case "pwd", "password"
                         Password = CStr(sourceValue)

@@ -314,6 +314,10 @@ Public NotInheritable Class DbProviders
             providerClassType = DbProviderClassType.Net
             providerType = DbProviderType.PostgreSqlNet
             serverType = DbServerType.PostgreSQL
+        ElseIf String.Equals(providerName, "System.Data.SQLite", StringComparison.OrdinalIgnoreCase) Then
+            providerClassType = DbProviderClassType.Net
+            providerType = DbProviderType.SQLiteNet
+            serverType = DbServerType.SQLite
         Else
             ' Unknown .NET strings get an empty name and ID, sharing the empty-ID cache entry
             ' with unknown OLE DB strings.

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Provides method to initialize the data providser.
 ''' </summary>
-<System.Runtime.InteropServices.ComImport(), System.Runtime.InteropServices.Guid("58451B0E-10A7-44E4-B91A-A06E42A95578"), System.Runtime.InteropServices.TypeIdentifier()> _
+<System.Runtime.InteropServices.Guid("58451B0E-10A7-44E4-B91A-A06E42A95578"), System.Runtime.InteropServices.ComVisible(True)> _
 Public Interface IDataProvider2
   Inherits IDataProvider
 

@@ -1,3 +1,4 @@
+Namespace Global.Galtario.Core
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class FormGrid
     Inherits System.Windows.Forms.Form
@@ -97,3 +98,4 @@ Partial Public Class FormGrid
     Friend WithEvents LabelCommandText As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents Table As System.Windows.Forms.DataGridView
 End Class
+End Namespace

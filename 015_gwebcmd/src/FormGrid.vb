@@ -1,9 +1,15 @@
+Namespace Global.Galtario.Core
 Public Class FormGrid
 
     Public Enum ShowDataMode
         AsIs
         Transpose
         TransposeAuto
+        ' The add-in's names of the same modes.
+        Normal = AsIs
+        Transposed = Transpose
+        Auto = TransposeAuto
+        TransposedAutomatic = TransposeAuto
     End Enum
     Private FieldColumnName As String
     Private ValueColumnName As String
@@ -163,3 +169,4 @@ Public Class FormGrid
         End If
     End Sub
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Namespace Global.Galtario.Core
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FormHtml
     Inherits System.Windows.Forms.Form
@@ -210,3 +211,4 @@ Partial Class FormHtml
     Friend WithEvents toolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 End Class
+End Namespace

@@ -4,6 +4,7 @@ Imports System.Net
 Imports System.Runtime.InteropServices
 Imports System.Globalization
 Imports System.Security.Cryptography
+Namespace Global.Galtario.Core
 
 Public Class FormHtml
 
@@ -16,7 +17,11 @@ Public Class FormHtml
         Me.Text = caption
 
         ' Turns off navigation click sounds for the whole process, not only this form.
-        NativeMethods.DisableWebBrowserClick()
+        Try
+            NativeMethods.DisableWebBrowserClick()
+        Catch ex As DllNotFoundException
+            ' urlmon is Windows only (Mono): the sounds stay as they are.
+        End Try
 
     End Sub
 
@@ -162,7 +167,7 @@ Public Class FormHtml
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 Catch ex As IO.IOException
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
-                Catch ex As Security.SecurityException
+                Catch ex As Global.System.Security.SecurityException
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 Catch ex As NotSupportedException
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
@@ -250,6 +255,10 @@ Public Class FormHtml
                     value = String.Format(CultureInfo.InvariantCulture, "<html><body><pre>{0}{1}{0}</pre></body></html>", vbCrLf, value.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"))
                 End If
             End If
+            If NoHtmlEngine Then
+                ShowAsText(_HtmlText)
+                Return
+            End If
             ' Stops any load still in progress before the new content replaces it.
             WebBrowser1.Stop()
             ' XML that got a temp file is loaded from disk so its rewritten stylesheet link points
@@ -263,6 +272,21 @@ Public Class FormHtml
     End Property
 
     Private LoadedFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>Mono's WebBrowser has no HTML engine: there the text is shown as it is.</summary>
+    Private Shared ReadOnly NoHtmlEngine As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+    Friend TextView As TextBox
+
+    ''' <summary>Shows the text in a read-only text box in place of the browser.</summary>
+    Private Sub ShowAsText(text As String)
+        If TextView Is Nothing Then
+            TextView = New TextBox() With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Dock = DockStyle.Fill}
+            WebBrowser1.Parent.Controls.Add(TextView)
+            TextView.BringToFront()
+            WebBrowser1.Visible = False
+        End If
+        TextView.Text = text
+    End Sub
 
     Private Sub PrepareXml(value As String)
         Dim stylesheetHref As String = GetStylesheetHref(value)
@@ -368,3 +392,4 @@ Public Class FormHtml
     End Class
 
 End Class
+End Namespace

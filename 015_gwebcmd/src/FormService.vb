@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 Imports System.Windows.Forms
 Imports System.Drawing
+Namespace Global.Galtario.Core
 
 #Region "Class FormService"
 Public NotInheritable Class FormService
@@ -711,3 +712,4 @@ Public NotInheritable Class AppHelp
     End Sub
 End Class
 #End Region
+End Namespace

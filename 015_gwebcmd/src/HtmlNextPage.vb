@@ -39,6 +39,11 @@ Friend NotInheritable Class HtmlNextPage
             ' Keeps script errors in the written page from showing dialogs on a command-line
             ' run.
             browser.ScriptErrorsSuppressed = True
+            If browser.Document Is Nothing Then
+                ' No HTML engine behind the control (Mono): the links are read from the text itself.
+                nextUrl = ParseNextLink(url, ReadLinks(text))
+                Return
+            End If
             Dim doc As HtmlDocument = browser.Document.OpenNew(True)
             doc.Write(text)
             GetNextLink(doc, url, nextUrl)
@@ -62,6 +67,24 @@ Friend NotInheritable Class HtmlNextPage
         Next
         nextUrl = ParseNextLink(url, links)
     End Sub
+
+    ''' <summary>The &lt;a&gt; links of an HTML text with their href, rel and text, as GetNextLink reads them from a document.</summary>
+    Private Shared Function ReadLinks(ByVal text As String) As List(Of PageLink)
+        Dim links As New List(Of PageLink)
+        For Each m As RegularExpressions.Match In RegularExpressions.Regex.Matches(text, "<a\b([^>]*)>(.*?)</a>", RegularExpressions.RegexOptions.IgnoreCase Or RegularExpressions.RegexOptions.Singleline)
+            Dim href As String = GetTagAttribute(m.Groups(1).Value, "href")
+            Dim value As String = Net.WebUtility.HtmlDecode(RegularExpressions.Regex.Replace(m.Groups(2).Value, "<[^>]*>", "")).Trim()
+            If Not String.IsNullOrEmpty(href) AndAlso Not String.IsNullOrEmpty(value) Then
+                links.Add(New PageLink() With {.Href = Net.WebUtility.HtmlDecode(href), .Rel = GetTagAttribute(m.Groups(1).Value, "rel"), .Value = value})
+            End If
+        Next
+        Return links
+    End Function
+
+    Private Shared Function GetTagAttribute(ByVal attributes As String, ByVal name As String) As String
+        Dim m = RegularExpressions.Regex.Match(attributes, "\b" & name & "\s*=\s*(?:""([^""]*)""|'([^']*)'|([^\s>]+))", RegularExpressions.RegexOptions.IgnoreCase)
+        Return If(m.Success, (m.Groups(1).Value & m.Groups(2).Value & m.Groups(3).Value).Trim(), "")
+    End Function
 
     Friend Shared Sub GetIeNextLink(ByVal doc As Object, ByVal url As String, ByRef nextUrl As String)
         Dim links As New List(Of PageLink)

@@ -1,3 +1,4 @@
+Namespace Global.Galtario.Core
 ''' <summary>
 ''' Wraps a 2-D array whose first dimension is rows and second is columns. With no array, every
 ''' bound reads -1.
@@ -87,3 +88,4 @@ Public Class ObjectTableTransposed
     End Sub
 
 End Class
+End Namespace

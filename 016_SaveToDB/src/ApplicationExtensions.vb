@@ -7,6 +7,7 @@ Friend Module ApplicationExtensions
     ''' The value is written only when it differs from the current state, so an unchanged call makes
     ''' no property set.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub ScreenUpdatingLogged(ByVal app As Excel.Application, ByVal logName As String, ByVal screenUpdating As Boolean)
         If app.ScreenUpdating <> screenUpdating Then app.ScreenUpdating = screenUpdating
     End Sub
@@ -37,6 +38,7 @@ Friend Module ApplicationExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Function AppUsableHeight(ByVal app As Excel.Application) As Double
         ' Version is compared as a string against "15.0".
         If app.Version < "15.0" Then
@@ -49,6 +51,7 @@ Friend Module ApplicationExtensions
         End If
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function AppUsableWidth(ByVal app As Excel.Application) As Double
         If app.Version < "15.0" Then
             Return app.UsableWidth
@@ -63,6 +66,7 @@ Friend Module ApplicationExtensions
     ''' <summary>
     ''' Determine if the current cell is being edited
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Friend Function AppInEditMode(ByVal app As Excel.Application) As Boolean
         Dim exEditMode As CommandBarControl = app.CommandBars("Worksheet Menu Bar").FindControl(
                                                     Type:=MsoControlType.msoControlButton,

@@ -10,10 +10,12 @@ Friend Module PivotTableExtensions
                     DirectCast(ws.Parent, Excel.Workbook).Name, ws.Name, pt.Name)
   End Function
 
+  <Runtime.CompilerServices.Extension()>
   Friend Function HasQueryTable(pt As Excel.PivotTable) As Boolean
     Return pt.PivotCache().SourceType = Excel.XlPivotTableSourceType.xlExternal
   End Function
 
+  <Runtime.CompilerServices.Extension()>
   Friend Function HasDatabaseQueryTable(pt As Excel.PivotTable) As Boolean
     Dim pc = pt.PivotCache()
     If pc.SourceType <> Excel.XlPivotTableSourceType.xlExternal Then
@@ -29,6 +31,7 @@ Friend Module PivotTableExtensions
     End Select
   End Function
 
+  <Runtime.CompilerServices.Extension()>
   Friend Function BaseListObject(pt As Excel.PivotTable) As Excel.ListObject
     If pt Is Nothing Then
       Return Nothing

@@ -8,6 +8,7 @@ using Microsoft.VisualBasic.CompilerServices;
 
 namespace RenlaLix
 {
+#if RENLALIX_OWN_IDATAPROVIDER // IDataProvider comes from the RenlaLix assembly (018)
     // Guid is NOT case sensitive
     [Guid("58451B0E-10A7-44E4-B91A-A06E42A95575"), ComImport]
     public interface IDataProvider
@@ -16,6 +17,7 @@ namespace RenlaLix
         int GetDataFromFile(IList<string> keys, IDictionary<string, object> values, string fileName);
         string GetDataUrl(IList<string> keys);
     }
+#endif
 
     public class YahooFinanceHistoricalCSV : IDataProvider
     {
@@ -352,13 +354,15 @@ namespace RenlaLix
             // Newest date first after the header
             int DayCount = 0;
             long AggregatedVolume = 0;
+            int RowPos = CRpos;
             while ((CRpos >= 0) && (CRpos < TextLimit))
             {
+                RowPos = CRpos;
                 // A row whose volume fails to parse adds -1 to the total.
                 AggregatedVolume += GetVolume(text, CRpos);
                 DayCount += 1;
                 // Rows are newest first, so counting stops after MaxDayCount of the most recent
-                // days. CRpos then points at the newline before the oldest counted row.
+                // days. RowPos points at the newline before the oldest counted row.
                 if (DayCount == MaxDayCount)
                     break;
                 CRpos = text.IndexOf('\n', CRpos + 1);
@@ -366,7 +370,7 @@ namespace RenlaLix
             if (DayCount == 0)
                 return -1;
 
-            dt1 = Conversions.ToDate(GetDateTime(text.Substring(CRpos + 1, 10)));
+            dt1 = Conversions.ToDate(GetDateTime(text.Substring(RowPos + 1, 10)));
 
             values["Date"] = dt1;
             values["Day"] = DayCount;

@@ -126,6 +126,8 @@ Public Class YahooFinanceHistoricalData
             startDateString = Now.AddDays(-732).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         Else
             startDateString = StartDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+            ' Store first date for each symbol for missing date analysis
+            FirstDates(keys(0)) = StartDate
         End If
         If keys.Count = 1 OrElse String.IsNullOrEmpty(keys(1)) OrElse keys(1) = "0" Then
             endDateString = GetLastTradeDate(Now).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
@@ -230,19 +232,19 @@ Public Class YahooFinanceHistoricalData
         ' Long, so summing many Int32 volumes cannot overflow.
         Dim volume As Long = 0
         While volumeIndex >= 0 AndAlso volumeIndex < textLenPrev
+            startIndex = volumeIndex
             volume += GetVolume(text, volumeIndex + volumeIndexPrev)
             count += 1
             If count = days Then Exit While
-            startIndex = volumeIndex
             volumeIndex = text.IndexOf(volumeStart, volumeIndex + 1, StringComparison.Ordinal)
         End While
 
         If count = 0 Then Return -1
 
         Const dateStart As String = "<Date>"
-        ' startIndex trails the last counted Volume by one row. The date is taken from the
-        ' first Date tag after it.
-        volumeIndex = text.IndexOf(dateStart, startIndex, StringComparison.Ordinal)
+        ' startIndex is the last counted Volume. The date is taken from the Date tag before it,
+        ' the first child of the same quote.
+        volumeIndex = text.LastIndexOf(dateStart, startIndex, StringComparison.Ordinal)
         If volumeIndex < 0 Then Return -1
 
         Dim datePrev As Date = CDate(GetDateTime(text.Substring(volumeIndex + dateStart.Length, 10)))

@@ -70,5 +70,13 @@ Namespace SaveToDB
             Return ExcelEvents.SheetExists(wb, sheetName)
         End Function
 
+        ''' <summary>
+        ''' Takes in the sheet list of the sheet's workbook at once, so a sheet just added and
+        ''' renamed is known under its new name.
+        ''' </summary>
+        Friend Shared Sub CheckSheet(ws As Excel.Worksheet)
+            ExcelEvents.CheckSheets(CType(ws.Parent, Excel.Workbook))
+        End Sub
+
     End Class
 End Namespace

@@ -710,16 +710,9 @@ Friend NotInheritable Class DbChangeCache
                 End If
 
                 Dim batchMode As Boolean = Galtario.Data.ODataLoader.BatchMode(sd.Connection.ServiceUrl)
-                ' The metadata object's type selects the builder: an IEdmModel from
-                ' Microsoft.Data.Edm uses the V3 builder, and anything else is cast to the
-                ' Microsoft.OData.Edm model for V4.
-                If TypeOf meta Is Microsoft.Data.Edm.IEdmModel Then
-                    queryBuilder = New Galtario.Data.ODataQueryBuilderTableV3(DirectCast(meta, Microsoft.Data.Edm.IEdmModel), sd.Connection.ServiceUrl, sd.ObjectSchema, sd.ObjectName, sd.Fields, fieldColumns, _
-                        loadedFieldColumns, isPreview, batchMode)
-                Else
-                    queryBuilder = New Galtario.Data.ODataQueryBuilderTableV4(DirectCast(meta, Microsoft.OData.Edm.IEdmModel), sd.Connection.ServiceUrl, sd.ObjectSchema, sd.ObjectName, sd.Fields, fieldColumns, _
-                        loadedFieldColumns, isPreview, batchMode)
-                End If
+                ' Only the Microsoft.OData.Edm model (V4) is served; the V3 (Microsoft.Data.Edm) builder is not built.
+                queryBuilder = New Galtario.Data.ODataQueryBuilderTableV4(DirectCast(meta, Microsoft.OData.Edm.IEdmModel), sd.Connection.ServiceUrl, sd.ObjectSchema, sd.ObjectName, sd.Fields, fieldColumns, _
+                    loadedFieldColumns, isPreview, batchMode)
             Else
                 queryBuilder = New Galtario.Data.DbQueryBuilderTable(dbServer, sd.QueryObject, sd.Fields, fieldColumns, _
                     loadedFieldColumns, contextValues, False)

@@ -48,7 +48,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
 #End Region
 
 #Region "Properties"
-    Friend Property ConnectionInfo As DbConnectionInfo
+    Friend Property ConnectionInfo As DbConnectedObjectInfo
     Friend ReadOnly Property IsField() As Boolean
         Get
             Return _IsField
@@ -62,13 +62,13 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
     ''' Length, precision and scale are kept as text. CharacterMaxLength turns MaxLength into a
     ''' number.
     ''' </summary>
-    Friend Property OrdinalPosition As String
+    Friend Property OrdinalPosition As String Implements IDbFieldBaseInfo.OrdinalPosition
     Friend Property DataType As String
     Friend Property MaxLength As String
     Friend Property Precision As String
     Friend Property Scale As String
 
-    Friend Property TranslatedDescription As String
+    Friend Property TranslatedDescription As String Implements IDbFieldBaseInfo.TranslatedDescription
 
 #End Region
 
@@ -76,7 +76,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
 
     Friend ValueQueryObjectInfo As New DbObjectInfo()
 
-    Friend Property ValueQuerySchema() As String
+    Friend Property ValueQuerySchema() As String Implements IDbFieldBaseInfo.ValueQuerySchema
         Get
             Return ValueQueryObjectInfo.ObjectSchema
         End Get
@@ -84,7 +84,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             ValueQueryObjectInfo.ObjectSchema = value
         End Set
     End Property
-    Friend Property ValueQueryName() As String
+    Friend Property ValueQueryName() As String Implements IDbFieldBaseInfo.ValueQueryName
         Get
             Return ValueQueryObjectInfo.ObjectName
         End Get
@@ -92,7 +92,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             ValueQueryObjectInfo.ObjectName = value
         End Set
     End Property
-    Friend Property ValueQueryCode() As String
+    Friend Property ValueQueryCode() As String Implements IDbFieldBaseInfo.ValueQueryCode
         Get
             Return ValueQueryObjectInfo.ObjectCode
         End Get
@@ -100,13 +100,14 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             ValueQueryObjectInfo.ObjectCode = value
         End Set
     End Property
-    Public ReadOnly Property ValueQueryType() As DbObjectType
+    Public ReadOnly Property ValueQueryType() As DbObjectType Implements IDbFieldBaseInfo.ValueQueryType
         Get
             Return ValueQueryObjectInfo.ObjectType
         End Get
     End Property
 
-    Friend Property SkipSelect() As Boolean
+    Friend Property SkipSelect() As Boolean Implements IDbQueryBuilderField.SkipSelect
+    Friend Property DoNotSave As Boolean Implements IDbQueryBuilderField.DoNotSave
 
 #End Region
 
@@ -125,9 +126,9 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             _Name = value
         End Set
     End Property
-    Private _Name As String
+    Friend _Name As String
 
-    Friend Property TranslatedName As String
+    Friend Property TranslatedName As String Implements IDbFieldBaseInfo.TranslatedName
         Get
             ' Falls back to Name when there is no translation.
             If String.IsNullOrEmpty(_TranslatedName) Then
@@ -139,7 +140,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             _TranslatedName = value
         End Set
     End Property
-    Private _TranslatedName As String
+    Friend _TranslatedName As String
 #End Region
 
     ''' <summary>
@@ -249,7 +250,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
         End Get
     End Property
 
-    Friend ReadOnly Property IsContextParameter As Boolean
+    Friend ReadOnly Property IsContextParameter As Boolean Implements IDbQueryBuilderField.IsContextParameter
         Get
             ' True only for parameters named one of these words, matched as whole words without
             ' regard to case. Columns never match.
@@ -261,7 +262,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
         End Get
     End Property
 
-    Friend Property ParameterMode() As String
+    Friend Property ParameterMode() As String Implements IDbFieldBaseInfo.ParameterMode
         Get
             Return UCase(_ParameterMode)
         End Get
@@ -282,7 +283,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
         End Get
     End Property
 
-    Friend ReadOnly Property IsOutputParameter() As Boolean
+    Friend ReadOnly Property IsOutputParameter() As Boolean Implements IDbQueryBuilderField.IsOutputParameter
         Get
             ' Needs "OUT" in the mode, as in "OUT" or "INOUT". An empty mode is never output.
             If String.IsNullOrEmpty(Me.ParameterMode) OrElse Me.ParameterMode.IndexOf("OUT", StringComparison.OrdinalIgnoreCase) < 0 Then
@@ -335,7 +336,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
     Friend ReadOnly Property IsExcelDateType() As Boolean
         Get
             Select Case ExcelDataType
-                Case DbExcelType.Date, DbExcelType.Time, DbExcelType.DateTime, DbExcelType.SmallDateTime
+                Case DbExcelType.DateType, DbExcelType.TimeType, DbExcelType.DateTimeType
                     Return True
                 Case Else
             End Select
@@ -358,7 +359,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
     End Property
     Private Shared _ParameterHistoryLimit As Integer
 
-    Friend Property HasValueNames As Boolean
+    Friend Property HasValueNames As Boolean Implements IDbFieldBaseInfo.HasValueNames
 
 #Region "Value Context"
 

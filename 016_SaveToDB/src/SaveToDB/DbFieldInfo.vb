@@ -24,7 +24,7 @@ Friend Class DbFieldInfo : Inherits DbFieldBaseInfo : Implements IDbFieldInfo
 
 #Region "Properties"
 
-    Friend Property ColumnDefault() As String
+    Friend Property ColumnDefault() As String Implements IDbFieldInfo.ColumnDefault
 
 
     ''' <summary>

@@ -289,9 +289,9 @@ Friend Class DbHandlerInfo
                 Case "_BOTTOMWINDOW"
                     _TargetWindow = TableViews.WindowSide.Bottom
                 Case "_TRANSPOSE"
-                    _TargetTranspose = FormGrid.ShowDataMode.Transposed
+                    _TargetTranspose = FormGrid.ShowDataMode.Transpose
                 Case "_TRANSPOSEAUTO"
-                    _TargetTranspose = FormGrid.ShowDataMode.TransposedAutomatic
+                    _TargetTranspose = FormGrid.ShowDataMode.TransposeAuto
                 Case "_TASKPANE"
                     _TargetOutput = DbTargetOutput.TaskPane
                 Case Else

@@ -77,7 +77,7 @@ Public NotInheritable Class MakeWorkbook
                     If DbLoader.LoadObjectInformation(objectInfo) Then
                     Else
                         DbLoader.ShowLastMessage()
-                        If DbLoader.LastStatus = DbExecuteStatus.ErrorOpeningConnection Then
+                        If DbLoader.LastStatus = DbExecuteStatus.ServerNotFound Then
                             Continue For
                         End If
                         Return
@@ -114,7 +114,7 @@ Public NotInheritable Class MakeWorkbook
                             objectInfo.CommandRibbonValue(field.Name) = dataCultureInfo.TwoLetterISOLanguageName
                         Else
                             ' For Excel-type servers the schema fields stay off the ribbon.
-                            If connection.Provider.Server.ServerType = DbServerType.Excel Then
+                            If connection.Provider.Server.ServerType = DbServerType.Text Then
                                 Continue For
                             End If
                             field.IsOnRibbon = True

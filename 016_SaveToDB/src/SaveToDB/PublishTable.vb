@@ -31,7 +31,7 @@ Friend NotInheritable Class PublishTable
         With info
             .IsPrimaryKey = True
             .ExcelUniqueValues = True
-            .ExcelDataType = DbExcelType.Long
+            .ExcelDataType = DbExcelType.IntegerType
             .ExcelMinValue = 0
             .ExcelMaxValue = lo.ListRows.Count - 1
         End With
@@ -57,16 +57,16 @@ Friend NotInheritable Class PublishTable
                 If bIsRowNum Then
                     bIsRowNum = False
                     .IsRowNum = True
-                    .ExcelDataType = DbExcelType.Variant
+                    .ExcelDataType = DbExcelType.VariantType
                 ElseIf CBool(valueCell.HasFormula) Then
                     .IsFormula = True
-                    .ExcelDataType = DbExcelType.Variant
+                    .ExcelDataType = DbExcelType.VariantType
                     .ExcelFormulaR1C1 = CStr(valueCell.FormulaR1C1)
                 Else
                     PublishTable.DefineExcelColumnType(c, info)
 
                     ' in case excel column has not db correspondent
-                    .DbColumnName = c.Name
+                    .FieldName = c.Name
                 End If
             End With
             columnInfoList.Add(info)
@@ -90,7 +90,7 @@ Friend NotInheritable Class PublishTable
                 Next
                 ' With no other key found, the row-number column stays the key and is named "ID".
                 If .Item(0).IsPrimaryKey Then
-                    .Item(0).DbColumnName = "ID"
+                    .Item(0).FieldName = "ID"
                 End If
             End With
         End If
@@ -122,20 +122,20 @@ Friend NotInheritable Class PublishTable
                             Not String.IsNullOrEmpty(info.ExcelColumnName) AndAlso _
                             translations.TryGetValue(info.ExcelColumnName, dbFieldName) _
                         Then
-                        info.DbColumnName = dbFieldName
+                        info.FieldName = dbFieldName
                     End If
                 Next
             End If
 
             For Each info As DbPublishColumnInfo In columnInfoList
                 If Not info.IsRowNum AndAlso Not info.IsFormula AndAlso Not String.IsNullOrEmpty(info.ExcelColumnName) Then
-                    fieldInfo = loDb.GetFieldByName(If(String.IsNullOrEmpty(info.DbColumnName), info.ExcelColumnName, info.DbColumnName))
+                    fieldInfo = loDb.GetFieldByName(If(String.IsNullOrEmpty(info.FieldName), info.ExcelColumnName, info.FieldName))
                     ' One unmatched data column makes the whole match fail; columns handled before
                     ' it keep the database values already written.
                     If fieldInfo Is Nothing Then
                         Return False
                     Else
-                        info.DbColumnName = fieldInfo.Name
+                        info.FieldName = fieldInfo.Name
                         info.ExcelDataType = fieldInfo.ExcelDataType
                         info.DbDataType = fieldInfo.DataTypeProperties.FormatDataType( _
                                                 fieldInfo.MaxLength, fieldInfo.Precision, fieldInfo.Scale)
@@ -333,23 +333,23 @@ Friend NotInheritable Class PublishTable
             ' An all-empty column leaves the data type unchanged.
             If bHasNothing Then
             ElseIf bIsUniqueID Then
-                .ExcelDataType = DbExcelType.Guid
+                .ExcelDataType = DbExcelType.GuidType
             ElseIf bIsBoolean AndAlso Not bIsNumber Then
-                .ExcelDataType = DbExcelType.Logical
+                .ExcelDataType = DbExcelType.BooleanType
             ElseIf bIsDate AndAlso Not bIsNumber Then
                 If bIsTime Then
-                    .ExcelDataType = DbExcelType.DateTime
+                    .ExcelDataType = DbExcelType.DateTimeType
                 Else
-                    .ExcelDataType = DbExcelType.Date
+                    .ExcelDataType = DbExcelType.DateType
                 End If
             ElseIf bIsNumber Then
                 If iMaxDec = 0 Then
-                    .ExcelDataType = DbExcelType.Long
+                    .ExcelDataType = DbExcelType.IntegerType
                 ElseIf dMinValue >= 0 AndAlso dMaxValue <= 1 AndAlso _
                         .NumberFormat.Contains(":") Then
-                    .ExcelDataType = DbExcelType.TimeSpan
+                    .ExcelDataType = DbExcelType.TimeType
                 Else
-                    .ExcelDataType = DbExcelType.Float
+                    .ExcelDataType = DbExcelType.DoubleType
                 End If
                 ' The length includes the decimal point: 3 integer and 2 decimal digits give 6.
                 .ExcelMaxLength = iMaxInt + If(iMaxDec = 0, 0, 1 + iMaxDec)
@@ -357,7 +357,7 @@ Friend NotInheritable Class PublishTable
                 .ExcelMaxValue = dMaxValue
                 .ExcelMinValue = dMinValue
             Else
-                .ExcelDataType = DbExcelType.Text
+                .ExcelDataType = DbExcelType.StringType
                 .ExcelMaxLength = iMaxLen
             End If
         End With
@@ -380,7 +380,7 @@ Friend NotInheritable Class PublishTable
                     ' A formula column goes after the nearest preceding column that exists in the
                     ' new header, searching backwards.
                     For j As Integer = i - 1 To 0 Step -1
-                        iFound = ExcelFunctions.ApplicationMatch(app, columnInfoList.Item(j).DbColumnName, headerRng, 0)
+                        iFound = ExcelFunctions.ApplicationMatch(app, columnInfoList.Item(j).FieldName, headerRng, 0)
                         If iFound > 0 Then Exit For
                     Next j
                     ' Events are off while columns are added and are always turned back on in
@@ -405,11 +405,11 @@ Friend NotInheritable Class PublishTable
                         app.EnableEvents = True
                     End Try
                 Else
-                    If Not String.IsNullOrEmpty(.DbColumnName) Then
+                    If Not String.IsNullOrEmpty(.FieldName) Then
                         iFound = ExcelFunctions.ApplicationMatch(app, _
-                            .DbColumnName, headerRng, 0)
+                            .FieldName, headerRng, 0)
                         If iFound > 0 Then
-                            .NewExcelColumnName = .DbColumnName
+                            .NewExcelColumnName = .FieldName
                         End If
                     End If
                 End If
@@ -516,8 +516,8 @@ Friend NotInheritable Class PublishTable
                     ' The new column name is preferred over the database name.
                     If Not String.IsNullOrEmpty(.NewExcelColumnName) Then
                         iFound = ExcelFunctions.ApplicationMatch(app, .NewExcelColumnName, headerRng, 0)
-                    ElseIf Not String.IsNullOrEmpty(.DbColumnName) Then
-                        iFound = ExcelFunctions.ApplicationMatch(app, .DbColumnName, headerRng, 0)
+                    ElseIf Not String.IsNullOrEmpty(.FieldName) Then
+                        iFound = ExcelFunctions.ApplicationMatch(app, .FieldName, headerRng, 0)
                     Else
                         iFound = -1
                     End If

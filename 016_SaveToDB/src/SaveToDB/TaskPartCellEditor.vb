@@ -21,7 +21,7 @@ Public Class TaskPartCellEditor
 
     Private Sub TaskPaneCellEditor_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ToolStrip1.Renderer = New ToolStripRenderer
+        ToolStrip1.Renderer = New TaskPaneToolStripRenderer
 
         ToolStrip1.ClickThrough = True
         'Buttons click through - style - to use render on not focused window

@@ -13,7 +13,7 @@ Public Class TaskPartTable
 
 #Region "Properties"
 
-    Public Property TransposeMode As Galtario.Core.FormGrid.ShowDataMode = Galtario.Core.FormGrid.ShowDataMode.Normal
+    Public Property TransposeMode As Galtario.Core.FormGrid.ShowDataMode = Galtario.Core.FormGrid.ShowDataMode.AsIs
     Private IsTransposed As Boolean = False 'false if table is not transposed, even in TransposeMode=Auto.
 
     Private IsMenuTranslated As Boolean
@@ -39,7 +39,7 @@ Public Class TaskPartTable
             ' Auto mode transposes a single-row result. With zero rows it keeps the previous
             ' layout, so clearing a transposed view does not flip it back to columns. Transposed
             ' mode always transposes and Normal mode never does.
-            IsTransposed = (TransposeMode = FormGrid.ShowDataMode.Transposed OrElse (TransposeMode = FormGrid.ShowDataMode.Auto AndAlso (value.Rows.Count = 1 OrElse (value.Rows.Count = 0 AndAlso IsTransposed))))
+            IsTransposed = (TransposeMode = FormGrid.ShowDataMode.Transpose OrElse (TransposeMode = FormGrid.ShowDataMode.TransposeAuto AndAlso (value.Rows.Count = 1 OrElse (value.Rows.Count = 0 AndAlso IsTransposed))))
 
             ' Binding resizes columns. Ignoring those width changes keeps Info.HasChanges from
             ' being set by the assignment itself.

@@ -284,7 +284,7 @@ Partial Public NotInheritable Class ThisAddIn
     Private Sub ThisAddIn_Startup() Handles Me.Startup
         Try
             'Change SQLOLEDB connections to the .NET provider.
-            DbObjectConnection.ChangeSqlOleDbToNet = True
+            DbObjectConnection.DefaultChangeSqlOleDbToNet = True
             ExcelEvents.LoadWorkbooksAtStartup(MyRibbon.Application)
             DbRibbonUpdate.UpdateRibbon()
             TableViews.DvExcelEvents.DvRibbonUpdate.UpdateRibbon()

@@ -14,7 +14,7 @@ Namespace SaveToDB
     <ComVisible(True), Guid("CF0170F1-310E-421F-87DF-C177753EEDD8")>
     <ClassInterface(ClassInterfaceType.None)>
     Public Class XLFunctions
-        Implements IXLFunctions
+        Implements IXLFunctions, Extensibility.IDTExtensibility2
 
         Private Property Application As Excel.Application
         Private Property AddIn As IAddInUtilities

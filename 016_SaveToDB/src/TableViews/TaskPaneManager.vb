@@ -46,11 +46,11 @@ Public NotInheritable Class TaskPaneManager
         Application = app
         TaskPanes = customTaskPanes
 
-        GlobalDockPosition = DvRegistry.TaskPaneDockPosition
+        GlobalDockPosition = SaveToDB.AppReg.DbRegistry.TaskPaneDockPosition
     End Sub
 
     Friend Shared Sub Shutdown()
-        DvRegistry.TaskPaneDockPosition = GlobalDockPosition
+        SaveToDB.AppReg.DbRegistry.TaskPaneDockPosition = GlobalDockPosition
     End Sub
 
     Public Shared Sub ClearData()

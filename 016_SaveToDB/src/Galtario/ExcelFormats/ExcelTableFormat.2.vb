@@ -11,6 +11,15 @@ Imports Galtario.ExcelStorage
 Namespace Galtario.ExcelFormats
 Partial Friend NotInheritable Class ExcelTableFormat
 
+    ''' <summary>
+    ''' True while a debugger runs the add-in; formats are then not saved.
+    ''' </summary>
+    Private Shared ReadOnly Property IsInDebugMode As Boolean
+        Get
+            Return Diagnostics.Debugger.IsAttached
+        End Get
+    End Property
+
     Private Shared Sub LoadObjectProperties(obj As Object, properties As String(), columnName As String, propParent As String,
                                             Optional defaultValues As IDictionary(Of String, Object) = Nothing)
         Dim p As Object

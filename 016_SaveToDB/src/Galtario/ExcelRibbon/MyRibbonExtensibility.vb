@@ -59,7 +59,7 @@ Namespace Galtario.ExcelRibbon
     End Function
 
     <DebuggerStepThrough()> _
-    Public Sub Load(ByVal ribbonUI As IRibbonUI) Implements IRibbonExtensibility.Load
+    Public Sub Load(ByVal ribbonUI As IRibbonUI)
         ' The IRibbonUI is kept on the shared base object, not on this class.
         Ribbon.RibbonUI = ribbonUI
     End Sub

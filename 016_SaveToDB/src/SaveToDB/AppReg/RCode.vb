@@ -37,7 +37,7 @@ Friend NotInheritable Class RCode
       End Try
       If Card Is Nothing Then Return Nothing
       If Card.Length < 1 Then Return Nothing
-      For Each net In Card
+      For Each net As NetworkInterface In Card
         If net.NetworkInterfaceType = NetworkInterfaceType.Ethernet Then
           Dim phys As PhysicalAddress = net.GetPhysicalAddress()
           Return phys.GetAddressBytes()

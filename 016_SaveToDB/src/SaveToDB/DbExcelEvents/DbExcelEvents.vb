@@ -46,6 +46,11 @@ Namespace SaveToDB.DbExcelEvents
         End Sub
 
 
+        ' The context menu items of the table's handlers run ContextMenuButton_Click.
+        Private Shared Sub Application_SheetBeforeRightClick(ByVal Sh As Object, ByVal Target As Excel.Range, ByRef Cancel As Boolean)
+            ExcelApp.DbApp.RightClick(Sh, Target, Cancel, AddressOf ContextMenuButton_Click)
+        End Sub
+
         ' Data Table Header Sorting 
         Private Shared Sub ExcelEvent_SheetSelectionChange(ByVal sender As Object, ByVal e As Galtario.ExcelEvents.SheetSelectionChangeEventArgs)
             ' When the selection change is handled, both the database ribbon and the table view
@@ -234,5 +239,62 @@ Namespace SaveToDB.DbExcelEvents
         End Sub
 
 #End Region ' Excel Events
+
+        ''' <summary>
+        ''' Attaches the handlers of this class to the Excel events; ThisAddIn calls it once at start.
+        ''' </summary>
+        Friend Shared Sub Startup(ByVal ribbon As RibbonSaveToDB)
+            MyRibbon = ribbon
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetSelectionChange, AddressOf ExcelEvent_SheetSelectionChange
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetPivotTableUpdate, AddressOf ExcelEvent_SheetPivotTableUpdate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetChange, AddressOf ExcelEvent_SheetChange
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetDelete, AddressOf ExcelEvent_SheetDelete
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetRename, AddressOf ExcelEvent_SheetRename
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetCopy, AddressOf ExcelEvent_SheetCopy
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetCrossCopy, AddressOf ExcelEvent_SheetCrossCopy
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetCrossMove, AddressOf ExcelEvent_SheetCrossMove
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetActivate, AddressOf ExcelEvent_SheetActivate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.SheetDeactivate, AddressOf ExcelEvent_SheetDeactivate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WindowActivate, AddressOf ExcelEvent_WindowActivate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WindowResize, AddressOf ExcelEvent_WindowResize
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WindowDeactivate, AddressOf ExcelEvent_WindowDeactivate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookOpen, AddressOf ExcelEvent_WorkbookOpen
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookNew, AddressOf ExcelEvent_WorkbookNew
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookClose, AddressOf ExcelEvent_WorkbookClose
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookRename, AddressOf ExcelEvent_WorkbookRename
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeSave, AddressOf ExcelEvent_WorkbookBeforeSave
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeClose, AddressOf ExcelEvent_WorkbookBeforeClose
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookDeactivate, AddressOf ExcelEvent_WorkbookDeactivate
+            AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookActivate, AddressOf ExcelEvent_WorkbookActivate
+            AddHandler MyRibbon.Application.SheetBeforeDoubleClick, AddressOf Application_SheetBeforeDoubleClick
+            AddHandler MyRibbon.Application.SheetBeforeRightClick, AddressOf Application_SheetBeforeRightClick
+        End Sub
+
+        Friend Shared Sub Shutdown()
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetSelectionChange, AddressOf ExcelEvent_SheetSelectionChange
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetPivotTableUpdate, AddressOf ExcelEvent_SheetPivotTableUpdate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetChange, AddressOf ExcelEvent_SheetChange
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetDelete, AddressOf ExcelEvent_SheetDelete
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetRename, AddressOf ExcelEvent_SheetRename
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetCopy, AddressOf ExcelEvent_SheetCopy
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetCrossCopy, AddressOf ExcelEvent_SheetCrossCopy
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetCrossMove, AddressOf ExcelEvent_SheetCrossMove
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetActivate, AddressOf ExcelEvent_SheetActivate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetDeactivate, AddressOf ExcelEvent_SheetDeactivate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowActivate, AddressOf ExcelEvent_WindowActivate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowResize, AddressOf ExcelEvent_WindowResize
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowDeactivate, AddressOf ExcelEvent_WindowDeactivate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookOpen, AddressOf ExcelEvent_WorkbookOpen
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookNew, AddressOf ExcelEvent_WorkbookNew
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookClose, AddressOf ExcelEvent_WorkbookClose
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookRename, AddressOf ExcelEvent_WorkbookRename
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeSave, AddressOf ExcelEvent_WorkbookBeforeSave
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeClose, AddressOf ExcelEvent_WorkbookBeforeClose
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookDeactivate, AddressOf ExcelEvent_WorkbookDeactivate
+            RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookActivate, AddressOf ExcelEvent_WorkbookActivate
+            RemoveHandler MyRibbon.Application.SheetBeforeDoubleClick, AddressOf Application_SheetBeforeDoubleClick
+            RemoveHandler MyRibbon.Application.SheetBeforeRightClick, AddressOf Application_SheetBeforeRightClick
+        End Sub
+
     End Class
 End Namespace

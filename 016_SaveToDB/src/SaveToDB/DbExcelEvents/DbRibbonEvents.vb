@@ -10,7 +10,7 @@ Imports Galtario.Data
 Imports SaveToDB.ExcelApp
 Imports Galtario.Data.DataModule
 Imports Galtario.Core.DialogForms
-Imports SaveToDB.TableViews.DvOptions
+Imports TableViews.DvOptions
 
 Namespace SaveToDB.DbExcelEvents
 	''' <summary>

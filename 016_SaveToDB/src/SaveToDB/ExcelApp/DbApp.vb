@@ -1259,15 +1259,15 @@ Proc_exit:
         End Function
 
         Friend Shared Function RunConnectionWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ConnectData)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ConnectDB)
         End Function
 
         Friend Shared Function RunPivotConnectionWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.DbPivotTable)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ConnectPivotDB)
         End Function
 
         Friend Shared Function RunConfigureQueryWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ConfigureData)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ConfigureQuery)
         End Function
 
         Friend Shared Function RunConfigureQueryListWizard() As Boolean
@@ -1275,15 +1275,15 @@ Proc_exit:
         End Function
 
         Friend Shared Function RunPublishWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.PublishDatabase)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.PublishWizard)
         End Function
 
         Friend Shared Function RunMergeWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.DbMerge)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.MergeWizard)
         End Function
 
         Friend Shared Function RunChangeConnectionWizard() As Boolean
-            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ChangeDatabase)
+            Return Forms.DbConnectionWizard.RunConnectionWizard(Application, ConnectDialogMode.ChangeConnection)
         End Function
 
         Friend Shared Function RunManageFrameworkWizard() As Boolean

@@ -21,7 +21,7 @@ Public NotInheritable Class DbConnectionWizard
 
     ''' <summary>
     ''' Returns True only when the dialog is confirmed and the follow-up action completes. Cancel,
-    ''' failed checks, ResetDatabaseObject and COM errors all return False.
+    ''' failed checks, ManageFramework and COM errors all return False.
     ''' </summary>
     Friend Shared Function RunConnectionWizard(ByVal app As Excel.Application, _
                                                ByVal dialogMode As ConnectDialogMode) As Boolean
@@ -33,9 +33,9 @@ Public NotInheritable Class DbConnectionWizard
 
         Select Case dialogMode
 
-            Case ConnectDialogMode.TableInsert, ConnectDialogMode.PivotTableInsert
+            Case ConnectDialogMode.ConnectDB, ConnectDialogMode.ConnectPivotDB
 
-            Case ConnectDialogMode.PublishTable
+            Case ConnectDialogMode.PublishWizard
                 ' Picks the table to publish in this order: the table under the active cell, then
                 ' the active linked non-pivot object's table, then the only table on the sheet.
                 ' The empty first branch keeps lo as it is.
@@ -63,7 +63,7 @@ Public NotInheritable Class DbConnectionWizard
                     Return False
                 End If
 
-            Case ConnectDialogMode.PublishUpdateTable
+            Case ConnectDialogMode.MergeWizard
                 ' sd is taken again from the chosen table so the merge settings belong to that
                 ' table and not just to the active object.
                 If Not lo Is Nothing Then
@@ -129,7 +129,7 @@ Public NotInheritable Class DbConnectionWizard
                         End If
 
                         Select Case dialogMode
-                            Case ConnectDialogMode.PublishTable
+                            Case ConnectDialogMode.PublishWizard
                                 ' Reading the range values can take a while. The Finally block
                                 ' restores the cursor even when the copy fails.
                                 app.Cursor = Excel.XlMousePointer.xlWait
@@ -140,7 +140,7 @@ Public NotInheritable Class DbConnectionWizard
                                 Finally
                                     app.Cursor = Excel.XlMousePointer.xlDefault
                                 End Try
-                            Case ConnectDialogMode.PublishUpdateTable
+                            Case ConnectDialogMode.MergeWizard
                                 'copy table data
                                 .SetPublishData(lo.DataBodyRange.GetRangeValueArray)
                                 .SetFieldColumns(DbChangeCache.GetFieldColumns(sd, lo.HeaderRowRange))
@@ -175,10 +175,10 @@ Public NotInheritable Class DbConnectionWizard
                             Return True
                         ' The reset only clears the loader cache. False tells the caller that
                         ' nothing was inserted.
-                        Case ConnectDialogMode.ResetDatabaseObject
+                        Case ConnectDialogMode.ManageFramework
                             DbLoader.ClearCache()
                             Return False
-                        Case ConnectDialogMode.SaveConfiguration
+                        Case ConnectDialogMode.MakeFrameworkWorkbook
                             'clear cache, so a query always returns newest data
                             DbLoader.ClearCache()
                             With cd
@@ -190,12 +190,12 @@ Public NotInheritable Class DbConnectionWizard
                                 MakeWorkbook.CreateConfigurationWorkbook(app, .Connection, .SheetObjectInfoList, .DataCultureInfo)
                             End With
                             Return True
-                        Case ConnectDialogMode.PublishTable
+                        Case ConnectDialogMode.PublishWizard
                             ' Publishing always enables the add-in, so the managing sheet is
                             ' inserted below if it is missing.
                             cd.EnableAddIn = True
-                        Case ConnectDialogMode.PublishUpdateTable
-                            ' Stores the merge destination on sd so the next PublishUpdateTable
+                        Case ConnectDialogMode.MergeWizard
+                            ' Stores the merge destination on sd so the next MergeWizard
                             ' starts from it, then persists it in the workbook.
                             sd.MergeConnectionString = cd.Connection.ExcelConnectionString
                             sd.MergeObjectTypeName = cd.ObjectInfo.ObjectType.TypeName
@@ -251,20 +251,20 @@ Public NotInheritable Class DbConnectionWizard
 
         ' A refresh whose schema, name, type or code changed is handled as a new insert of the
         ' same kind. This path needs sd to be non-Nothing.
-        If dialogMode = ConnectDialogMode.RefreshDatabaseObject Then 'When a local cached table is reloaded   
+        If dialogMode = ConnectDialogMode.ConfigureQuery Then 'When a local cached table is reloaded   
             If Not DbObjectInfo.EqualSchemaNameTypeCode(sd, connectedInfo) Then
                 'obect is changed from the table to the pivot table
                 'or reference of the table is changed
                 If sd.IsPivotTable Then
-                    dialogMode = ConnectDialogMode.PivotTableInsert
+                    dialogMode = ConnectDialogMode.ConnectPivotDB
                 Else
-                    dialogMode = ConnectDialogMode.TableInsert
+                    dialogMode = ConnectDialogMode.ConnectDB
                 End If
             End If
         End If
 
         Select Case dialogMode
-            Case ConnectDialogMode.TableInsert, ConnectDialogMode.PivotTableInsert
+            Case ConnectDialogMode.ConnectDB, ConnectDialogMode.ConnectPivotDB
                 'add a query
                 DbLoader.LoadObjectInformation(connectedInfo)
                 connectedInfo.LoadLastParameters()
@@ -279,7 +279,7 @@ Public NotInheritable Class DbConnectionWizard
                 End If
 
                 Select Case dialogMode
-                    Case ConnectDialogMode.PivotTableInsert
+                    Case ConnectDialogMode.ConnectPivotDB
                         connectedInfo.TableType = DbConnectedObjectInfo.ExcelTableType.PivotTable
                     Case Else
                         connectedInfo.TableType = DbConnectedObjectInfo.ExcelTableType.Table
@@ -300,7 +300,7 @@ Public NotInheritable Class DbConnectionWizard
 
                 DbDataTable.InsertListObjectFromConnectDialog(ws, cell.Address(), connectedInfo)
 
-            Case ConnectDialogMode.PivotTableRedefine, ConnectDialogMode.RefreshDatabaseObject
+            Case ConnectDialogMode.ConfigureQuery
                 'change query definition
                 sd.ChangeConnection(connectedInfo.Connection)    'change connection data
                 ' Complex selects keep their query list and command text. Only the connection is
@@ -331,7 +331,7 @@ Public NotInheritable Class DbConnectionWizard
                     End If
                 End If
 
-            Case ConnectDialogMode.PublishTable
+            Case ConnectDialogMode.PublishWizard
                 'publish data
                 ws = CType(CType(ws.Parent, Excel.Workbook).Sheets.Add(After:=ws, Type:=Excel.XlSheetType.xlWorksheet), Excel.Worksheet)
                 ws.Activate()
@@ -428,7 +428,7 @@ Public NotInheritable Class DbConnectionWizard
         If String.IsNullOrEmpty(address) Then
             Dim cell As Excel.Range = CType(ws.Application.ActiveCell, Excel.Range)
             Select Case dialogMode
-                Case ConnectDialogMode.TableInsert
+                Case ConnectDialogMode.ConnectDB
                     'check a list object at the cell
 
                     Dim lo As Excel.ListObject = cell.ListObject
@@ -445,7 +445,7 @@ Public NotInheritable Class DbConnectionWizard
                             End If
                         End If
                     End If
-                Case ConnectDialogMode.PivotTableInsert
+                Case ConnectDialogMode.ConnectPivotDB
 
                     'check a pivot table at the cell
                     Dim pt As Excel.PivotTable = cell.GetPivotTable
@@ -482,13 +482,13 @@ Public NotInheritable Class DbConnectionWizard
 
             Dim lo As Excel.ListObject = cell.ListObject
             Dim pt As Excel.PivotTable = cell.GetPivotTable
-            ' A table under the cell is accepted only for TableInsert and a pivot table only for
-            ' PivotTableInsert. The other kind clears cell, which forces a prompt.
-            If Not lo Is Nothing AndAlso dialogMode = ConnectDialogMode.TableInsert Then  'ListObject is at the active cell
+            ' A table under the cell is accepted only for ConnectDB and a pivot table only for
+            ' ConnectPivotDB. The other kind clears cell, which forces a prompt.
+            If Not lo Is Nothing AndAlso dialogMode = ConnectDialogMode.ConnectDB Then  'ListObject is at the active cell
                 cell = CType(lo.Range.Cells(1, 1), Excel.Range)
             ElseIf Not lo Is Nothing Then  'ListObject, but invalid type
                 cell = Nothing
-            ElseIf Not pt Is Nothing AndAlso dialogMode = ConnectDialogMode.PivotTableInsert Then    'PivotTable is at the active cell
+            ElseIf Not pt Is Nothing AndAlso dialogMode = ConnectDialogMode.ConnectPivotDB Then    'PivotTable is at the active cell
                 cell = CType(pt.TableRange1.Cells(1, 1), Excel.Range)
             ElseIf Not pt Is Nothing Then 'PivotTable, but invalid type
                 cell = Nothing
@@ -548,12 +548,12 @@ Public NotInheritable Class DbConnectionWizard
 
             Dim lo As Excel.ListObject = cell.ListObject
             Dim pt As Excel.PivotTable = cell.GetPivotTable
-            If Not lo Is Nothing AndAlso dialogMode = ConnectDialogMode.TableInsert Then  'ListObject is at the active cell
+            If Not lo Is Nothing AndAlso dialogMode = ConnectDialogMode.ConnectDB Then  'ListObject is at the active cell
                 cell = CType(lo.Range.Cells(1, 1), Excel.Range)
             ElseIf Not lo Is Nothing Then  'ListObject, but invalid type
                 MsgBox(LocalizationManager.GetString("Select a cell outside of a table."), MsgBoxStyle.Information)
                 cell = Nothing
-            ElseIf Not pt Is Nothing AndAlso dialogMode = ConnectDialogMode.PivotTableInsert Then    'PivotTable is at the active cell
+            ElseIf Not pt Is Nothing AndAlso dialogMode = ConnectDialogMode.ConnectPivotDB Then    'PivotTable is at the active cell
                 cell = CType(pt.TableRange1.Cells(1, 1), Excel.Range)
             ElseIf Not pt Is Nothing Then 'PivotTable, but invalid type
                 MsgBox(LocalizationManager.GetString("Select a cell outside of a pivot table."), MsgBoxStyle.Information)

@@ -178,5 +178,56 @@ Friend NotInheritable Class DvExcelEvents
         DvWindowTaskBar.ShowHideChildWindows(App)
     End Sub
 
+
+    ''' <summary>
+    ''' Attaches the handlers of this class to the Excel events; ThisAddIn calls it once at start.
+    ''' </summary>
+    Friend Shared Sub Startup(ByVal ribbon As RibbonTableViews)
+        MyRibbon = ribbon
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetChange, AddressOf ExcelEvent_SheetChange
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetSelectionChange, AddressOf ExcelEvent_SheetSelectionChange
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetPivotTableUpdate, AddressOf ExcelEvent_SheetPivotTableUpdate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WindowActivate, AddressOf ExcelEvent_WindowActivate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WindowDeactivate, AddressOf ExcelEvent_WindowDeactivate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WindowResize, AddressOf ExcelEvent_WindowResize
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookOpen, AddressOf ExcelEvent_WorkbookOpen
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookNew, AddressOf ExcelEvent_WorkbookNew
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookClose, AddressOf ExcelEvent_WorkbookClose
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeSave, AddressOf ExcelEvent_WorkbookBeforeSave
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookRename, AddressOf ExcelEvent_WorkbookRename
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookDeactivate, AddressOf ExcelEvent_WorkbookDeactivate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.WorkbookActivate, AddressOf ExcelEvent_WorkbookActivate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetActivate, AddressOf ExcelEvent_SheetActivate
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetDelete, AddressOf ExcelEvent_SheetDelete
+        AddHandler Galtario.ExcelEvents.ExcelEvents.SheetRename, AddressOf ExcelEvent_SheetRename
+        AddHandler Galtario.ExcelEvents.ExcelHook.WorkbookWindowMoveSize, AddressOf ExcelHook_WorkbookWindowMoveSize
+        AddHandler Galtario.ExcelEvents.ExcelHook.AppWindowMoveSize, AddressOf ExcelHook_AppWindowMoveSize
+        AddHandler Galtario.ExcelEvents.ExcelHook.AppForegroundIdle, AddressOf ExcelHook_AppForegroundIdle
+        AddHandler MyRibbon.Application.SheetBeforeDoubleClick, AddressOf Application_SheetBeforeDoubleClick
+    End Sub
+
+    Friend Shared Sub Shutdown()
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetChange, AddressOf ExcelEvent_SheetChange
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetSelectionChange, AddressOf ExcelEvent_SheetSelectionChange
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetPivotTableUpdate, AddressOf ExcelEvent_SheetPivotTableUpdate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowActivate, AddressOf ExcelEvent_WindowActivate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowDeactivate, AddressOf ExcelEvent_WindowDeactivate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WindowResize, AddressOf ExcelEvent_WindowResize
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookOpen, AddressOf ExcelEvent_WorkbookOpen
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookNew, AddressOf ExcelEvent_WorkbookNew
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookClose, AddressOf ExcelEvent_WorkbookClose
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookBeforeSave, AddressOf ExcelEvent_WorkbookBeforeSave
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookRename, AddressOf ExcelEvent_WorkbookRename
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookDeactivate, AddressOf ExcelEvent_WorkbookDeactivate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.WorkbookActivate, AddressOf ExcelEvent_WorkbookActivate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetActivate, AddressOf ExcelEvent_SheetActivate
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetDelete, AddressOf ExcelEvent_SheetDelete
+        RemoveHandler Galtario.ExcelEvents.ExcelEvents.SheetRename, AddressOf ExcelEvent_SheetRename
+        RemoveHandler Galtario.ExcelEvents.ExcelHook.WorkbookWindowMoveSize, AddressOf ExcelHook_WorkbookWindowMoveSize
+        RemoveHandler Galtario.ExcelEvents.ExcelHook.AppWindowMoveSize, AddressOf ExcelHook_AppWindowMoveSize
+        RemoveHandler Galtario.ExcelEvents.ExcelHook.AppForegroundIdle, AddressOf ExcelHook_AppForegroundIdle
+        RemoveHandler MyRibbon.Application.SheetBeforeDoubleClick, AddressOf Application_SheetBeforeDoubleClick
+    End Sub
+
 End Class
 End Namespace

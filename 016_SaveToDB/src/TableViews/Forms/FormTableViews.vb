@@ -111,7 +111,7 @@ Friend Class FormTableViews
             f.RenameMode = True
 
             ' Any result other than OK abandons the rename before anything is changed.
-            If f.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+            If f.ShowDialog <> System.Windows.Forms.DialogResult.OK Then Exit Sub
             viewNameDestination = f.ViewName
 
         Finally

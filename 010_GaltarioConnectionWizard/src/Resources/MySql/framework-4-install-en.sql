@@ -1,0 +1,5 @@
+-- Framework 4 for MySQL/MariaDB: query list and event handlers in schema xls.
+CREATE SCHEMA IF NOT EXISTS xls DEFAULT CHARACTER SET utf8mb4;
+CREATE TABLE IF NOT EXISTS xls.queries (ID int NOT NULL AUTO_INCREMENT PRIMARY KEY, TABLE_SCHEMA varchar(64) NOT NULL, TABLE_NAME varchar(64) NOT NULL, TABLE_TYPE varchar(128) NOT NULL, INSERT_PROCEDURE varchar(255), UPDATE_PROCEDURE varchar(255), DELETE_PROCEDURE varchar(255), PROCEDURE_TYPE varchar(128), UNIQUE (TABLE_SCHEMA, TABLE_NAME));
+CREATE TABLE IF NOT EXISTS xls.handlers (ID int NOT NULL AUTO_INCREMENT PRIMARY KEY, TABLE_SCHEMA varchar(64) NOT NULL, TABLE_NAME varchar(64) NOT NULL, COLUMN_NAME varchar(64), EVENT_NAME varchar(25) NOT NULL, HANDLER_SCHEMA varchar(64), HANDLER_NAME varchar(64), HANDLER_TYPE varchar(25), TARGET_WORKSHEET varchar(128), MENU_ORDER int, EDIT_PARAMETERS tinyint(1));
+INSERT IGNORE INTO xls.queries (TABLE_SCHEMA, TABLE_NAME, TABLE_TYPE, INSERT_PROCEDURE, UPDATE_PROCEDURE, DELETE_PROCEDURE) VALUES ('xls', 'queries', 'TABLE', 'xls.queries', 'xls.queries', 'xls.queries'), ('xls', 'handlers', 'TABLE', 'xls.handlers', 'xls.handlers', 'xls.handlers');

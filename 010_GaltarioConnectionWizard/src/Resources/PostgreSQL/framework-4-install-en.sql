@@ -1,0 +1,5 @@
+-- Framework 4 for PostgreSQL: query list and event handlers in schema xls.
+CREATE SCHEMA IF NOT EXISTS xls;
+CREATE TABLE IF NOT EXISTS xls.queries (id serial PRIMARY KEY, table_schema varchar(63) NOT NULL, table_name varchar(63) NOT NULL, table_type varchar(128) NOT NULL, insert_procedure varchar(255), update_procedure varchar(255), delete_procedure varchar(255), procedure_type varchar(128), UNIQUE (table_schema, table_name));
+CREATE TABLE IF NOT EXISTS xls.handlers (id serial PRIMARY KEY, table_schema varchar(63) NOT NULL, table_name varchar(63) NOT NULL, column_name varchar(63), event_name varchar(25) NOT NULL, handler_schema varchar(63), handler_name varchar(63), handler_type varchar(25), target_worksheet varchar(128), menu_order int, edit_parameters boolean);
+INSERT INTO xls.queries (table_schema, table_name, table_type, insert_procedure, update_procedure, delete_procedure) VALUES ('xls', 'queries', 'TABLE', 'xls.queries', 'xls.queries', 'xls.queries'), ('xls', 'handlers', 'TABLE', 'xls.handlers', 'xls.handlers', 'xls.handlers') ON CONFLICT DO NOTHING;

@@ -1,0 +1,118 @@
+Imports System.Data.Common
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Galtario.ConnectionWizard
+Imports Galtario.Data
+
+''' <summary>
+''' Drives FormConnect as a user does: shows it, fills the page controls and clicks its buttons.
+''' Modal dialogs that the wizard opens are answered by a timer: message boxes are recorded and
+''' answered Yes (or OK), the SQL editor gets EditorSql and OK.
+''' </summary>
+Friend NotInheritable Class Wizard
+    Implements IDisposable
+    Friend ReadOnly Form As New FormConnect()
+    Friend ReadOnly Messages As New List(Of String)
+    Friend EditorSql As String
+    Private WithEvents Closer As New Timer With {.Interval = 50}
+
+    Friend Sub New(mode As ConnectDialogMode, Optional setup As Action(Of DbConnectionData) = Nothing)
+        Form.DialogMode = mode
+        If setup IsNot Nothing Then setup(Form.ConnectionData)
+        Closer.Start()
+        Form.Show()
+        Pump()
+    End Sub
+
+    Friend Function Page(Of T As PageBase)() As T
+        Assert.IsType(Of T)(Form.SelectedPage)
+        Return DirectCast(Form.SelectedPage, T)
+    End Function
+
+    Friend Sub Click(b As Button)
+        b.PerformClick()
+        Pump()
+    End Sub
+
+    Friend Sub NextPage()
+        Assert.True(Form.ButtonNext.Enabled, $"Next is disabled on {Form.SelectedPage.Name}: {String.Join(" | ", Messages)}")
+        Click(Form.ButtonNext)
+    End Sub
+
+    Friend Sub Finish()
+        Assert.True(Form.ButtonFinish.Enabled, $"Finish is disabled on {Form.SelectedPage.Name}: {String.Join(" | ", Messages)}")
+        Click(Form.ButtonFinish)
+    End Sub
+
+    Friend Shared Sub Pump()
+        For i As Integer = 1 To 10
+            Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>Selects the grid row whose cell in the given column holds text.</summary>
+    Friend Shared Sub SelectRow(grid As DataGridView, column As DataGridViewColumn, text As String)
+        Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) String.Equals(CStr(r.Cells(column.Index).Value), text, StringComparison.OrdinalIgnoreCase))
+        grid.ClearSelection()
+        grid.CurrentCell = row.Cells(column.Index)
+        row.Selected = True
+        Pump()
+    End Sub
+
+    Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.GetType().Name = "MessageBoxForm" Then
+                Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
+                Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
+                f.DialogResult = If(buttons = MessageBoxButtons.YesNo OrElse buttons = MessageBoxButtons.YesNoCancel, DialogResult.Yes, DialogResult.OK)
+            ElseIf TypeOf f Is FormSqlEditor AndAlso f.Visible Then
+                DirectCast(f, FormSqlEditor).TextBoxSQL.Text = EditorSql
+                DirectCast(f, FormSqlEditor).ButtonOK.PerformClick()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Closer.Stop()
+        If Not Form.IsDisposed Then Form.Close() : Form.Dispose()
+        Pump()
+    End Sub
+End Class
+
+''' <summary>The test databases (127.0.0.1, testdb, test/test) through the providers that App.config registers.</summary>
+Friend Module Db
+    Friend Function ProviderName(server As String) As String
+        Return If(server = "MySql", "MySql.Data.MySqlClient", "Npgsql")
+    End Function
+
+    Friend Function Query(server As String, sql As String) As DataTable
+        Dim factory = DbProviderFactories.GetFactory(ProviderName(server))
+        Using cn = factory.CreateConnection()
+            cn.ConnectionString = If(server = "MySql",
+                "Server=127.0.0.1;Port=3306;Database=testdb;User ID=test;Password=test",
+                "Host=127.0.0.1;Port=5432;Database=testdb;Username=test;Password=test")
+            cn.Open()
+            Dim table As New DataTable()
+            For Each statement In sql.Split(";"c).Where(Function(s) s.Trim().Length > 0)
+                Using cmd = cn.CreateCommand()
+                    cmd.CommandText = statement
+                    table = New DataTable()
+                    table.Load(cmd.ExecuteReader())
+                End Using
+            Next
+            Return table
+        End Using
+    End Function
+
+    ''' <summary>The connection the add-in keeps for a table, as DbObjectConnection writes it.</summary>
+    Friend Function ExcelConnectionString(server As String) As String
+        Dim c As New DbObjectConnection()
+        c.Provider = DbProviders.GetProvider(ProviderName(server))
+        c.Server = "127.0.0.1"
+        c.Database = "testdb"
+        c.UserName = "test"
+        c.Password = "test"
+        Return c.ExcelConnectionString
+    End Function
+End Module
