@@ -92,23 +92,23 @@ Public Class DbQueryBuilderTableBase
         Next
     End Sub
 
-    Private Shared Function GetValue(data As Object(,), row As Integer, column As Integer, inverseArray As Boolean) As Object
+    Protected Shared Function GetValue(data As Object(,), row As Integer, column As Integer, inverseArray As Boolean) As Object
         Dim v = If(inverseArray, data(column, row), data(row, column))
         If TypeOf v Is DBNull Then Return Nothing
         If TypeOf v Is String AndAlso CStr(v).Length = 0 Then Return Nothing
         Return v
     End Function
 
-    Private Shared Function FieldValue(b As DbQueryFieldBinding, data As Object(,), row As Integer, inverseArray As Boolean) As Object
+    Protected Shared Function FieldValue(b As DbQueryFieldBinding, data As Object(,), row As Integer, inverseArray As Boolean) As Object
         If b.TableColumn < 0 Then Return b.Value
         Return GetValue(data, row, b.TableColumn, inverseArray)
     End Function
 
-    Private Shared Function SqlValue(server As DbServer, b As DbQueryFieldBinding, value As Object) As String
+    Protected Shared Function SqlValue(server As DbServer, b As DbQueryFieldBinding, value As Object) As String
         Return server.DataTypes.ExcelValueToSqlValue(value, b.DataTypeProperties, b.IsNullable)
     End Function
 
-    Private Shared Function KeyFields(fields As IList(Of DbQueryFieldBinding)) As IList(Of DbQueryFieldBinding)
+    Protected Shared Function KeyFields(fields As IList(Of DbQueryFieldBinding)) As IList(Of DbQueryFieldBinding)
         Dim keys = fields.Where(Function(f) f.IsPrimaryKey).ToList()
         If keys.Count = 0 Then keys = fields.Where(Function(f) f.IsIdentity).ToList()
         If keys.Count = 0 Then keys = fields.ToList()
@@ -116,7 +116,7 @@ Public Class DbQueryBuilderTableBase
     End Function
 
     ''' <summary>The WHERE condition of a row: key = value, or key IS NULL.</summary>
-    Private Shared Function WhereText(server As DbServer, fields As IList(Of DbQueryFieldBinding), data As Object(,), row As Integer,
+    Protected Shared Function WhereText(server As DbServer, fields As IList(Of DbQueryFieldBinding), data As Object(,), row As Integer,
                                       useLoaded As Boolean, inverseArray As Boolean) As String
         Dim sb As New StringBuilder
         For Each b In KeyFields(fields)

@@ -5,8 +5,7 @@ Imports System.Text
 Namespace Galtario.Data
 
 Partial Friend Class HttpClientRequestMessagePreview
-    Implements Microsoft.Data.OData.IODataRequestMessage,
-               Microsoft.OData.Core.IODataRequestMessage,
+    Implements Microsoft.OData.IODataRequestMessage,
                IDisposable
 
     ''' <summary>
@@ -25,8 +24,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <summary>
     '''   The request URI.
     ''' </summary>
-    Friend Property Url As Uri Implements Microsoft.Data.OData.IODataRequestMessage.Url,
-                                          Microsoft.OData.Core.IODataRequestMessage.Url
+    Friend Property Url As Uri Implements Microsoft.OData.IODataRequestMessage.Url
         Get
             Return Me.RequestUri
         End Get
@@ -39,8 +37,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <summary>
     '''   The request method, for example GET, POST, PUT.
     ''' </summary>
-    Friend Property Method As String Implements Microsoft.Data.OData.IODataRequestMessage.Method,
-                                                Microsoft.OData.Core.IODataRequestMessage.Method
+    Friend Property Method As String Implements Microsoft.OData.IODataRequestMessage.Method
         Get
             Return Me.RequestMethod
         End Get
@@ -58,8 +55,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <param name="headerValue">
     '''   The value to set the header to.
     ''' </param>
-    Friend Sub SetHeader(headerName As String, headerValue As String) Implements Microsoft.Data.OData.IODataRequestMessage.SetHeader,
-                                                                                 Microsoft.OData.Core.IODataRequestMessage.SetHeader
+    Friend Sub SetHeader(headerName As String, headerValue As String) Implements Microsoft.OData.IODataRequestMessage.SetHeader
         ' Setting an existing header replaces its value instead of adding a second one.
         Me.RequestHeaders(headerName) = headerValue
     End Sub
@@ -73,8 +69,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <returns>
     '''   The header value, or null if the header hasn't been set on the request message.
     ''' </returns>
-    Friend Function GetHeader(headerName As String) As String Implements Microsoft.Data.OData.IODataRequestMessage.GetHeader,
-                                                                          Microsoft.OData.Core.IODataRequestMessage.GetHeader
+    Friend Function GetHeader(headerName As String) As String Implements Microsoft.OData.IODataRequestMessage.GetHeader
         Dim headerValue As String = Nothing
         ' A header that was never set yields Nothing.
         Me.RequestHeaders.TryGetValue(headerName, headerValue)
@@ -87,8 +82,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <returns>
     '''   An enumeration of all headers stored on this message.
     ''' </returns>
-    Friend ReadOnly Property Headers As IEnumerable(Of KeyValuePair(Of String, String)) Implements Microsoft.Data.OData.IODataRequestMessage.Headers,
-                                                                                                 Microsoft.OData.Core.IODataRequestMessage.Headers
+    Friend ReadOnly Property Headers As IEnumerable(Of KeyValuePair(Of String, String)) Implements Microsoft.OData.IODataRequestMessage.Headers
         Get
             ' Returns the live dictionary, so later SetHeader calls show through.
             Return Me.RequestHeaders
@@ -99,8 +93,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' Gets a stream to write the raw request message payload.
     ''' </summary>
     ''' <returns>Stream to write request message payload.</returns>
-    Friend Function GetStream() As Stream Implements Microsoft.Data.OData.IODataRequestMessage.GetStream,
-                                                      Microsoft.OData.Core.IODataRequestMessage.GetStream
+    Friend Function GetStream() As Stream Implements Microsoft.OData.IODataRequestMessage.GetStream
         Return Me.RequestStream
     End Function
 
@@ -151,6 +144,12 @@ Partial Friend Class HttpClientRequestMessagePreview
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
+
+    Private RequestUri As System.Uri
+    Private RequestMethod As String
+    Private RequestHeaders As Dictionary(Of String, String)
+    Private RequestStream As System.IO.MemoryStream
+    Private disposedValue As Boolean
 
 End Class
 End Namespace

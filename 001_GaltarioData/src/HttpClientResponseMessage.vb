@@ -4,12 +4,10 @@ Imports System.Threading.Tasks
 
 Namespace Galtario.Data
   ''' <summary>
-  ''' Adapts an HttpWebResponse to the response-message interfaces of both OData libraries, so
-  ''' either reader can consume the same response.
+  ''' Adapts an HttpWebResponse to the response-message interface of the OData library.
   ''' </summary>
   Public Class HttpClientResponseMessage
-    Implements Microsoft.Data.OData.IODataResponseMessageAsync
-    Implements Microsoft.OData.Core.IODataResponseMessageAsync
+    Implements Microsoft.OData.IODataResponseMessageAsync
     Private HttpResponse As HttpWebResponse
     Private LockedHeaders As Boolean = False
 
@@ -17,14 +15,14 @@ Namespace Galtario.Data
       Me.HttpResponse = response
     End Sub
 
-    Public Sub SetHeader(ByVal headerName As String, ByVal headerValue As String) Implements Microsoft.Data.OData.IODataResponseMessage.SetHeader, Microsoft.OData.Core.IODataResponseMessage.SetHeader
+    Public Sub SetHeader(ByVal headerName As String, ByVal headerValue As String) Implements Microsoft.OData.IODataResponseMessage.SetHeader
       If LockedHeaders Then
-        Throw New Microsoft.Data.OData.ODataException("Cannot set headers they have already been written to the stream")
+        Throw New Microsoft.OData.ODataException("Cannot set headers they have already been written to the stream")
       End If
       Me.HttpResponse.Headers(headerName) = headerValue
     End Sub
 
-    Public Function GetHeader(ByVal headerName As String) As String Implements Microsoft.Data.OData.IODataResponseMessage.GetHeader, Microsoft.OData.Core.IODataResponseMessage.GetHeader
+    Public Function GetHeader(ByVal headerName As String) As String Implements Microsoft.OData.IODataResponseMessage.GetHeader
       Dim headerValue = Me.HttpResponse.Headers.Item(headerName)
       ' Need to filter out "charset=..." which gets appended to content-type by the HTTP provider
       If String.Equals(headerName, "Content-Type", StringComparison.OrdinalIgnoreCase) _
@@ -44,7 +42,7 @@ Namespace Galtario.Data
     ''' Each value goes through GetHeader, so Content-Type is listed without its charset. A new list
     ''' is built on every read.
     ''' </summary>
-    Public ReadOnly Property Headers As IEnumerable(Of KeyValuePair(Of String, String)) Implements Microsoft.Data.OData.IODataResponseMessage.Headers, Microsoft.OData.Core.IODataResponseMessage.Headers
+    Public ReadOnly Property Headers As IEnumerable(Of KeyValuePair(Of String, String)) Implements Microsoft.OData.IODataResponseMessage.Headers
       Get
         Dim list As New List(Of KeyValuePair(Of String, String))
         Dim names = Me.HttpResponse.Headers.Keys()
@@ -56,7 +54,7 @@ Namespace Galtario.Data
       End Get
     End Property
 
-    Public Function GetStream() As System.IO.Stream Implements Microsoft.Data.OData.IODataResponseMessage.GetStream, Microsoft.OData.Core.IODataResponseMessage.GetStream
+    Public Function GetStream() As System.IO.Stream Implements Microsoft.OData.IODataResponseMessage.GetStream
       Return Me.HttpResponse.GetResponseStream()
     End Function
 
@@ -64,7 +62,7 @@ Namespace Galtario.Data
     ''' Sets the header lock, after which SetHeader throws. The stream is available at once, so an
     ''' already-completed task is returned.
     ''' </summary>
-    Public Function GetStreamAsync() As Task(Of IO.Stream) Implements Microsoft.Data.OData.IODataResponseMessageAsync.GetStreamAsync, Microsoft.OData.Core.IODataResponseMessageAsync.GetStreamAsync
+    Public Function GetStreamAsync() As Task(Of IO.Stream) Implements Microsoft.OData.IODataResponseMessageAsync.GetStreamAsync
       ' Since we can give it to them synchronously, just wrap that.
       LockedHeaders = True
       Dim task = New TaskCompletionSource(Of IO.Stream)()
@@ -72,7 +70,7 @@ Namespace Galtario.Data
       Return task.Task
     End Function
 
-    Public Property StatusCode As Integer Implements Microsoft.Data.OData.IODataResponseMessage.StatusCode, Microsoft.OData.Core.IODataResponseMessage.StatusCode
+    Public Property StatusCode As Integer Implements Microsoft.OData.IODataResponseMessage.StatusCode
       Get
         ' Converts the status enum to its number, so OK gives 200.
         Return Me.HttpResponse.StatusCode

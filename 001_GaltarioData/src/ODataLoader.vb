@@ -3,9 +3,7 @@ Imports System.Net
 Imports Galtario.Data
 Imports Galtario.WebData
 Imports Galtario.WebAuth
-Imports Microsoft.Data.Edm
-Imports Microsoft.Data.OData
-Imports Microsoft.OData.Core
+Imports Microsoft.OData
 
 
 Namespace Galtario.Data
@@ -17,8 +15,7 @@ Public Class ODataLoader
     Inherits DataLoader
 
     ''' <summary>
-    ''' Chosen on first use from the metadata type: the V3 loader for a Microsoft.Data.Edm model,
-    ''' the V4 loader otherwise. All metadata and data calls go through it.
+    ''' The V4 loader, made on first use from the metadata. All metadata and data calls go through it.
     ''' </summary>
     Private Loader As DataLoader
 
@@ -44,11 +41,7 @@ Public Class ODataLoader
         If model Is Nothing Then
             Return False
         Else
-            If TypeOf model Is IEdmModel Then
-                Loader = New ODataLoaderV3(CType(model, IEdmModel), Connection, Factory, DataLanguage)
-            Else
-                Loader = New ODataLoaderV4(CType(model, Microsoft.OData.Edm.IEdmModel), Connection, Factory, DataLanguage)
-            End If
+            Loader = New ODataLoaderV4(CType(model, Microsoft.OData.Edm.IEdmModel), Connection, Factory, DataLanguage)
             Return True
         End If
     End Function
@@ -63,7 +56,7 @@ Public Class ODataLoader
     ''' <returns>The connection status.</returns>
     Public Overrides Function TestConnection(ByVal force As Boolean, ByVal connectionTimeout As Integer) As DbExecuteStatus
         ' The result is the status GetMetadata leaves behind; force bypasses the model cache.
-        GetMetadata(Connection.Server, force)
+        GetMetadata(Connection.ServiceUrl, force)
         Return DbLastExecuteStatus.LastStatus
     End Function
 
@@ -107,29 +100,19 @@ Public Class ODataLoader
         Dim url As String = baseUri & "$metadata"
         Dim message As New HttpClientRequestMessage(url)
         message.SetHeader("Accept", "application/xml")
-        ' The V4 headers let a V4 service answer as V4; a response without OData-Version is read
-        ' with the V3 reader.
+        ' The V4 headers let a V4 service answer as V4 (OData V3 services are not read: ODataLib 5 is not served).
         message.SetHeader("OData-Version", "4.0")
         message.SetHeader("OData-MaxVersion", "4.0")
 
         Try
             Dim response As HttpClientResponseMessage = message.GetResponse
-            If Not String.IsNullOrEmpty(response.GetHeader("OData-Version")) Then
-                Using mreader As New Microsoft.OData.Core.ODataMessageReader(response)
-                    Dim model As Microsoft.OData.Edm.IEdmModel = mreader.ReadMetadataDocument()
-                    ' Only successfully read models are cached; failures are not, so the next call
-                    ' repeats the request.
-                    Models(baseUri) = model
-                    Return model
-                End Using
-
-            Else
-                Using mreader As New Microsoft.Data.OData.ODataMessageReader(response)
-                    Dim model As IEdmModel = mreader.ReadMetadataDocument()
-                    Models(baseUri) = model
-                    Return model
-                End Using
-            End If
+            Using mreader As New ODataMessageReader(response)
+                Dim model As Microsoft.OData.Edm.IEdmModel = mreader.ReadMetadataDocument()
+                ' Only successfully read models are cached; failures are not, so the next call
+                ' repeats the request.
+                Models(baseUri) = model
+                Return model
+            End Using
 
         Catch e As System.Net.WebException
             ' ServerNotFound is the default; only the exact messages below refine it.
@@ -156,11 +139,7 @@ Public Class ODataLoader
                     End Select
             End Select
 
-        Catch e As Microsoft.Data.OData.ODataException
-            DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
-            DbLastExecuteStatus.LastMessage = url & vbCrLf & vbCrLf & e.Message
-
-        Catch e As Microsoft.OData.Core.ODataException
+        Catch e As ODataException
             DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
             DbLastExecuteStatus.LastMessage = url & vbCrLf & vbCrLf & e.Message
         End Try
@@ -188,29 +167,29 @@ Public Class ODataLoader
 
 #Region "Metadata Loader"
 
-    Public Overrides Function LoadQueryLists(Of T As {Class, IDbEditQueryList, New})(ByVal queryList As System.Collections.Generic.ICollection(Of T)) As Boolean
+    Public Overrides Function LoadQueryLists(Of T As IDbQueryListInfo)(ByVal queryList As System.Collections.Generic.ICollection(Of T)) As Boolean
         ' Metadata is loaded lazily; when it can't be loaded, False is returned without touching
         ' the loader.
         If Not LoadModel() Then Return False
         Return Loader.LoadQueryLists(queryList)
     End Function
 
-    Public Overrides Function LoadObjects(Of T As {Class, IDbEditObject, New})(ByVal queryList As String, ByVal objectList As System.Collections.Generic.ICollection(Of T)) As Boolean
+    Public Overrides Function LoadObjects(Of T As IDbObjectInfo)(ByVal queryList As String, ByVal objectList As System.Collections.Generic.ICollection(Of T)) As Boolean
         If Not LoadModel() Then Return False
         Return Loader.LoadObjects(queryList, objectList)
     End Function
 
-    Public Overrides Function LoadFields(Of T As {Class, IDbEditField, New})(ByVal schema As String, ByVal name As String, ByVal code As String, ByVal objectType As DbObjectType, ByVal fields As System.Collections.Generic.ICollection(Of T)) As Boolean
+    Public Overrides Function LoadFields(Of T As IDbFieldInfo)(ByVal schema As String, ByVal name As String, ByVal code As String, ByVal objectType As DbObjectType, ByVal fields As System.Collections.Generic.ICollection(Of T)) As Boolean
         If Not LoadModel() Then Return False
         Return Loader.LoadFields(schema, name, code, objectType, fields)
     End Function
 
-    Public Overrides Function LoadParameters(Of T As {Class, IDbParameter, New})(ByVal schema As String, ByVal name As String, ByVal code As String, ByVal objectType As DbObjectType, ByVal parameters As System.Collections.Generic.ICollection(Of T)) As Boolean
+    Public Overrides Function LoadParameters(Of T As IDbParameterInfo)(ByVal schema As String, ByVal name As String, ByVal code As String, ByVal objectType As DbObjectType, ByVal parameters As System.Collections.Generic.ICollection(Of T)) As Boolean
         If Not LoadModel() Then Return False
         Return Loader.LoadParameters(schema, name, code, objectType, parameters)
     End Function
 
-    Public Overrides Function LoadParameters(Of T As {Class, IDbParameter, New})(ByVal schema As String, ByVal name As String, ByVal parameters As System.Collections.Generic.ICollection(Of T)) As Boolean
+    Public Overrides Function LoadParameters(Of T As IDbParameterInfo)(ByVal schema As String, ByVal name As String, ByVal parameters As System.Collections.Generic.ICollection(Of T)) As Boolean
         If Not LoadModel() Then Return False
         Return Loader.LoadParameters(schema, name, parameters)
     End Function
@@ -230,7 +209,7 @@ Public Class ODataLoader
 
         ' HTTP object types are loaded directly, without fetching OData metadata.
         If objectType.IsHttp Then
-            Dim httpLoader As New Galtario.WebData.HttpLoader With {.Connection = Connection}
+            Dim httpLoader As New HttpLoader With {.Connection = Connection}
             Return httpLoader.LoadDataToArray(commandText, objectType, dataArray)
         End If
 

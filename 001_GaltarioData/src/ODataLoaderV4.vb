@@ -1,5 +1,5 @@
 Imports System.Xml
-Imports Microsoft.OData.Core
+Imports Microsoft.OData
 Imports Microsoft.OData.Edm
 Imports Microsoft.OData.Edm.Expressions
 
@@ -22,7 +22,7 @@ Namespace Galtario.Data
 			If queryList Is Nothing Then
 				Throw New ArgumentNullException("queryList")
 			End If
-			For Each schema In EdmModel.SchemaElements
+			For Each schema As IEdmSchemaElement In EdmModel.SchemaElements
 				Select Case schema.SchemaElementKind
 					Case EdmSchemaElementKind.EntityContainer
 						Dim queryInfo = Factory.CreateQueryListInfo()
@@ -47,8 +47,8 @@ Namespace Galtario.Data
 					' Entity sets reached through a collection-returning function import are
 					' recorded under "Container.Set", so that LoadObjects lists the function
 					' import instead of the set.
-					If functionInfo.Operation.ReturnType.Definition.TypeKind = EdmTypeKind.Collection AndAlso functionInfo.EntitySet IsNot Nothing AndAlso functionInfo.EntitySet.ExpressionKind = EdmExpressionKind.EntitySetReference Then
-						Dim entitySet = CType(functionInfo.EntitySet, IEdmEntitySetReferenceExpression).ReferencedEntitySet
+					If functionInfo.Operation.ReturnType.Definition.TypeKind = EdmTypeKind.Collection AndAlso functionInfo.EntitySet IsNot Nothing AndAlso functionInfo.EntitySet.ExpressionKind = EdmExpressionKind.Path Then
+						Dim entitySet = entityContainer.FindEntitySet(CType(functionInfo.EntitySet, IEdmPathExpression).Path)
 						importedSets.Add(entitySet.Container.Name & "." & entitySet.Name)
 					End If
 				End If
@@ -72,7 +72,7 @@ Namespace Galtario.Data
 							' Lists collection-returning imports that either have no entity set or
 							' have one given by a direct entity-set reference. Other imports are
 							' not listed.
-							If functionInfo.EntitySet Is Nothing OrElse functionInfo.EntitySet.ExpressionKind = EdmExpressionKind.EntitySetReference Then
+							If functionInfo.EntitySet Is Nothing OrElse functionInfo.EntitySet.ExpressionKind = EdmExpressionKind.Path Then
 								Dim objectInfo = Factory.CreateObjectInfo()
 								With objectInfo
 									.ObjectType.TypeName = "FunctionImport"
@@ -250,8 +250,8 @@ Namespace Galtario.Data
 					Else
 						Return False
 					End If
-				ElseIf functionImport.EntitySet.ExpressionKind = EdmExpressionKind.EntitySetReference Then
-					entitySet = CType(functionImport.EntitySet, IEdmEntitySetReferenceExpression).ReferencedEntitySet
+				ElseIf functionImport.EntitySet.ExpressionKind = EdmExpressionKind.Path Then
+					entitySet = entityContainer.FindEntitySet(CType(functionImport.EntitySet, IEdmPathExpression).Path)
 					entityType = entitySet.EntityType()
 				Else
 					Return False
@@ -289,7 +289,7 @@ Namespace Galtario.Data
 			Return ret
 		End Function
 		Private Shared Function ReadMessage(baseUri As String, url As String, accept As String, model As IEdmModel, entitySet As IEdmEntitySet, entityType As IEdmEntityType, readAsCollection As Boolean, columnMappings As IDictionary(Of String, Integer), ByRef arr(,) As Object, ByRef nextPageLink As Uri) As Boolean
-			Dim authInfo As String = Galtario.WebAuth.WebAuthClient.GetServiceAuthData(baseUri)
+			Dim authInfo As String = WebAuthClient.GetServiceAuthData(baseUri)
 
 			Dim useCredential As Boolean = (Not String.IsNullOrEmpty(authInfo))
 			Try
@@ -315,7 +315,7 @@ Namespace Galtario.Data
 					ElseIf readAsCollection Then
 						payloadType = ODataPayloadKind.Collection
 					Else
-						payloadType = ODataPayloadKind.Feed
+						payloadType = ODataPayloadKind.ResourceSet
 					End If
 
 					Try
@@ -323,15 +323,15 @@ Namespace Galtario.Data
 
 						Dim oreader As ODataReader
 						Select Case payloadType
-							Case ODataPayloadKind.Feed
+							Case ODataPayloadKind.ResourceSet
 								If entityType IsNot Nothing Then
-									oreader = messageReader.CreateODataFeedReader(entitySet, entityType)
+									oreader = messageReader.CreateODataResourceSetReader(entitySet, entityType)
 								Else
-									oreader = messageReader.CreateODataFeedReader()
+									oreader = messageReader.CreateODataResourceSetReader()
 								End If
 								Call ReadEntryOrFeed(baseUri, oreader, columnMappings, arr, nextPageLink)
-							Case ODataPayloadKind.Entry
-								Dim entryReader As ODataReader = messageReader.CreateODataEntryReader()
+							Case ODataPayloadKind.Resource
+								Dim entryReader As ODataReader = messageReader.CreateODataResourceReader()
 								Call ReadEntryOrFeed(baseUri, entryReader, columnMappings, arr, nextPageLink)
 							Case ODataPayloadKind.Collection
 								Call ReadCollection(messageReader.CreateODataCollectionReader(), columnMappings, arr)
@@ -348,7 +348,7 @@ Namespace Galtario.Data
 						' GetServiceAuthData keeps returning data.
 						If useCredential Then
 							'Web認証を試みる
-							Galtario.WebAuth.WebAuthClient.ClearServiceAuthData(baseUri)
+							WebAuthClient.ClearServiceAuthData(baseUri)
 
 							'再度呼び出し
 							Return ReadMessage(baseUri, url, accept, model, entitySet, entityType, readAsCollection, columnMappings, arr, nextPageLink)
@@ -376,7 +376,7 @@ Namespace Galtario.Data
 						If ex.Message = "Access denied" Then
 							If useCredential Then
 								'Web認証を試みる
-								Galtario.WebAuth.WebAuthClient.ClearServiceAuthData(baseUri)
+								WebAuthClient.ClearServiceAuthData(baseUri)
 
 								Return ReadMessage(baseUri, url, accept, model, entitySet, entityType, readAsCollection, columnMappings, arr, nextPageLink)
 							Else
@@ -477,8 +477,8 @@ Namespace Galtario.Data
 				Select Case reader.State
 					Case ODataCollectionReaderState.Value
 						Dim value = reader.Item
-						If value IsNot Nothing AndAlso TypeOf value Is ODataComplexValue Then
-							Dim complex As ODataComplexValue = TryCast(value, ODataComplexValue)
+						If value IsNot Nothing AndAlso TypeOf value Is ODataResource Then
+							Dim complex As ODataResource = TryCast(value, ODataResource)
 							row = row + 1
 							If row = maxrow Then
 								maxrow = maxrow + 1000
@@ -505,13 +505,19 @@ Namespace Galtario.Data
 			' 0..999. When row reaches 1000 it grows to 0..1999.
 			Dim maxrow As Integer = row + 1000
 			ReDim Preserve arr(arr.GetLength(0) - 1, maxrow - 1)
+			Dim depth As Integer = 0
 			While reader.Read()
 				Select Case reader.State
-					Case ODataReaderState.FeedEnd
-						Dim feed As ODataFeed = CType(reader.Item, ODataFeed)
-						nextPageLink = feed.NextPageLink
-					Case ODataReaderState.EntryEnd
-						Dim entry As ODataEntry = CType(reader.Item, ODataEntry)
+					Case ODataReaderState.ResourceStart
+						depth += 1
+					Case ODataReaderState.ResourceSetEnd
+						Dim feed As ODataResourceSet = CType(reader.Item, ODataResourceSet)
+						If depth = 0 Then nextPageLink = feed.NextPageLink
+					Case ODataReaderState.ResourceEnd
+						' Nested (complex or expanded) resources are not rows.
+						depth -= 1
+						If depth > 0 Then Continue While
+						Dim entry As ODataResource = CType(reader.Item, ODataResource)
 						row = row + 1
 						If row = maxrow Then
 							maxrow = maxrow + 1000
@@ -538,10 +544,10 @@ Namespace Galtario.Data
 				' Null values are skipped, so their cells stay Nothing.
 				If p.Value IsNot Nothing Then
 					If columnMappings.TryGetValue(prefix & p.Name, col) Then
-						If (TypeOf p.Value Is ODataComplexValue) Then
-							Call ReadValues(CType(p.Value, ODataComplexValue).Properties, columnMappings, arr, row, prefix & p.Name & ".")
-						ElseIf (TypeOf p.Value Is ODataEntry) Then
-							Call ReadValues(CType(p.Value, ODataEntry).Properties, columnMappings, arr, row, prefix & p.Name & ".")
+						If (TypeOf p.Value Is ODataResource) Then
+							Call ReadValues(CType(p.Value, ODataResource).Properties, columnMappings, arr, row, prefix & p.Name & ".")
+						ElseIf (TypeOf p.Value Is ODataResource) Then
+							Call ReadValues(CType(p.Value, ODataResource).Properties, columnMappings, arr, row, prefix & p.Name & ".")
 						Else
 							' Matches on the runtime type name of the value, so subclasses or
 							' other types fall through to Case Else.
@@ -570,8 +576,8 @@ Namespace Galtario.Data
 						' Complex properties get no column of their own. Their leaf values are
 						' found through the dotted prefix that matches the names built by
 						' ReadProperties.
-						If (TypeOf p.Value Is ODataComplexValue) Then
-							Call ReadValues(CType(p.Value, ODataComplexValue).Properties, columnMappings, arr, row, prefix & p.Name & ".")
+						If (TypeOf p.Value Is ODataResource) Then
+							Call ReadValues(CType(p.Value, ODataResource).Properties, columnMappings, arr, row, prefix & p.Name & ".")
 						End If
 					End If
 				End If
@@ -632,7 +638,6 @@ Namespace Galtario.Data
 		End Function
 		Private Shared Sub ParseMessage(message As HttpClientResponseMessage, codes As IList(Of Integer))
 			Dim requestMessageSettings As ODataMessageReaderSettings = New ODataMessageReaderSettings()
-			requestMessageSettings.EnableAtomMetadataReading = True
 
 			Using requestMessageReader As ODataMessageReader = New ODataMessageReader(CType(message, IODataResponseMessage), requestMessageSettings)
 				Dim results = New List(Of ODataPayloadKindDetectionResult)()

@@ -1,6 +1,6 @@
 Imports System.Globalization
 Imports System.Text
-Imports Microsoft.OData.Core
+Imports Microsoft.OData
 Imports Microsoft.OData.Edm
 
 Namespace Galtario.Data
@@ -118,8 +118,8 @@ Public Class ODataQueryBuilderTableV4
         message.SetHeader("Accept", "application/json,multipart/mixed")
         ' WriterSettings are rebuilt on every call. BaseUri is joined directly with "$batch", the
         ' entity name or a row id, so it must already end with its path separator.
-        Me.WriterSettings = New ODataMessageWriterSettings() With {.Indent = True, .CheckCharacters = False, .ODataUri = New ODataUri() With {.ServiceRoot = New Uri(Me.BaseUri)}}
-        Me.WriterSettings.PayloadBaseUri = New Uri(Me.BaseUri)
+        Me.WriterSettings = New ODataMessageWriterSettings() With {.EnableCharactersCheck = False, .ODataUri = New ODataUri() With {.ServiceRoot = New Uri(Me.BaseUri)}}
+        Me.WriterSettings.BaseUri = New Uri(Me.BaseUri)
         Me.WriterSettings.Version = Me.Version
         Return message
     End Function
@@ -254,9 +254,9 @@ Public Class ODataQueryBuilderTableV4
                 writer = New ODataMessageWriter(message, Me.WriterSettings)
             End If
             If Me.EntitySet IsNot Nothing Then
-                entryWriter = writer.CreateODataEntryWriter(EntitySet, EntitySet.EntityType())
+                entryWriter = writer.CreateODataResourceWriter(EntitySet, EntitySet.EntityType())
             Else
-                entryWriter = writer.CreateODataEntryWriter()
+                entryWriter = writer.CreateODataResourceWriter()
             End If
 
             Dim props As New List(Of ODataProperty)
@@ -272,7 +272,7 @@ Public Class ODataQueryBuilderTableV4
                     End If
                 End If
             Next
-            Dim entry As New ODataEntry() With {.Properties = props}
+            Dim entry As New ODataResource() With {.Properties = props}
             If Me.EntitySet IsNot Nothing Then
                 ' The type name is set only when a model supplied the entity set.
                 entry.TypeName = Me.EntitySet.EntityType.FullName()
@@ -347,9 +347,9 @@ Public Class ODataQueryBuilderTableV4
                 writer = New ODataMessageWriter(message, Me.WriterSettings)
             End If
             If Me.EntitySet IsNot Nothing Then
-                entryWriter = writer.CreateODataEntryWriter(Me.EntitySet, Me.EntitySet.EntityType())
+                entryWriter = writer.CreateODataResourceWriter(Me.EntitySet, Me.EntitySet.EntityType())
             Else
-                entryWriter = writer.CreateODataEntryWriter()
+                entryWriter = writer.CreateODataResourceWriter()
             End If
 
             Dim props As New List(Of ODataProperty)
@@ -365,7 +365,7 @@ Public Class ODataQueryBuilderTableV4
                     End If
                 End If
             Next
-            Dim entry As New ODataEntry() With {.Properties = props}
+            Dim entry As New ODataResource() With {.Properties = props}
             If Me.EntitySet IsNot Nothing Then
                 entry.TypeName = Me.EntitySet.EntityType.FullName()
             End If
@@ -413,14 +413,14 @@ Public Class ODataQueryBuilderTableV4
                     End If
                 Case "Edm.Date"
                     If TypeOf value Is DateTime Then
-                        Return CType(CDate(value), Microsoft.OData.Edm.Library.Date)
+                        Return CType(CDate(value), Microsoft.OData.Edm.Date)
                     Else
                         Return value
                     End If
                 Case "Edm.TimeOfDay"
                     If TypeOf value Is DateTime Then
                         ' Only the time part is kept and the date is dropped.
-                        Return CType(CDate(value).TimeOfDay, Microsoft.OData.Edm.Library.TimeOfDay)
+                        Return CType(CDate(value).TimeOfDay, Microsoft.OData.Edm.TimeOfDay)
                     Else
                         Return value
                     End If

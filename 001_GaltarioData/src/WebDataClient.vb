@@ -62,8 +62,10 @@ Friend NotInheritable Class WebDataClient
             Catch ex As WebException When ex.Response IsNot Nothing
                 response = CType(ex.Response, HttpWebResponse)
             End Try
-            Using response, reader As New IO.StreamReader(response.GetResponseStream())
-                responseText = reader.ReadToEnd()
+            Using response
+                Using reader As New IO.StreamReader(response.GetResponseStream())
+                    responseText = reader.ReadToEnd()
+                End Using
                 statusCode = CInt(response.StatusCode)
                 statusText = response.StatusDescription
             End Using

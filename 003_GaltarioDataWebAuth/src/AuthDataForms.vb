@@ -213,10 +213,11 @@ Friend Class AuthDataForms
         cookie = Nothing
 
         Try
-            Dim response = request.GetResponse()
-            If Not String.IsNullOrEmpty(response.Headers("Set-Cookie")) Then
-                cookie = response.Headers("Set-Cookie")
-            End If
+            Using response = request.GetResponse()
+                If Not String.IsNullOrEmpty(response.Headers("Set-Cookie")) Then
+                    cookie = response.Headers("Set-Cookie")
+                End If
+            End Using
             ' True means the service answered. The cookie stays Nothing when the answer did not
             ' sign in.
             Return True

@@ -397,6 +397,7 @@ Friend NotInheritable Class ParserJson : Implements IParser
         Friend ObjectLevel As Int32, ArrayLevel As Int32, RowCount As Int32
         Friend OutputColumnName As String, OutputColumnIndex As Int32
     End Class
+
     Private Sub IParser_GetNextUrl(text As String, ByRef nextUrl As String) Implements IParser.GetNextUrl
         Call New ParserJson().ParseText(text, Nothing, nextUrl)
     End Sub

@@ -858,13 +858,14 @@ Public Class DbServer
 		If fields Is Nothing Then Throw New ArgumentNullException("fields")
 		Dim sb As New StringBuilder
 		Dim table = GetCanonicObject(schema, name)
+		Dim tableName = GetQueryObject(schema, name)
 		If isNewSchema AndAlso IsSchemaSupported AndAlso Not String.IsNullOrEmpty(schema) Then
 			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "CREATE SCHEMA " & ObjectNameFormat & ";", schema))
 			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Schema {1} has been created;", ScriptPrintCommand, schema)).AppendLine()
 		End If
 		If Not isNewTable Then
 			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "DROP TABLE {0};", table))
-			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been dropped;", ScriptPrintCommand, table)).AppendLine()
+			sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been dropped;", ScriptPrintCommand, tableName)).AppendLine()
 		End If
 		Dim columns As New List(Of String), keys As New List(Of String)
 		For Each field In fields
@@ -875,7 +876,7 @@ Public Class DbServer
 		Next
 		If keys.Count > 0 Then columns.Add("    PRIMARY KEY (" & String.Join(", ", keys) & ")")
 		sb.AppendLine("CREATE TABLE " & table & " (").AppendLine(String.Join("," & vbCrLf, columns)).AppendLine(");")
-		sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been created;", ScriptPrintCommand, table)).AppendLine()
+		sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "{0} Table {1} has been created;", ScriptPrintCommand, tableName)).AppendLine()
 		Return sb.ToString()
 	End Function
 

@@ -126,6 +126,8 @@ Friend NotInheritable Class DbSqlException
       If exceptionName = "MySql.Data.MySqlClient.MySqlException" Then
         ' Number is read by name because this type redefines it.
         Dim number As Integer = CInt(CallByName(ex, "Number", CallType.Get)) ' ex.Number
+        ' Newer providers wrap the server's error (e.g. 1045) in one with Number 0.
+        If number = 0 AndAlso TypeOf ex.InnerException Is DbException Then number = CInt(CallByName(ex.InnerException, "Number", CallType.Get))
         Dim message As String = CType(ex, SystemException).Message
         DbLastExecuteStatus.LastStatus = GetExecuteStatus(provider.ProviderType, number, message, IsConnectionOpening)
       ElseIf exceptionName = "NuoDb.Data.Client.NuoDbSqlException" Then
@@ -138,7 +140,7 @@ Friend NotInheritable Class DbSqlException
       ElseIf exceptionName = "IBM.Data.DB2.DB2Exception" Then
         Dim dbEx As DbException = DirectCast(ex, DbException)
         DbLastExecuteStatus.LastStatus = GetExecuteStatus(provider.ProviderType, dbEx.ErrorCode, dbEx.Message, IsConnectionOpening)
-      ElseIf exceptionName = "Npgsql.NpgsqlException" Then
+      ElseIf exceptionName = "Npgsql.NpgsqlException" OrElse exceptionName = "Npgsql.PostgresException" Then
         Dim ErrorCode As Object = CallByName(ex, "Code", CallType.Get)
         ' The code object is passed as is. The PostgreSQL branch reads it with CStr as a
         ' five-character SQLSTATE, while every other provider branch converts with CInt.

@@ -43,7 +43,8 @@ Namespace Galtario.WinAPI
             Return Threading.Thread.CurrentThread.ManagedThreadId
         End Function
 
-        ' Windows of other programs (Excel's XLMAIN, MsoCommandBar, EXCEL7 ...) do not exist here: no window is found.
+        ' Excel's windows (XLMAIN, XLDESK, EXCEL7, MsoCommandBar) do not exist here: no window is found. Windows of this
+        ' process (forms the add-in shows) are moved, sized and activated through Windows Forms.
         Public Shared Function FindWindow(lpClassName As String, lpWindowName As String) As IntPtr
             Return IntPtr.Zero
         End Function
@@ -53,9 +54,6 @@ Namespace Galtario.WinAPI
         End Function
 
         Public Shared Function FindWindowByCaption(zeroOnly As IntPtr, lpWindowName As String) As IntPtr
-            For Each f As Form In Application.OpenForms
-                If f.Text = lpWindowName Then Return f.Handle
-            Next
             Return IntPtr.Zero
         End Function
 

@@ -12,6 +12,7 @@ Module Driver
     Private Form As RegisterProduct.FormRegistration
 
     Sub Main()
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
         Form = New RegisterProduct.FormRegistration()
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, AddressOf CloseMessageBoxes

@@ -123,6 +123,8 @@ Public Class WebAuthTests
             Assert.Equal(server.Url & "svc/", WebAuthClient.DiscoverServiceUrl(server.Url & "svc/Products?$top=1"))
             Assert.True(WebAuthClient.DiscoverHasMetadata(server.Url & "svc/", False))
             Assert.False(WebAuthClient.DiscoverHasMetadata(server.Url & "other/", False))
+            ' a WCF data service URL names its root without a request
+            Assert.Equal(server.Url & "Data.svc/", WebAuthClient.DiscoverServiceUrl(server.Url & "Data.svc/Products(1)?$format=json"))
         End Using
     End Sub
 

@@ -2,12 +2,14 @@ Imports Galtario.Data.WebData
 
 Public Class WebDataTests
 
-    Private Shared Function Column(arr(,) As Object, row As Integer) As String()
-        Return Enumerable.Range(0, arr.GetLength(0)).Select(Function(i) Convert.ToString(arr(i, row))).ToArray()
+    ''' <summary> The array row by row, cells joined by ";" and rows by "|". </summary>
+    Private Shared Function Dump(arr(,) As Object) As String
+        Return String.Join("|", Enumerable.Range(0, arr.GetLength(1)).Select(
+            Function(r) String.Join(";", Enumerable.Range(0, arr.GetLength(0)).Select(Function(c) Convert.ToString(arr(c, r), Globalization.CultureInfo.InvariantCulture)))))
     End Function
 
     <Fact>
-    Public Sub GetWebData_ReadsJsonXmlHtmlCsvAndFollowsNextLink()
+    Public Sub GetWebData_ReadsJsonXmlHtmlCsv_FollowsNextLink_AndReportsUnreachable()
         Using server As New LocalServer()
             server.Add("/p1", "{""d"":{""results"":[{""Name"":""a"",""Qty"":1},{""Name"":""b"",""Qty"":2}],""__next"":""" & server.Url & "p2""}}", "application/json")
             server.Add("/p2", "{""d"":{""results"":[{""Name"":""c"",""Qty"":3}]}}", "application/json")
@@ -19,13 +21,46 @@ Public Class WebDataTests
             Assert.Equal(200, WebDataClient.GetWebText(server.Url & "c", "text/csv", text))
             Assert.StartsWith("Name,Qty", text)
 
-            For Each path In {"p1", "x", "h", "c"}
-                Dim arr(,) As Object = Nothing
-                Assert.Equal(200, WebDataClient.GetWebData(server.Url & path, arr))
-                Dim dump = String.Join("|", Enumerable.Range(0, arr.GetLength(1)).Select(Function(r) String.Join(";", Column(arr, r))))
-                Console.WriteLine(path & ": " & dump)
-            Next
+            Dim arr(,) As Object = Nothing
+            Assert.Equal(200, WebDataClient.GetWebData(server.Url & "p1", arr))
+            Assert.Equal("_RowNum;Name;Qty|1;a;1|2;b;2|3;c;3", Dump(arr))
+            Assert.Equal(200, WebDataClient.GetWebData(server.Url & "x", arr))
+            Assert.Equal("_RowNum;Name;Qty|1;a;1|2;b;2", Dump(arr))
+            Assert.Equal(200, WebDataClient.GetWebData(server.Url & "h", arr))
+            Assert.Equal("_RowNum;Name;Qty|0;a;1|1;b;2", Dump(arr))
+            Assert.Equal(200, WebDataClient.GetWebData(server.Url & "c", arr))
+            Assert.Equal("_RowNum;Name;Qty|0;a, x;1|1;b;2", Dump(arr))
+            Assert.Equal(1, arr(2, 1)) ' CleanArray typed the column
+
+            Assert.Equal(404, WebDataClient.GetWebData(server.Url & "missing", arr))
+            Assert.Equal("NotFound", WebDataClient.GetWebErrorMessage(404))
         End Using
+        Dim status = WebDataClient.GetWebData("http://127.0.0.1:" & LocalServer.FreePort() & "/", Nothing)
+        Assert.Equal("ConnectFailure", WebDataClient.GetWebErrorMessage(status))
+    End Sub
+
+    <Fact>
+    Public Sub GetTextData_Csv_QuotesSeparatorsAndLineBreaks()
+        Dim arr(,) As Object = Nothing
+        Assert.Equal(200, WebDataClient.GetTextData("_RowNum;Name;Note" & vbLf & "7;""x;""""y"""""";" & vbLf & "8;""two" & vbLf & "lines"";n", arr))
+        Assert.Equal("_RowNum;Name;Note|7;x;""y"";|8;two" & vbLf & "lines;n", Dump(arr))
+        arr = Nothing
+        Assert.Equal(200, WebDataClient.GetTextData("a" & vbTab & "b" & vbCr & "1" & vbTab & "2" & vbTab & "3", arr))
+        Assert.Equal("_RowNum;a;b|0;1;2" & vbTab & "3", Dump(arr))
+        arr = Nothing
+        Assert.Equal(200, WebDataClient.GetTextData("plain text", arr))
+        Assert.Null(arr)
+    End Sub
+
+    <Fact>
+    Public Sub ArrayToCsvConverter_WritesHeaderAndQuotedValues()
+        Dim arr(,) As Object = {{"_RowNum", 1, 2}, {"Name", "a;b", "c""d"}, {"Qty", 1.5, Nothing}}
+        Dim converter As New ArrayToCsvConverter()
+        Dim nl = Environment.NewLine
+        Assert.Equal("_RowNum;Name;Qty" & nl & "1;""a;b"";1.5" & nl & "2;""c""""d"";" & nl, converter.ConvertArrayToCsv(arr))
+        converter.SkipRowNum = True
+        converter.Separator = ","
+        Assert.StartsWith("Name,Qty" & nl & """a;b"",1.5", converter.ConvertArrayToCsv(arr))
     End Sub
 
 End Class

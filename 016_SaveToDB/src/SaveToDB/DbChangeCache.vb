@@ -1131,9 +1131,6 @@ Friend NotInheritable Class DbChangeCache
         If queryBuilder Is Nothing OrElse Not queryBuilder.HasData Then
             'Nothing to save
             Return True
-        ElseIf TypeOf queryBuilder Is Galtario.Data.ODataQueryBuilderTableV3 Then
-            isOData = True
-            isDataEditable = DirectCast(queryBuilder, Galtario.Data.ODataQueryBuilderTableV3).Execute
         ElseIf TypeOf queryBuilder Is Galtario.Data.ODataQueryBuilderTableV4 Then
             isOData = True
             isDataEditable = DirectCast(queryBuilder, Galtario.Data.ODataQueryBuilderTableV4).Execute

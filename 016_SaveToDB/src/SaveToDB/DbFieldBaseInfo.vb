@@ -63,10 +63,10 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
     ''' number.
     ''' </summary>
     Friend Property OrdinalPosition As String Implements IDbFieldBaseInfo.OrdinalPosition
-    Friend Property DataType As String
-    Friend Property MaxLength As String
-    Friend Property Precision As String
-    Friend Property Scale As String
+    Friend Property DataType As String Implements IDbFieldBaseInfo.DataType, IDbQueryBuilderField.DataType
+    Friend Property MaxLength As String Implements IDbFieldBaseInfo.MaxLength
+    Friend Property Precision As String Implements IDbFieldBaseInfo.Precision
+    Friend Property Scale As String Implements IDbFieldBaseInfo.Scale
 
     Friend Property TranslatedDescription As String Implements IDbFieldBaseInfo.TranslatedDescription
 
@@ -113,7 +113,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
 
 #Region "Name"
 
-    Friend Property Name() As String
+    Friend Property Name() As String Implements IDbFieldBaseInfo.Name, IDbQueryBuilderField.Name
         Get
             ' A leading "@" is dropped when reading, so "@id" reads as "id". The stored value
             ' keeps it.
@@ -163,7 +163,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
         End Get
     End Property
 
-    Public ReadOnly Property DataTypeProperties() As DbDataTypeProperties
+    Public ReadOnly Property DataTypeProperties() As DbDataTypeProperties Implements IDbQueryBuilderField.DataTypeProperties
         Get
             ' Resolved once and cached. Later changes to DataType, MaxLength, Precision or Scale
             ' do not update the cached value.
@@ -520,25 +520,25 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
     ''' <summary>
     ''' Base defaults used for parameters. DbFieldInfo reads them from column metadata.
     ''' </summary>
-    Friend Overridable ReadOnly Property IsPrimaryKey() As Boolean
+    Friend Overridable ReadOnly Property IsPrimaryKey() As Boolean Implements IDbQueryBuilderField.IsPrimaryKey
         Get
             Return False
         End Get
     End Property
 
-    Friend Overridable ReadOnly Property IsIdentity() As Boolean
+    Friend Overridable ReadOnly Property IsIdentity() As Boolean Implements IDbQueryBuilderField.IsIdentity
         Get
             Return False
         End Get
     End Property
 
-    Friend Overridable ReadOnly Property IsNullable() As Boolean
+    Friend Overridable ReadOnly Property IsNullable() As Boolean Implements IDbQueryBuilderField.IsNullable
         Get
             Return True
         End Get
     End Property
 
-    Friend Overridable ReadOnly Property IsComputed() As Boolean
+    Friend Overridable ReadOnly Property IsComputed() As Boolean Implements IDbQueryBuilderField.IsComputed
         Get
             Return False
         End Get

@@ -87,6 +87,24 @@ Partial Friend Class DbListObject
         Me.CopyFromConnectedObject(connectionInfo, isCrossCopy)
     End Sub
 
+    Private Sub CopyFromExcelListObject(ByVal lo As Excel.ListObject)
+        Dim washeet As Excel.Worksheet = CType(lo.Parent, Excel.Worksheet)
+        Me.TableType = ExcelTableType.Table
+        Me._ListObject = lo
+        Me._Workbook = CType(washeet.Parent, Excel.Workbook)
+        Me._LastListObjectName = lo.Name
+        Me._LastSheetName = washeet.Name
+        Me._LastAddress = lo.Range.Address(
+            False, False, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing)
+        Me.HasDatabaseQueryTableCurrent = Me.HasDatabaseQueryTable
+        If Me.HasDatabaseQueryTableCurrent Then
+            Dim connectionString As String = lo.QueryTable.Connection.ToString()
+            Me.CommandText = CStr(lo.QueryTable.CommandText)
+            Me.Connection.ExcelConnectionString = connectionString
+            Me.SourceConnectionString = connectionString
+        End If
+    End Sub
+
     Private Sub CopyFromExcelPivotTable(ByVal pt As Excel.PivotTable)
         Dim washeet As Excel.Worksheet = CType(pt.Parent, Excel.Worksheet)
         Me.TableType = ExcelTableType.PivotTable

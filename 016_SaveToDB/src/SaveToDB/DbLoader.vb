@@ -84,7 +84,6 @@ Friend NotInheritable Class DbLoader
             DbSaver.SaveParameters(ci.Workbook, ci.Connection, ci.ObjectSchema, ci.ObjectName, ci.Parameters)
             ci.SaveHandlers()
         End If
-        ci.ExtractParametersAndDefaultValues()
         Return True
     End Function
 

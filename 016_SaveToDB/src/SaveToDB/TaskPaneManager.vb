@@ -68,6 +68,14 @@ Friend NotInheritable Class TaskPaneManager
         UpdateVisible(info.Control)
     End Sub
 
+    Friend Shared Sub AddTable(ByVal lo As Excel.ListObject, ByVal partName As String, ByVal caption As String, ByVal data As DataTable, ByVal transpose As FormGrid.ShowDataMode)
+        Dim info As TaskPartInfo = GetInfo(lo, partName, True)
+        If info.Closed Then Return
+        info.Caption = caption
+        info.Control.AddTable(info, data, transpose)
+        UpdateVisible(info.Control)
+    End Sub
+
     Friend Shared Function IsTaskPartClosed(ByVal context As ListObjectContext, ByVal partName As String) As Boolean
         Dim info As TaskPartInfo = GetInfo(context.ListObject, partName, False)
         Return info IsNot Nothing AndAlso info.Closed

@@ -311,6 +311,11 @@ Namespace Microsoft.Office.Interop.Excel
             r.Select()
         End Sub
 
+        ''' <summary>There is no VBA here: running a macro fails as Excel does for a macro it cannot find.</summary>
+        Public Function Run(Macro As Object, ParamArray Args() As Object) As Object
+            Throw Fail("Cannot run the macro '" & CStr(Macro) & "'. The macro may not be available in this workbook or all macros may be disabled.")
+        End Function
+
         Public Sub Undo()
         End Sub
 

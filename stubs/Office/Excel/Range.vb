@@ -381,7 +381,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property CurrentRegion As Range
             Get
                 Dim a = A0
-                Dim nonEmpty = Function(r As Integer, c As Integer) r >= 1 AndAlso c >= 1 AndAlso r <= Worksheet.MaxRow AndAlso c <= Worksheet.MaxCol AndAlso Sheet.GetValue(r, c) IsNot Nothing
+                Dim nonEmpty = Function(r As Integer, c As Integer) r >= 1 AndAlso c >= 1 AndAlso r <= Worksheet.MaxRow AndAlso c <= Worksheet.MaxCol AndAlso Sheet.HasContent(r, c)
                 Dim grown = True
                 Do While grown
                     grown = False
@@ -414,7 +414,7 @@ Namespace Microsoft.Office.Interop.Excel
                 End Select
                 Dim r = A0.R1, c = A0.C1
                 Dim inside = Function(rr As Integer, cc As Integer) rr >= 1 AndAlso cc >= 1 AndAlso rr <= Worksheet.MaxRow AndAlso cc <= Worksheet.MaxCol
-                Dim full = Function(rr As Integer, cc As Integer) inside(rr, cc) AndAlso Sheet.GetValue(rr, cc) IsNot Nothing
+                Dim full = Function(rr As Integer, cc As Integer) inside(rr, cc) AndAlso Sheet.HasContent(rr, cc)
                 If full(r, c) AndAlso full(r + dr, c + dc) Then
                     Do While full(r + dr, c + dc)
                         r += dr : c += dc
@@ -870,12 +870,9 @@ Namespace Microsoft.Office.Interop.Excel
 #End Region
 
 #Region "Selection, insert and delete"
-        ''' <summary>Activates the sheet and selects the range; raises SheetSelectionChange.</summary>
+        ''' <summary>Selects the range of the active sheet (fails on another sheet, as in Excel); raises SheetSelectionChange.</summary>
         Public Function [Select]() As Object
-            If Sheet.Book.ActiveSh IsNot Sheet Then
-                If Sheet.Application.ActiveWb IsNot Sheet.Book Then Throw Fail("Select method of Range class failed")
-                Sheet.Activate()
-            End If
+            If Sheet.Book.ActiveSh IsNot Sheet OrElse Sheet.Application.ActiveWb IsNot Sheet.Book Then Throw Fail("Select method of Range class failed")
             Sheet.Sel = New Range(Sheet, Parts)
             Sheet.ActCell = Cell(A0.R1, A0.C1)
             Sheet.Application.OnSheetSelectionChange(Sheet, Sheet.Sel)
@@ -1072,13 +1069,15 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        ''' <summary>Only whole rows or whole columns can be hidden, as in Excel.</summary>
+        ''' <summary>Only whole rows or whole columns can be hidden, as in Excel; reading tells whether the rows or columns of the range are hidden.</summary>
         Public Property Hidden As Object
             Get
                 Dim a = A0
-                If a.IsEntireRows Then Return Enumerable.Range(a.R1, a.Rows).All(Function(r) Sheet.RowHidden(r))
-                If a.IsEntireColumns Then Return Enumerable.Range(a.C1, a.Cols).All(Function(c) Sheet.ColHidden(c))
-                Throw Fail("Unable to get the Hidden property of the Range class")
+                Dim rows = Function() Enumerable.Range(a.R1, Math.Min(a.Rows, 100000)).All(Function(r) Sheet.RowHidden(r))
+                Dim cols = Function() Enumerable.Range(a.C1, a.Cols).All(Function(c) Sheet.ColHidden(c))
+                If a.IsEntireRows OrElse Mode = 1 Then Return rows()
+                If a.IsEntireColumns OrElse Mode = 2 Then Return cols()
+                Return rows() OrElse cols()
             End Get
             Set(value As Object)
                 For Each a In Parts

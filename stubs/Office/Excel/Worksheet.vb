@@ -117,6 +117,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return d
         End Function
 
+        Friend Function HasContent(r As Integer, c As Integer) As Boolean
+            Dim d = GetCell(r, c)
+            Return d IsNot Nothing AndAlso (d.Value IsNot Nothing OrElse d.Formula IsNot Nothing)
+        End Function
+
         Friend Function GetValue(r As Integer, c As Integer) As Object
             Return GetCell(r, c)?.Value
         End Function

@@ -5,6 +5,8 @@ Imports System.Resources
 Imports Microsoft.Office.Tools.Ribbon
 Imports System.Text
 Imports Galtario.Core.LocalizationManager
+Imports Path = System.IO.Path
+Imports CultureInfo = System.Globalization.CultureInfo
 Imports Galtario.ExcelCore.ExcelFunctions
 Imports Galtario.Data
 Imports Galtario.Data.DbConst
@@ -358,6 +360,11 @@ Namespace SaveToDB.ExcelApp
         End Function
 
         Private Shared ConnectionOpened As Boolean
+
+        ''' <summary>
+        ''' While True, DbLoader keeps its database connection open between calls.
+        ''' </summary>
+        Friend Shared Property KeepConnectionOpened As Boolean
 
         ''' <summary>
         ''' Idempotent: repeated calls while ConnectionOpened is True change nothing.
@@ -921,7 +928,7 @@ Namespace SaveToDB.ExcelApp
             Dim ws As Excel.Worksheet = CType(Application.ActiveSheet, Excel.Worksheet)
             Dim wb As Excel.Workbook = CType(ws.Parent, Excel.Workbook)
             Dim dlo As DbListObject = DbListObjects.GetActiveDbListObject(ws)
-            Dim co As DbConnectedObjectInfo = dlo.ConnectedObject
+            Dim co As DbListObject = dlo.ConnectedObject
 
             ' The ribbon box is reset to oldRibbonValue on every non-success path below (failed
             ' save check or failed reload), so the box never shows a value that was not applied.

@@ -1,0 +1,314 @@
+' Stands in for Excel's main window: the add-in's ribbon, a grid of the active sheet (edits, selection and double-click raise Excel's events), sheet tabs and the add-in's task panes.
+Imports System.Windows.Forms
+Imports Microsoft.Office.Core
+Imports Microsoft.Office.Tools
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Friend NotInheritable Class HostForm
+    Inherits Form
+
+    Private ReadOnly _app As Excel.Application
+    Private ReadOnly _grid As New DataGridView()
+    Private ReadOnly _content As New Panel() With {.Dock = DockStyle.Fill}
+    Private ReadOnly _sheetTabs As New ToolStrip() With {.Dock = DockStyle.Bottom, .GripStyle = ToolStripGripStyle.Hidden}
+    Private ReadOnly _status As New StatusStrip()
+    Private ReadOnly _timer As New Timer() With {.Interval = 200}
+    Private ReadOnly _panes As New List(Of CustomTaskPane)
+    Private ReadOnly _floating As New Dictionary(Of CustomTaskPane, Form)
+    Private _ribbon As RibbonHost
+    Private _lastChange As Integer = -1
+    Private _syncing As Boolean
+    Private _shownSheet As Excel.Worksheet
+    Public AddIn As AddInBase
+
+    Public Sub New(app As Excel.Application, factory As Microsoft.Office.Tools.Excel.ApplicationFactory)
+        _app = app
+        Text = "Excel"
+        Width = 1200 : Height = 800
+        _grid.Dock = DockStyle.Fill
+        _grid.VirtualMode = True
+        _grid.AllowUserToAddRows = False
+        _grid.AllowUserToDeleteRows = False
+        _grid.AllowUserToResizeRows = False
+        _grid.RowHeadersWidth = 56
+        _grid.SelectionMode = DataGridViewSelectionMode.CellSelect
+        _grid.EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
+        AddHandler _grid.CellValueNeeded, AddressOf Grid_CellValueNeeded
+        AddHandler _grid.CellValuePushed, AddressOf Grid_CellValuePushed
+        AddHandler _grid.SelectionChanged, AddressOf Grid_SelectionChanged
+        AddHandler _grid.CellDoubleClick, AddressOf Grid_CellDoubleClick
+        AddHandler _grid.CellMouseClick, AddressOf Grid_CellMouseClick
+        AddHandler _grid.KeyDown, AddressOf Grid_KeyDown
+        ' Excel disables its built-in "New" control (id 18) while a cell is being edited.
+        AddHandler _grid.CellBeginEdit, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = False
+        AddHandler _grid.CellEndEdit, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = True
+        AddHandler _grid.ColumnWidthChanged, Sub(s, e) If Not _syncing Then CType(Sheet.Columns(e.Column.Index + 1), Excel.Range).ColumnWidth = e.Column.Width / 7.0
+        Controls.Add(_content)
+        Controls.Add(_sheetTabs)
+        Controls.Add(_status)
+        LayoutPanes()
+        AddHandler factory.TaskPaneCollectionCreated, Sub(s, e) AddHandler DirectCast(s, CustomTaskPaneCollection).PanesChanged, Sub() SyncPanes(DirectCast(s, CustomTaskPaneCollection))
+        For Each c In factory.TaskPaneCollections
+            AddHandler c.PanesChanged, Sub() SyncPanes(c)
+        Next
+        AddHandler _timer.Tick, Sub() RefreshView()
+        AddHandler Application.Idle, Sub() _ribbon?.RefreshPending()
+        _timer.Start()
+    End Sub
+
+    Private ReadOnly Property Sheet As Excel.Worksheet
+        Get
+            Return TryCast(_app.ActiveSheet, Excel.Worksheet)
+        End Get
+    End Property
+
+    Private Function CellAt(row As Integer, col As Integer) As Excel.Range
+        Return DirectCast(Sheet.Cells(row + 1, col + 1), Excel.Range)
+    End Function
+
+    Public Sub LoadRibbon(rx As IRibbonExtensibility)
+        If rx Is Nothing Then Return
+        Dim xml As String = Nothing
+        Try
+            xml = rx.GetCustomUI("Microsoft.Excel.Workbook")
+            _ribbon = New RibbonHost(rx, xml, Function() _app.ActiveWindow)
+        Catch ex As Exception
+            MessageBox.Show("The ribbon XML could not be used: " & ex.Message, "Excel host")
+            Return
+        End Try
+        Controls.Add(_ribbon.Tabs)
+        _ribbon.Tabs.BringToFront()
+        _content.BringToFront()
+    End Sub
+
+    ''' <summary>Presses the given ribbon controls, then (for --list) prints the ribbon and closes.</summary>
+    Public Sub RunScript(clicks As List(Of String), list As Boolean)
+        For Each id In clicks
+            Dim it = _ribbon?.Find(id)
+            Console.WriteLine("click " & id & If(it Is Nothing, ": not found", ""))
+            it?.PerformClick()
+            Application.DoEvents()
+            _ribbon?.RefreshPending()
+        Next
+        If Not list Then Return
+        RefreshView()
+        If _ribbon IsNot Nothing Then Console.Write(_ribbon.Describe())
+        Console.WriteLine("sheet " & CStr(If(Sheet?.Name, "")) & ", task panes " & _panes.Count)
+        Close()
+    End Sub
+
+#Region "Grid"
+    Private Sub Grid_CellValueNeeded(sender As Object, e As DataGridViewCellValueEventArgs)
+        If Sheet Is Nothing Then Return
+        Dim r = CellAt(e.RowIndex, e.ColumnIndex)
+        If _grid.IsCurrentCellInEditMode AndAlso _grid.CurrentCellAddress = New Drawing.Point(e.ColumnIndex, e.RowIndex) Then
+            e.Value = CStr(r.Formula)
+        Else
+            e.Value = CStr(r.Text)
+        End If
+    End Sub
+
+    ''' <summary>An edit goes through Range.Value, which raises SheetChange.</summary>
+    Private Sub Grid_CellValuePushed(sender As Object, e As DataGridViewCellValueEventArgs)
+        Try
+            CellAt(e.RowIndex, e.ColumnIndex).Value = If(e.Value Is Nothing, "", CStr(e.Value))
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Excel host")
+        End Try
+    End Sub
+
+    ''' <summary>The user's selection becomes Excel's Selection (raising SheetSelectionChange).</summary>
+    Private Sub Grid_SelectionChanged(sender As Object, e As EventArgs)
+        If _syncing OrElse Sheet Is Nothing OrElse _grid.CurrentCell Is Nothing Then Return
+        Dim cells = _grid.SelectedCells.Cast(Of DataGridViewCell)().ToList()
+        If cells.Count = 0 Then Return
+        Dim r1 = cells.Min(Function(c) c.RowIndex), r2 = cells.Max(Function(c) c.RowIndex)
+        Dim c1 = cells.Min(Function(c) c.ColumnIndex), c2 = cells.Max(Function(c) c.ColumnIndex)
+        Try
+            Sheet.Range(CellAt(r1, c1), CellAt(r2, c2)).Select()
+            CellAt(_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColumnIndex).Activate()
+        Catch ex As Exception
+            Console.Error.WriteLine(ex)
+        End Try
+    End Sub
+
+    Private Sub Grid_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
+        If Sheet Is Nothing OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+        If Not _app.OnSheetBeforeDoubleClick(Sheet, CellAt(e.RowIndex, e.ColumnIndex)) Then _grid.BeginEdit(True)
+    End Sub
+
+    ''' <summary>Right-click raises SheetBeforeRightClick, then shows the buttons the add-in put on the "Cell" command bar.</summary>
+    Private Sub Grid_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
+        If e.Button <> MouseButtons.Right OrElse Sheet Is Nothing OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+        If _app.OnSheetBeforeRightClick(Sheet, DirectCast(_app.Selection, Excel.Range)) Then Return
+        Dim menu As New ContextMenuStrip()
+        For Each c As CommandBarControl In _app.CommandBars("Cell").Controls
+            If Not c.Visible Then Continue For
+            If c.BeginGroup AndAlso menu.Items.Count > 0 Then menu.Items.Add(New ToolStripSeparator())
+            Dim ctl = c
+            menu.Items.Add(c.Caption, Nothing, Sub() ctl.Execute()).Enabled = c.Enabled
+        Next
+        If menu.Items.Count > 0 Then menu.Show(_grid, _grid.PointToClient(Cursor.Position))
+    End Sub
+
+    Private Sub Grid_KeyDown(sender As Object, e As KeyEventArgs)
+        If e.KeyCode = Keys.Delete AndAlso Not _grid.IsCurrentCellInEditMode Then
+            TryCast(_app.Selection, Excel.Range)?.ClearContents()
+            e.Handled = True
+        End If
+    End Sub
+#End Region
+
+#Region "Refresh from the model"
+    Private Sub RefreshView()
+        If Not _app.ScreenUpdating OrElse _app.ChangeCount = _lastChange OrElse _grid.IsCurrentCellInEditMode Then Return
+        _lastChange = _app.ChangeCount
+        Text = If(_app.ActiveWorkbook Is Nothing, "Excel", _app.ActiveWorkbook.Name & " - Excel")
+        RefreshSheetTabs()
+        Dim ws = Sheet
+        _syncing = True
+        Try
+            _grid.Visible = ws IsNot Nothing
+            If ws Is Nothing Then Return
+            Dim used = ws.UsedRange
+            Dim rows = Math.Max(100, used.Row + used.Rows.Count + 20)
+            Dim cols = Math.Max(26, used.Column + used.Columns.Count + 5)
+            If ws IsNot _shownSheet OrElse _grid.ColumnCount <> cols Then
+                _grid.ColumnCount = cols
+            End If
+            If _grid.RowCount <> rows Then _grid.RowCount = rows
+            For c = 0 To cols - 1
+                Dim col = _grid.Columns(c)
+                col.HeaderText = CStr(CType(ws.Cells(1, c + 1), Excel.Range).Address(False, False)).TrimEnd("0123456789".ToCharArray())
+                col.SortMode = DataGridViewColumnSortMode.NotSortable
+                col.Width = CInt(CDbl(CType(ws.Columns(c + 1), Excel.Range).ColumnWidth) * 7)
+                Dim hidden = CBool(CType(ws.Columns(c + 1), Excel.Range).Hidden)
+                If col.Visible = hidden Then col.Visible = Not hidden
+            Next
+            For r = 0 To rows - 1
+                Dim row = _grid.Rows(r)
+                Dim hidden = CBool(CType(ws.Rows(r + 1), Excel.Range).Hidden)
+                Try
+                    If row.Visible = hidden Then row.Visible = Not hidden
+                Catch ex As InvalidOperationException
+                End Try
+                row.HeaderCell.Value = (r + 1).ToString()
+            Next
+            Dim act = _app.ActiveCell
+            If act IsNot Nothing AndAlso act.Row <= rows AndAlso act.Column <= cols Then
+                Dim cell = _grid(act.Column - 1, act.Row - 1)
+                If cell.Visible AndAlso _grid.CurrentCell IsNot cell Then _grid.CurrentCell = cell
+            End If
+            _shownSheet = ws
+            _grid.Invalidate()
+        Finally
+            _syncing = False
+        End Try
+    End Sub
+
+    Private Sub RefreshSheetTabs()
+        _sheetTabs.Items.Clear()
+        Dim wb = _app.ActiveWorkbook
+        Dim books As New ToolStripDropDownButton(If(wb Is Nothing, "(no workbook)", wb.Name))
+        For Each w As Excel.Workbook In _app.Workbooks
+            Dim target = w
+            books.DropDownItems.Add(w.Name, Nothing, Sub() target.Activate())
+        Next
+        books.DropDownItems.Add(New ToolStripSeparator())
+        books.DropDownItems.Add("New workbook", Nothing, Sub() _app.Workbooks.Add())
+        If wb IsNot Nothing Then books.DropDownItems.Add("Close workbook", Nothing, Sub() wb.Close())
+        _sheetTabs.Items.Add(books)
+        If wb Is Nothing Then Return
+        For Each sh In wb.Sheets
+            Dim s = DirectCast(sh, Excel.SheetBase)
+            If s.Visible <> Excel.XlSheetVisibility.xlSheetVisible Then Continue For
+            Dim b As New ToolStripButton(s.Name) With {.Checked = sh Is wb.ActiveSheet}
+            AddHandler b.Click, Sub() s.Activate()
+            _sheetTabs.Items.Add(b)
+        Next
+        _sheetTabs.Items.Add("+", Nothing, Sub() wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
+    End Sub
+#End Region
+
+#Region "Task panes"
+    Private Sub SyncPanes(c As CustomTaskPaneCollection)
+        For Each p In c
+            If Not _panes.Contains(p) Then
+                _panes.Add(p)
+                AddHandler p.LayoutChanged, Sub() LayoutPanes()
+            End If
+        Next
+        _panes.RemoveAll(Function(p) Not c.Contains(p) AndAlso p.Control?.IsDisposed <> False)
+        LayoutPanes()
+    End Sub
+
+    ''' <summary>Docked panes sit beside the grid with a splitter; floating ones in their own tool window.</summary>
+    Private Sub LayoutPanes()
+        _content.SuspendLayout()
+        _content.Controls.Clear()
+        _content.Controls.Add(_grid)
+        For Each p In _panes
+            If p.Control Is Nothing OrElse p.Control.IsDisposed Then Continue For
+            Dim floating = p.DockPosition = MsoCTPDockPosition.msoCTPDockPositionFloating
+            Dim f As Form = Nothing
+            If _floating.TryGetValue(p, f) AndAlso (Not floating OrElse Not p.Visible) Then
+                _floating.Remove(p) : f.Controls.Remove(p.Control) : f.Close()
+            End If
+            If Not p.Visible Then Continue For
+            p.Control.Dock = DockStyle.Fill
+            If floating Then
+                If Not _floating.ContainsKey(p) Then
+                    Dim pane = p
+                    f = New Form() With {.Text = p.Title, .FormBorderStyle = FormBorderStyle.SizableToolWindow, .Owner = Me, .ShowInTaskbar = False, .Width = p.Width, .Height = p.Height, .StartPosition = FormStartPosition.Manual, .Location = New Drawing.Point(Left + 100, Top + 200)}
+                    f.Controls.Add(p.Control)
+                    AddHandler f.FormClosing, Sub(s, e)
+                                                  If e.CloseReason = CloseReason.UserClosing AndAlso _floating.ContainsKey(pane) Then e.Cancel = True : pane.Visible = False
+                                              End Sub
+                    AddHandler f.Resize, Sub() pane.SetSize(f.Width, f.Height)
+                    _floating(p) = f
+                    f.Show()
+                End If
+                Continue For
+            End If
+            Dim dock = DockStyle.Right
+            Select Case p.DockPosition
+                Case MsoCTPDockPosition.msoCTPDockPositionLeft : dock = DockStyle.Left
+                Case MsoCTPDockPosition.msoCTPDockPositionTop : dock = DockStyle.Top
+                Case MsoCTPDockPosition.msoCTPDockPositionBottom : dock = DockStyle.Bottom
+            End Select
+            Dim panel As New Panel() With {.Dock = dock, .Width = p.Width, .Height = p.Height}
+            Dim title As New Label() With {.Text = p.Title, .Dock = DockStyle.Top, .Height = 20, .BackColor = Drawing.SystemColors.ControlDark}
+            panel.Controls.Add(p.Control)
+            panel.Controls.Add(title)
+            Dim paneRef = p
+            AddHandler panel.Resize, Sub() paneRef.SetSize(panel.Width, panel.Height)
+            _content.Controls.Add(New Splitter() With {.Dock = dock})
+            _content.Controls.Add(panel)
+        Next
+        _content.ResumeLayout()
+    End Sub
+#End Region
+
+    Protected Overrides Sub OnResize(e As EventArgs)
+        MyBase.OnResize(e)
+        Dim w = _app?.ActiveWindow
+        If w IsNot Nothing AndAlso WindowState <> FormWindowState.Minimized Then
+            _app.UsableWidth = ClientSize.Width * 0.75 : _app.UsableHeight = _content.Height * 0.75
+            w.HostResize(_grid.Width * 0.75, _grid.Height * 0.75)
+        End If
+    End Sub
+
+    ''' <summary>Closing Excel closes each workbook (BeforeClose may cancel), then the add-in shuts down.</summary>
+    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+        For Each wb As Excel.Workbook In _app.Workbooks
+            wb.Close()
+        Next
+        If _app.Workbooks.Count > 0 Then
+            e.Cancel = True
+            Return
+        End If
+        _timer.Stop()
+        AddIn?.RunShutdown()
+        MyBase.OnFormClosing(e)
+    End Sub
+End Class

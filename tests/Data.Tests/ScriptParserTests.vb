@@ -1,0 +1,23 @@
+Imports Galtario.Data
+
+Public Class ScriptParserTests
+
+    <Fact>
+    Public Sub SplitsAtTerminatorOutsideQuotesAndCommentsAndPrintsLines()
+        Dim cmds = DbSqlScriptParser.ParseStandardScriptToCommands(
+            "-- print Start;" & vbCrLf & "INSERT INTO t VALUES ('a;b'); /* x; y */ SELECT 1;" & vbCrLf & "-- c; d" & vbCrLf & "UPDATE t SET a = 1", ";", "-- print")
+        Assert.Equal({"Start", "INSERT INTO t VALUES ('a;b')", "/* x; y */ SELECT 1", "-- c; d" & Environment.NewLine & "UPDATE t SET a = 1"}, cmds.Select(Function(x) x.CommandText))
+        Assert.Equal({True, False, False, False}, cmds.Select(Function(x) x.IsInternal))
+        Assert.Equal({False, True, False, False}, cmds.Select(Function(x) x.IsNonQuery))
+    End Sub
+
+    <Fact>
+    Public Sub KeepsBatchesDollarBodiesAndPlSqlBlocksWhole()
+        Assert.Equal({"SELECT 1; SELECT 2", "SELECT 3"},
+            DbSqlScriptParser.ParseStandardScriptToCommands("SELECT 1; SELECT 2" & vbCrLf & "GO" & vbCrLf & "SELECT 3", "GO", "-- print").Select(Function(x) x.CommandText))
+        Assert.Equal(2, DbSqlScriptParser.ParsePostgreSqlScriptToCommands("CREATE FUNCTION f() RETURNS int AS $$ SELECT 1; $$ LANGUAGE sql; SELECT f()", ";", "-- print").Count)
+        Dim ora = DbSqlScriptParser.ParseOracleScriptToCommands("prompt go" & vbCrLf & "BEGIN" & vbCrLf & "  NULL;" & vbCrLf & "END;" & vbCrLf & "/" & vbCrLf & "SELECT 1 FROM dual;")
+        Assert.Equal({"go", "BEGIN" & Environment.NewLine & "  NULL;" & Environment.NewLine & "END;", "SELECT 1 FROM dual"}, ora.Select(Function(x) x.CommandText))
+    End Sub
+
+End Class
