@@ -30,7 +30,7 @@ Public NotInheritable Class DbSQLiteHelper
       _factory = DbProviderFactories.GetFactory(providerName)
       'https://stackoverflow.com/questions/2765872/how-to-create-an-sqlite-database-programatically-in-c
       'https://www.devart.com/dotconnect/oracle/docs/SQLite.html
-      _connection = [Assembly].Load(_factory.GetType.Assembly.FullName).GetType("System.Data.SQLite.SQLiteConnection")
+      _connection = _factory.CreateConnection().GetType()
       ' The provider assembly may not contain this type. This is reported as a failure instead of
       ' a null reference on the next line.
       If _connection Is Nothing Then

@@ -1,6 +1,7 @@
 Imports System.Globalization
 Imports System.Text
 Imports CustomExtensions
+Namespace Galtario.Data
 
 ' Describes DB Server and its query (parameters, stored procedures, etc)
 ''' <summary>Describes DB Server and its query (parameters, stored procedures, etc)</summary>
@@ -848,8 +849,8 @@ Public Class DbServer
     ''' later changes to the property do not reach these types.
     ''' </summary>
     Protected Sub RegisterVariantDataType()
-        DataTypes.AddDataType("variant", DbExcelType.VariantType, Data.DbType.Object, "{0}", ColumnNameFormat, True, "{0}", Nothing)
-        DataTypes.AddDataType("Edm.String", DbExcelType.StringType, Data.DbType.String, "{0}", ColumnNameFormat, True, "{0}", Nothing)
+        DataTypes.AddDataType("variant", DbExcelType.VariantType, DbType.Object, "{0}", ColumnNameFormat, True, "{0}", Nothing)
+        DataTypes.AddDataType("Edm.String", DbExcelType.StringType, DbType.String, "{0}", ColumnNameFormat, True, "{0}", Nothing)
     End Sub
 
 
@@ -891,3 +892,4 @@ Public Class DbServer
 	End Function
 
 End Class
+End Namespace

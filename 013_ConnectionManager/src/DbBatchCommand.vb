@@ -2,6 +2,7 @@ Imports System.Text.RegularExpressions
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Text
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Database command, batched for efficiency
@@ -295,3 +296,4 @@ Public Class DbBatchCommand
 #End Region
 
 End Class
+End Namespace

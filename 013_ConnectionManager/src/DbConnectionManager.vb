@@ -2,6 +2,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.Data.Odbc
+Namespace Galtario.Data
 
 Friend NotInheritable Class DbConnectionManager
 
@@ -222,9 +223,9 @@ Friend NotInheritable Class DbConnectionManager
 
 	End Function
 
-	Private Shared Function GetFactory(provider As DbProvider) As DbProviderFactory
+	Private Shared Function GetFactory(provider As DbProvider) As Common.DbProviderFactory
 
-		Dim factory As DbProviderFactory = Nothing
+		Dim factory As Common.DbProviderFactory = Nothing
 
 		Try
 
@@ -256,7 +257,7 @@ Friend NotInheritable Class DbConnectionManager
 
 	Private Shared Function CreateDbConnectionByFactory(provider As DbProvider, connectionString As String) As DbConnection
 
-		Dim factory As DbProviderFactory = GetFactory(provider)
+		Dim factory As Common.DbProviderFactory = GetFactory(provider)
 
 		If factory Is Nothing Then Return Nothing
 
@@ -510,3 +511,4 @@ Friend NotInheritable Class DbConnectionManager
 	End Class
 
 End Class
+End Namespace

@@ -1,6 +1,7 @@
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Globalization
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Holds only shared members and is not meant to be instantiated or derived from.
@@ -634,3 +635,4 @@ end_server:
 #End Region ' CONNECTION STRING BUILDING
 
 End Class
+End Namespace

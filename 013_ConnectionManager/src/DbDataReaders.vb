@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.Text
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Every reader shares the signature (reader, ByRef context As T), with context serving as
@@ -327,3 +328,4 @@ Public NotInheritable Class DbDataReaders
 #End Region
 
 End Class
+End Namespace

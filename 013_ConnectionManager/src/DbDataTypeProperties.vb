@@ -3,6 +3,7 @@ Imports System.Security
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Xml
+Namespace Galtario.Data
 
 Public Class DbDataTypeProperties
     Property DataType As String
@@ -93,3 +94,4 @@ Public Class DbDataTypeProperties
         Return String.Format(CultureInfo.InvariantCulture, SelectFieldFormat, fieldName)
     End Function
 End Class
+End Namespace

@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.Text
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Per-server catalogue of column data types, built with AddDataType, that picks select
@@ -570,3 +571,4 @@ Public NotInheritable Class DbLastExecuteStatus
     End Set
   End Property
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Namespace Galtario.Data
 ''' <summary>
 ''' This class is meant to solve potential differences
 ''' </summary>
@@ -71,3 +72,4 @@ Public Class DbInfoMessageEventArgs
 #End Region
 
 End Class
+End Namespace

@@ -3,6 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports System.Data.Odbc
 Imports System.Reflection
+Namespace Galtario.Data
 
 Public Class DbInfoMessageHandler
 
@@ -132,3 +133,4 @@ Public Class DbInfoMessageHandler
 	End Function
 
 End Class
+End Namespace

@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.IO
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Connection settings bound to a UI. Every property change resets the cached strings and raises
@@ -910,3 +911,4 @@ Public Class DbObjectConnection
 #End Region
 
 End Class
+End Namespace

@@ -1,4 +1,5 @@
 Imports System.Globalization
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Se extraen patrones de cadenas de conexión para proveedores de datos .NET o de ADO
@@ -567,3 +568,4 @@ Public NotInheritable Class DbProviders
         End Get
     End Property
 End Class
+End Namespace

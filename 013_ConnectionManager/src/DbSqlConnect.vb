@@ -7,6 +7,7 @@ Imports System.Reflection
 
 Imports System.Data.OleDb
 Imports System.Data.Odbc
+Namespace Galtario.Data
 
 
 '  -----------------------------------------------------------------------------
@@ -707,3 +708,4 @@ Public NotInheritable Class DbSqlConnect
     End Function
 
 End Class
+End Namespace

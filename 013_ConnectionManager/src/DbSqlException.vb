@@ -6,6 +6,7 @@ Imports System.Diagnostics.CodeAnalysis
 Imports System.Globalization
 Imports System.Net.Sockets
 Imports System.Text
+Namespace Galtario.Data
 
 Friend NotInheritable Class DbSqlException
   ''' <summary>
@@ -399,3 +400,4 @@ Friend NotInheritable Class DbSqlException
   End Function
 
 End Class
+End Namespace

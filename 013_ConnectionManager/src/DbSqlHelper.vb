@@ -1,5 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Globalization
+Namespace Galtario.Data
 
 ''' <summary>
 ''' Static functions to manipulate TSQL script
@@ -761,3 +762,4 @@ Public NotInheritable Class DbSqlHelper
   End Function
 
 End Class
+End Namespace

@@ -1,6 +1,7 @@
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
+Namespace Galtario.Data
 
 Public NotInheritable Class DbSqlParser
 
@@ -1221,3 +1222,4 @@ Public NotInheritable Class DbSqlParser
 #End Region
 
 End Class
+End Namespace

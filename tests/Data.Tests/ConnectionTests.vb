@@ -8,7 +8,7 @@ Public Class ConnectionTests
         Assert.Equal(providerName, c.DatabaseProvider.ProviderName)
         Assert.NotNull(System.Data.Common.DbProviderFactories.GetFactory(c.DatabaseProvider.ProviderName))
         Dim st = Loader(c).TestConnection(True, 5)
-        Assert.True(st = DbExecuteStatus.Ok, st.ToString() & ": " & DbLastExecuteStatus.LastMessage & " / " & c.DatabaseConnectionString)
+        Assert.True(st = DbExecuteStatus.Ok, st.ToString() & ": " & DbLastExecuteStatus.LastMessage)
     End Sub
 
     <Theory>
@@ -17,6 +17,16 @@ Public Class ConnectionTests
     Public Sub WrongPasswordGivesLoginNotFound(providerName As String, connectionString As String)
         Dim c = Connect(providerName, connectionString.Replace("Password=test", "Password=wrong"))
         Assert.Equal(DbExecuteStatus.LoginNotFound, Loader(c).TestConnection(True, 5))
+    End Sub
+
+    <Fact>
+    Public Sub SQLiteHelperCreatesDatabaseFile()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "galtario-created.sqlite")
+        IO.File.Delete(file)
+        Dim message As String = Nothing
+        Assert.True(DbSQLiteHelper.CreateDatabase("System.Data.SQLite", file, message), message)
+        Assert.Equal(DbExecuteStatus.Ok, Loader(Connect("System.Data.SQLite", "Data Source=" & file)).TestConnection(True, 5))
+        Assert.False(DbSQLiteHelper.CreateDatabase("No.Such.Provider", file, message))
     End Sub
 
 End Class

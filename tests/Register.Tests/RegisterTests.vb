@@ -20,7 +20,13 @@ Public Class RegisterTests
         Directory.Delete(Home, True)
     End Sub
 
+    Private NotInheritable Class XServer
+        ' A connection held by this process keeps Xvfb from resetting (and refusing the next driver) when a driver exits.
+        Friend Shared ReadOnly Held As Boolean = Windows.Forms.SystemInformation.MenuAccessKeysUnderlined OrElse True
+    End Class
+
     Private Function Run(exe As String, args As String, Optional steps As String = Nothing) As (Code As Integer, Output As String)
+        If steps IsNot Nothing Then Assert.True(XServer.Held)
         Dim closed As New TcpListener(IPAddress.Loopback, 0)
         closed.Start()
         Dim port As Integer = CType(closed.LocalEndpoint, IPEndPoint).Port
