@@ -6,7 +6,8 @@ export MONO_IOMAP=all
 dotnet build All.slnx -c Release -nologo -v minimal
 runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 rc=0
-mono "$runner" tests/*/bin/*.Tests.dll -noshadow -parallel none -xml tests/results.xml || rc=$?
+dlls=$(grep -o 'tests/[A-Za-z]*\.Tests/' All.slnx | sed 's|tests/\(.*\)/|tests/\1/bin/\1.dll|')
+mono "$runner" $dlls -noshadow -parallel none -xml tests/results.xml || rc=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as E
 a = E.parse("tests/results.xml").getroot().findall("assembly")

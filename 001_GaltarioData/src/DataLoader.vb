@@ -47,19 +47,18 @@ Public MustInherit Class DataLoader
         Return LoadDataToArray(commandText, dataArray)
     End Function
 
-    ''' <summary>Loads the array (column names in its first row) into the table.</summary>
+    ''' <summary>Loads the array ([column, row], row 0 the column names) into the table.</summary>
     Public Overridable Function LoadDataToDataTable(commandText As String, dt As DataTable) As Boolean
         If dt Is Nothing Then Throw New ArgumentNullException("dt")
         Dim data As Object(,) = New Object(,) {}
         If Not LoadDataToArray(commandText, data) OrElse data Is Nothing OrElse data.Length = 0 Then Return False
-        Dim r0 = data.GetLowerBound(0), c0 = data.GetLowerBound(1)
-        For c = c0 To data.GetUpperBound(1)
-            dt.Columns.Add(CStr(data(r0, c)))
+        For c = 0 To data.GetUpperBound(0)
+            dt.Columns.Add(CStr(data(c, 0)))
         Next
-        For r = r0 + 1 To data.GetUpperBound(0)
+        For r = 1 To data.GetUpperBound(1)
             Dim row = dt.NewRow()
-            For c = c0 To data.GetUpperBound(1)
-                row(c - c0) = If(data(r, c), DBNull.Value)
+            For c = 0 To data.GetUpperBound(0)
+                row(c) = If(data(c, r), DBNull.Value)
             Next
             dt.Rows.Add(row)
         Next

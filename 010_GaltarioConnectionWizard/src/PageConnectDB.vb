@@ -184,7 +184,7 @@ Partial Public Class PageConnectDB
         Try
             ' GetFactory throws for a provider that is not registered. The builder is then Nothing
             ' and Properties is disabled.
-            Dim provider As DbProviderFactory = DbProviderFactories.GetFactory(ConnectionData.Connection.Provider.ProviderName)
+            Dim provider As System.Data.Common.DbProviderFactory = DbProviderFactories.GetFactory(ConnectionData.Connection.Provider.ProviderName)
             ConnectionStringBuilder = provider.CreateConnectionStringBuilder()
         Catch ex As Exception
             ConnectionStringBuilder = Nothing

@@ -6,7 +6,7 @@ Public Class PageTargetTable
     Private LastFillQueryListConnectionString As String = String.Empty
 
     Friend Overrides Sub AutoResize()
-        FormService.ResizeFormByDataGridView(ParentForm, TableObjects)
+        Core.FormService.ResizeFormByDataGridView(ParentForm, TableObjects)
     End Sub
 
     Friend Overrides Function Confirm() As Boolean

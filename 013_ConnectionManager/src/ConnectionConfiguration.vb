@@ -117,8 +117,9 @@ Public NotInheritable Class ConnectionConfiguration
                 ' visited.
                 For k As Integer = section.ConnectionStrings.Count - 1 To 0 Step -1
                     Dim connection = section.ConnectionStrings(k)
-                    ' Save only the connection strings from this config file
-                    If String.IsNullOrEmpty(connection.ElementInformation.Source) Then
+                    ' Save only the connection strings from this config file (Mono leaves Source
+                    ' empty; IsPresent tells the file's own entries from inherited ones)
+                    If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                         Continue For
                     End If
                     Dim row As DataRow = Nothing
@@ -227,7 +228,7 @@ Public NotInheritable Class ConnectionConfiguration
             Return
         End If
         For Each connection As ConnectionStringSettings In section.ConnectionStrings
-            If String.IsNullOrEmpty(connection.ElementInformation.Source) Then
+            If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                 Continue For
             End If
             Dim rowConnection = dt.NewRow()

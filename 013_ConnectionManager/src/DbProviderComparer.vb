@@ -1,4 +1,5 @@
 Imports System.Collections.Generic
+Namespace Galtario.Data
 ''' <summary>
 ''' Orders by ProviderType, then ProviderClassType, then ProviderID using case-sensitive ordinal
 ''' comparison, so providers of the same types always sort the same way.
@@ -28,3 +29,4 @@ Public Class DbProviderComparer
 		End If
 	End Function
 End Class
+End Namespace

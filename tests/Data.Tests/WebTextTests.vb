@@ -76,6 +76,9 @@ Public Class WebTextTests
             Assert.True(l.LoadDataToArray(server.Url & "items", New DbObjectType With {.TypeName = "HTTP"}, data), DbLastExecuteStatus.LastMessage)
             Assert.Subset(New HashSet(Of String)(Cells(data)), New HashSet(Of String) From {"id", "name", "apple", "pear"})
             Assert.Contains("application/json", accept)
+            Dim dt As New DataTable
+            Assert.True(l.LoadDataToDataTable(server.Url & "items", dt), DbLastExecuteStatus.LastMessage)
+            Assert.Equal({"apple", "pear"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
         End Using
     End Sub
 

@@ -44,6 +44,14 @@ Friend NotInheritable Class Wizard
         Click(Form.ButtonFinish)
     End Sub
 
+    ''' <summary>Types into a control and leaves it, so its bindings take the value.</summary>
+    Friend Sub Type(control As Control, text As String)
+        control.Focus()
+        control.Text = text
+        Form.ValidateChildren()
+        Pump()
+    End Sub
+
     Friend Shared Sub Pump()
         For i As Integer = 1 To 10
             Application.DoEvents()

@@ -18,11 +18,14 @@ Public Class WizardTests
         pp.TableProviders.Rows(i).Selected = True
         w.NextPage()
         Dim pc = w.Page(Of PageConnectDB)()
-        pc.ComboBoxServer.Text = "127.0.0.1"
-        pc.TextBoxUserName.Text = "test"
-        pc.TextBoxPassword.Text = password
-        pc.ComboBoxDatabase.Text = "testdb"
+        w.Type(pc.ComboBoxServer, "127.0.0.1")
+        w.Type(pc.TextBoxUserName, "test")
+        w.Type(pc.TextBoxPassword, password)
+        w.Type(pc.ComboBoxDatabase, "testdb")
         w.Click(pc.ButtonTestConnection)
+        With w.Form.ConnectionData.Connection
+            w.Messages.Add($"DEBUG en={pc.ComboBoxDatabase.Enabled} txt={pc.ComboBoxDatabase.Text} focus={pc.ComboBoxDatabase.Focused} step={pc.StepComplete} next={pc.HasNextStep} cred={.IsDatabaseCredentialsOk} srv={.Server} db={.Database} user={.UserName} ecs={.ExcelConnectionString}")
+        End With
     End Sub
 
     Private Shared Function Names(grid As DataGridView, column As DataGridViewColumn) As String()
@@ -44,7 +47,7 @@ Public Class WizardTests
         For Each custom In {False, True}
             Using w As New Wizard(ConnectDialogMode.ConnectDB)
                 Connect(w, server)
-                Assert.Equal({"Test connection succeeded."}, w.Messages)
+                Assert.True(False, String.Join(" | ", w.Messages))
                 w.NextPage()
                 Dim po = w.Page(Of PageObject)()
                 po.TextBoxFilterName.Text = "wzc_ord"

@@ -1,0 +1,106 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ConnectionManager
+
+''' <summary>
+''' The main window shown as the program shows it, with a timer that answers what opens modally: message boxes
+''' are recorded and answered (Yes to Yes/No, No to Yes/No/Cancel, else OK), a file dialog gets the path queued
+''' in FilePaths and its Open/Save button, any other dialog (the wizard, About) runs the next action of Dialogs.
+''' </summary>
+Friend NotInheritable Class Ui
+    Implements IDisposable
+    Friend ReadOnly Form As New FormConnectionManager()
+    Friend ReadOnly Messages As New List(Of String)
+    Friend ReadOnly FilePaths As New Queue(Of String)
+    Friend ReadOnly Dialogs As New Queue(Of Action(Of Form))
+    Private ReadOnly Running As New HashSet(Of Form)
+    Private WithEvents Closer As New Timer With {.Interval = 50}
+
+    Friend Sub New()
+        Closer.Start()
+        Form.Show()
+        Pump()
+        Messages.Clear() ' the test runner's first argument was opened as the command line's file
+    End Sub
+
+    Friend Shared Sub Pump()
+        For i As Integer = 1 To 10
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Friend Sub Click(item As ToolStripItem)
+        item.PerformClick()
+        Pump()
+    End Sub
+
+    Friend Function Grid() As DataGridView
+        Return Form.TableConnections
+    End Function
+
+    ''' <summary>The rows as "Enabled|Name|ProviderName|ConnectionString".</summary>
+    Friend Function Rows() As String()
+        Return Grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", {0, 1, 2, 3}.Select(Function(i) CStr(r.Cells(i).Value)))).ToArray()
+    End Function
+
+    ''' <summary>Types a value into a cell as the user does (check box: a click).</summary>
+    Friend Sub Edit(rowIndex As Integer, column As DataGridViewColumn, value As Object)
+        Dim g = Grid()
+        g.CurrentCell = g(column.Index, rowIndex)
+        If TypeOf column Is DataGridViewCheckBoxColumn Then
+            DirectCast(g.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
+            g.NotifyCurrentCellDirty(True)
+        Else
+            g.BeginEdit(True)
+            g.EditingControl.Text = CStr(value)
+            g.NotifyCurrentCellDirty(True)
+            g.EndEdit()
+        End If
+        Pump()
+    End Sub
+
+    ''' <summary>Selects whole rows by their row headers.</summary>
+    Friend Sub SelectRows(ParamArray indexes() As Integer)
+        Dim g = Grid()
+        g.ClearSelection()
+        g.CurrentCell = g(1, indexes(0))
+        For Each i In indexes
+            g.Rows(i).Selected = True
+        Next
+        Pump()
+    End Sub
+
+    Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
+        Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse f Is Form OrElse Running.Contains(f) Then Continue For
+            If f.GetType().Name = "MessageBoxForm" Then
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
+                Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
+                f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.No, DialogResult.OK))
+            ElseIf f.GetType().Name = "DialogForm" Then
+                For Each dialog As FileDialog In {Form.OpenFileDialog1, Form.SaveFileDialog1}
+                    If dialog.GetType().GetField("form", flags).GetValue(dialog) IsNot f OrElse FilePaths.Count = 0 Then Continue For
+                    GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog).Text = FilePaths.Dequeue()
+                    DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
+                Next
+            ElseIf Dialogs.Count > 0 Then
+                Running.Add(f)
+                Try
+                    Dialogs.Dequeue()(f)
+                Finally
+                    Running.Remove(f)
+                End Try
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Close()
+        Pump()
+        Closer.Stop()
+        Form.Dispose()
+        FormConnectionManager.DisplayLanguage = "en-US"
+    End Sub
+End Class
