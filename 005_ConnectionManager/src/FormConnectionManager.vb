@@ -172,7 +172,9 @@ Public Class FormConnectionManager
         Me.ReadCommandLineArgs()
 
         ' AutoGenerateColumns is turned off before binding, so only the designer columns are
-        ' shown.
+        ' shown. The table gets its columns first: Mono's grid binds a column's DataPropertyName
+        ' only to table columns that exist when the grid is bound.
+        ConnectionConfiguration.OpenConfiguration(Nothing, Me.ConnectionStrings, Nothing)
         Me.TableConnections.DataSource = Me.ConnectionStrings
 
         For Each column As DataGridViewColumn In Me.TableConnections.Columns

@@ -5,7 +5,7 @@ Imports System.Globalization
 ''' Provides static methods to load web data or to parse a text which contains web data.
 ''' </summary>
 ''' <remarks></remarks>
-Public NotInheritable Class WebDataClient
+Partial Public NotInheritable Class WebDataClient
 
     ''' <summary>
     ''' The private constructor stops instances from being created, because every member is

@@ -32,6 +32,7 @@ Public Class ConfigFileTests
         Using ui As New Ui()
             ui.FilePaths.Enqueue(file)
             ui.Click(ui.Form.MenuItemFileOpen)
+            Console.WriteLine("DBG msgs=" & String.Join(" / ", ui.Messages) & " file=" & ui.Form.FileName & " dt=" & ui.Form.ConnectionStrings.Rows.Count & " " & String.Join(";", ui.Form.ConnectionStrings.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))))
             Assert.Equal({"True|Main|MySql.Data.MySqlClient|Server=a;Database=db1", "True|Gone|Npgsql|Host=b", "False|Old|System.Data.SQLite|Data Source=c.db"}, ui.Rows())
             Dim f = ui.Form
             ui.Edit(0, f.ColumnName, "Main2")

@@ -11,7 +11,7 @@ Public Class RegisterTests
 
     Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(RegisterTests).Assembly.Location), "..", "..", ".."))
     Private Shared ReadOnly CmdExe As String = Path.Combine(Root, "002_RegisterProductCmd", "src", "bin", "Release", "RegisterProductCmd.exe")
-    Private Shared ReadOnly RegDir As String = Path.Combine(Root, "002_RegisterProductCmd", "RegStandIn", "bin", "Release")
+    Private Shared ReadOnly RegDir As String = Path.Combine(Root, "stubs", "RegStandIn", "bin", "Release")
     Private Shared ReadOnly DriverDir As String = Path.Combine(Root, "tests", "RegisterDriver", "bin")
     Private ReadOnly Home As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "register-" & Guid.NewGuid().ToString("N"))).FullName
     Private Const Key As String = "HKEY_CURRENT_USER\Software\Galtario\SaveToDB\6.0\Registration"

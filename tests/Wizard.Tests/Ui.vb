@@ -52,6 +52,21 @@ Friend NotInheritable Class Wizard
         Pump()
     End Sub
 
+    ''' <summary>Opens a drop-down list and picks an item, as a user does with the mouse.</summary>
+    Friend Sub Pick(combo As ComboBox, item As String)
+        combo.Focus()
+        Raise(combo, "OnDropDown")
+        combo.SelectedIndex = combo.FindStringExact(item)
+        Assert.True(combo.SelectedIndex >= 0, $"{item} is not in {combo.Name}: {String.Join(" | ", Messages)}")
+        Raise(combo, "OnSelectionChangeCommitted")
+        Raise(combo, "OnDropDownClosed")
+        Pump()
+    End Sub
+
+    Private Shared Sub Raise(control As Control, handler As String)
+        control.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+    End Sub
+
     Friend Shared Sub Pump()
         For i As Integer = 1 To 10
             Application.DoEvents()

@@ -21,11 +21,8 @@ Public Class WizardTests
         w.Type(pc.ComboBoxServer, "127.0.0.1")
         w.Type(pc.TextBoxUserName, "test")
         w.Type(pc.TextBoxPassword, password)
-        w.Type(pc.ComboBoxDatabase, "testdb")
+        w.Pick(pc.ComboBoxDatabase, "testdb")
         w.Click(pc.ButtonTestConnection)
-        With w.Form.ConnectionData.Connection
-            w.Messages.Add($"DEBUG en={pc.ComboBoxDatabase.Enabled} txt={pc.ComboBoxDatabase.Text} focus={pc.ComboBoxDatabase.Focused} step={pc.StepComplete} next={pc.HasNextStep} cred={.IsDatabaseCredentialsOk} srv={.Server} db={.Database} user={.UserName} ecs={.ExcelConnectionString}")
-        End With
     End Sub
 
     Private Shared Function Names(grid As DataGridView, column As DataGridViewColumn) As String()
@@ -47,9 +44,10 @@ Public Class WizardTests
         For Each custom In {False, True}
             Using w As New Wizard(ConnectDialogMode.ConnectDB)
                 Connect(w, server)
-                Assert.True(False, String.Join(" | ", w.Messages))
+                Assert.Equal({"Test connection succeeded."}, w.Messages)
                 w.NextPage()
                 Dim po = w.Page(Of PageObject)()
+                Assert.True(False, $"DEBUG ql={po.QueryListInfoList.Count} sel={po.ComboBoxQueryList.SelectedValue} objs={w.Form.ConnectionData.ObjectInfoList.Count} rows={po.TableObjects.Rows.Count} {String.Join(" | ", w.Messages)}")
                 po.TextBoxFilterName.Text = "wzc_ord"
                 Wizard.Pump()
                 Assert.Equal({"wzc_orders"}, Names(po.TableObjects, po.ColumnObjectName))

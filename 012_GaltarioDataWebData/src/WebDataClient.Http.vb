@@ -1,7 +1,5 @@
 Imports System.Net
 
-Namespace Galtario.Data
-
 Public Enum HttpMethod
     [GET]
     POST
@@ -20,23 +18,16 @@ Public Class HttpRequestParameters
 End Class
 
 ''' <summary>
-''' The WebDataClient calls of HttpLoader and TextLoader (request parameters, parser variables) over the
-''' web library: Galtario.Data.WebAuth signs the request, Galtario.Data.WebData parses the text.
+''' The WebDataClient calls of HttpLoader and TextLoader (request parameters, parser variables):
+''' Galtario.Data.WebAuth signs the request, the parsers of this library read the text.
 ''' </summary>
-Friend NotInheritable Class WebDataClient
-
-    Private Sub New()
-    End Sub
-
-    Friend Shared Function GetWebErrorMessage(statusCode As Integer) As String
-        Return Global.Galtario.Data.WebData.WebDataClient.GetWebErrorMessage(statusCode)
-    End Function
+Partial Public NotInheritable Class WebDataClient
 
     ''' <summary>
     ''' Requests url (with body when given) and parses the answer into dataArray; returns the HTTP status.
     ''' The next pages and the parser variables are left to the parsers of the web library, which find them in the text.
     ''' </summary>
-    Friend Shared Function GetWebData(url As String, body As String, parameters As HttpRequestParameters, pages As Integer,
+    Public Overloads Shared Function GetWebData(url As String, body As String, parameters As HttpRequestParameters, pages As Integer,
                                       variables As IDictionary(Of String, Object), ByRef dataArray As Object(,),
                                       ByRef responseText As String, ByRef statusText As String) As Integer
         If parameters Is Nothing Then parameters = New HttpRequestParameters
@@ -78,10 +69,9 @@ Friend NotInheritable Class WebDataClient
     End Function
 
     ''' <summary>Parses text (JSON, XML, HTML or CSV) into dataArray; 200 when parsed.</summary>
-    Friend Shared Function GetTextData(text As String, variables As IDictionary(Of String, Object), ByRef dataArray As Object(,)) As Integer
+    Public Shared Function GetTextData(text As String, variables As IDictionary(Of String, Object), ByRef dataArray As Object(,)) As Integer
         If text Is Nothing Then Return 404
-        Return Global.Galtario.Data.WebData.WebDataClient.GetTextData(text, dataArray)
+        Return GetTextData(text, dataArray)
     End Function
 
 End Class
-End Namespace
