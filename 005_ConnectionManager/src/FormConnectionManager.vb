@@ -172,9 +172,7 @@ Public Class FormConnectionManager
         Me.ReadCommandLineArgs()
 
         ' AutoGenerateColumns is turned off before binding, so only the designer columns are
-        ' shown. The table gets its columns first: Mono's grid binds a column's DataPropertyName
-        ' only to table columns that exist when the grid is bound.
-        ConnectionConfiguration.OpenConfiguration(Nothing, Me.ConnectionStrings, Nothing)
+        ' shown.
         Me.TableConnections.DataSource = Me.ConnectionStrings
 
         For Each column As DataGridViewColumn In Me.TableConnections.Columns
@@ -402,8 +400,13 @@ Public Class FormConnectionManager
             End If
         End If
 
-        ' A failed open clears FileName, which also resets the title and the status bar.
+        ' A failed open clears FileName, which also resets the title and the status bar. The grid
+        ' is unbound while the table is refilled and then bound afresh: Mono's grid maps its
+        ' columns when bound, and its old binding adds rows of its own or hides the last one.
+        Me.TableConnections.DataSource = Nothing
         If Not ConnectionConfiguration.OpenConfiguration(Me.FileName, Me.ConnectionStrings, Me.ProtectionProviderName) Then Me.FileName = Nothing
+        Me.TableConnections.BindingContext = New BindingContext()
+        Me.TableConnections.DataSource = Me.ConnectionStrings
 
         ' This must run after OpenConfiguration has filled ProtectionProviderName, because this
         ' setter rebuilds the protection combo from both values.
@@ -460,7 +463,11 @@ Public Class FormConnectionManager
 
         ' Index 3 maps back to the provider the file had when opened.
         Dim providerName As String = GetProtectionProviderName(Me.ToolStripComboBoxProtection.SelectedIndex, Me.ProtectionProviderNameAtOpen)
+        ' Unbound while the save reloads the table (see OpenFile).
+        Me.TableConnections.DataSource = Nothing
         ConnectionConfiguration.SaveConfiguration(Me.FileName, Me.ConnectionStrings, providerName)
+        Me.TableConnections.BindingContext = New BindingContext()
+        Me.TableConnections.DataSource = Me.ConnectionStrings
         Me.ProtectionProviderName = providerName
 
     End Sub
@@ -479,7 +486,8 @@ Public Class FormConnectionManager
         Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnConnectionString.Index).Value = connectionString
         Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnEnable.Index).Value = True
 
-        If IsDBNull(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Then
+        ' Mono's grid gives Nothing, not DBNull, for the cells of the new row.
+        If GetCellStringValue(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Is Nothing Then
             Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value = _
                 ConnectionConfiguration.GetNewName(Me.ConnectionStrings, "Name", "New")
         End If
@@ -799,10 +807,11 @@ Public Class FormConnectionManager
         If Me.TableConnections.SelectedRows.Count <= 0 Then Exit Sub
 
         ' Rows are copied before they are removed. The placeholder row is never removed, so cell
-        ' (0, 0) still exists afterwards.
+        ' (0, 0) still exists afterwards. The table row is deleted (Mono's grid would remove a
+        ' bound row from itself only).
         FormConnectionManager.CopyToClipboard(Me.TableConnections)
         For Each row As DataGridViewRow In Me.TableConnections.SelectedRows
-            If Not row.IsNewRow Then Me.TableConnections.Rows.Remove(row)
+            If Not row.IsNewRow Then CType(row.DataBoundItem, DataRowView).Delete()
         Next row
         Me.TableConnections.ClearSelection()
         Me.TableConnections(0, 0).Selected = True
@@ -914,13 +923,15 @@ Public Class FormConnectionManager
                 table(topLeftCell.ColumnIndex + j, topLeftCell.RowIndex + i).Value = clipboardData(i)(j)
             Next
             ' Each pasted row gets a name from GetNewName: "New" as the base when the name is
-            ' empty, otherwise the pasted name.
-            If IsDBNull(table(Me.ColumnName.Index, topLeftCell.RowIndex + i).Value) Then
+            ' empty, otherwise the pasted name. The name is read from the row's data, as Mono's
+            ' grid gives no cell values for the new row.
+            Dim rowView As DataRowView = CType(table.Rows(topLeftCell.RowIndex + i).DataBoundItem, DataRowView)
+            If IsDBNull(rowView("Name")) Then
                 table(Me.ColumnName.Index, topLeftCell.RowIndex + i).Value = _
                     ConnectionConfiguration.GetNewName(connectionTable, "Name", "New")
             Else
                 table(Me.ColumnName.Index, topLeftCell.RowIndex + i).Value = _
-                    ConnectionConfiguration.GetNewName(connectionTable, "Name", CStr(table(Me.ColumnName.Index, topLeftCell.RowIndex + i).Value))
+                    ConnectionConfiguration.GetNewName(connectionTable, "Name", CStr(rowView("Name")))
             End If
         Next
 

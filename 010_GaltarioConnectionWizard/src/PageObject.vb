@@ -398,6 +398,8 @@ Public Class PageObject
 
             CustomObjectInfo.ObjectType.TypeName = DetectObjectType(CustomObjectInfo.ObjectCode)
 
+            ' Mono keeps the old row selected too, though MultiSelect is off.
+            TableObjects.ClearSelection()
             TableObjects.Rows(TableObjects.Rows.Count() - 1).Selected = True
             MakeSelectedRowVisible()
         End Using

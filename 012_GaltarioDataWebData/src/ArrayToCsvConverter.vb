@@ -7,6 +7,44 @@ Public Class ArrayToCsvConverter
     Public Property SkipRowNum As Boolean
     Public Property AddHeader As String
     Public Property AddData As String
+    ''' <summary>True leaves out the header row.</summary>
+    Public Property SkipHeaderOutput As Boolean
+
+    ''' <summary>False leaves out a leading "_RowNum" column (SkipRowNum the other way round).</summary>
+    Public Property AddRowNumber As Boolean
+        Get
+            Return Not SkipRowNum
+        End Get
+        Set(value As Boolean)
+            SkipRowNum = Not value
+        End Set
+    End Property
+
+    ''' <summary>A loaded array (first index the column, header in row 0); columns Nothing writes all columns.</summary>
+    Public Function ConvertTransposedArrayToCsv(ByVal dataArray As Object(,), ByVal columns As IList(Of String)) As String
+        If columns IsNot Nothing Then
+            Dim kept = Enumerable.Range(0, dataArray.GetLength(0)).Where(Function(i) i = 0 AndAlso CStr(dataArray(0, 0)) = "_RowNum" OrElse columns.Contains(CStr(dataArray(i, 0)))).ToArray()
+            Dim selected(kept.Length - 1, dataArray.GetLength(1) - 1) As Object
+            For i = 0 To kept.Length - 1
+                For j = 0 To dataArray.GetLength(1) - 1
+                    selected(i, j) = dataArray(kept(i), j)
+                Next
+            Next
+            dataArray = selected
+        End If
+        Return ConvertArrayToCsv(dataArray)
+    End Function
+
+    ''' <summary>A worksheet's array (1-based, first index the row, header in row 1); columns Nothing writes all columns.</summary>
+    Public Function ConvertArrayToCsv(ByVal dataArray As Object(,), ByVal columns As IList(Of String)) As String
+        Dim transposed(dataArray.GetLength(1) - 1, dataArray.GetLength(0) - 1) As Object
+        For i = 0 To dataArray.GetLength(0) - 1
+            For j = 0 To dataArray.GetLength(1) - 1
+                transposed(j, i) = dataArray(dataArray.GetLowerBound(0) + i, dataArray.GetLowerBound(1) + j)
+            Next
+        Next
+        Return ConvertTransposedArrayToCsv(transposed, columns)
+    End Function
 
     Public Function ConvertArrayToCsv(ByVal dataArray As Object(,)) As String
         ' A table without rows gives Nothing, not an empty string. The first index is the column
@@ -36,7 +74,7 @@ Public Class ArrayToCsvConverter
         Next
 
         'write header
-        If hasFirstRow Then
+        If hasFirstRow AndAlso Not SkipHeaderOutput Then
             'write RowNum Header if needed
             If hasRowNum Then
                 sb.Append(dataArray(0, 0))

@@ -255,7 +255,8 @@ Public NotInheritable Class ConnectionConfiguration
 
         names = New HashSet(Of String)()
         For Each row As DataRow In dt.Rows
-            If Not (IsDBNull(row(columnName))) Then
+            ' Rows deleted since the load (e.g. cut) stay in the table until the save.
+            If row.RowState <> DataRowState.Deleted AndAlso Not (IsDBNull(row(columnName))) Then
                 names.Add(CStr(row(columnName)))
             End If
         Next

@@ -16,12 +16,27 @@ Friend NotInheritable Class Ui
     Private ReadOnly Running As New HashSet(Of Form)
     Private WithEvents Closer As New Timer With {.Interval = 50}
 
-    Friend Sub New()
+    ''' <summary>Shows the window and opens the file (if given) through File, Open.</summary>
+    Friend Sub New(Optional file As String = Nothing)
         Closer.Start()
         Form.Show()
         Pump()
         Messages.Clear() ' the test runner's first argument was opened as the command line's file
+        If file Is Nothing Then Return
+        FilePaths.Enqueue(file)
+        Click(Form.MenuItemFileOpen)
     End Sub
+
+    ''' <summary>A new .config in the temp folder with the given add elements in its two sections.</summary>
+    Friend Shared Function ConfigFile(name As String, enabled As String, disabled As String) As String
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "connmgr-tests")
+        IO.Directory.CreateDirectory(dir)
+        Dim file = IO.Path.Combine(dir, name)
+        IO.File.WriteAllText(file, "<?xml version=""1.0"" encoding=""utf-8""?><configuration><configSections><section name=""disabledConnectionStrings"" " &
+            "type=""System.Configuration.ConnectionStringsSection, System.Configuration, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a"" /></configSections>" &
+            "<connectionStrings>" & enabled & "</connectionStrings><disabledConnectionStrings>" & disabled & "</disabledConnectionStrings></configuration>")
+        Return file
+    End Function
 
     Friend Shared Sub Pump()
         For i As Integer = 1 To 10
@@ -32,6 +47,11 @@ Friend NotInheritable Class Ui
     Friend Sub Click(item As ToolStripItem)
         item.PerformClick()
         Pump()
+    End Sub
+
+    Friend Sub Dbg(t As String)
+        Dim cm = CType(Grid.BindingContext(Grid.DataSource), CurrencyManager)
+        Console.WriteLine("DBG " & t & " msgs=" & String.Join("/", Messages) & " grid=" & Grid.Rows.Count & " new=" & Grid.NewRowIndex & " view=" & cm.Count & " pos=" & cm.Position & " sel=" & Grid.SelectedRows.Count & " " & String.Join(";", Rows()) & " dt=" & String.Join(";", Form.ConnectionStrings.Rows.Cast(Of DataRow).Select(Function(r) r.RowState.ToString() & If(r.RowState = DataRowState.Deleted, "", ":" & CStr(r(2)) & ":" & CStr(r(1))))))
     End Sub
 
     Friend Function Grid() As DataGridView
@@ -49,6 +69,7 @@ Friend NotInheritable Class Ui
         Dim g = Grid()
         g.CurrentCell = g(column.Index, rowIndex)
         If TypeOf column Is DataGridViewCheckBoxColumn Then
+            g.BeginEdit(False)
             DirectCast(g.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
             g.NotifyCurrentCellDirty(True)
         Else
@@ -76,7 +97,7 @@ Friend NotInheritable Class Ui
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse f Is Form OrElse Running.Contains(f) Then Continue For
             If f.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f))) : Console.WriteLine("MSGSTACK " & Environment.StackTrace)
                 Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
                 f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.No, DialogResult.OK))
             ElseIf f.GetType().Name = "DialogForm" Then

@@ -60,6 +60,7 @@ Friend NotInheritable Class Wizard
         Assert.True(combo.SelectedIndex >= 0, $"{item} is not in {combo.Name}: {String.Join(" | ", Messages)}")
         Raise(combo, "OnSelectionChangeCommitted")
         Raise(combo, "OnDropDownClosed")
+        Form.ValidateChildren()
         Pump()
     End Sub
 

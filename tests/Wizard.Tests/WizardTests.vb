@@ -21,7 +21,8 @@ Public Class WizardTests
         w.Type(pc.ComboBoxServer, "127.0.0.1")
         w.Type(pc.TextBoxUserName, "test")
         w.Type(pc.TextBoxPassword, password)
-        w.Pick(pc.ComboBoxDatabase, "testdb")
+        ' With a wrong password the database list stays empty.
+        If password = "test" Then w.Pick(pc.ComboBoxDatabase, "testdb")
         w.Click(pc.ButtonTestConnection)
     End Sub
 
@@ -47,7 +48,6 @@ Public Class WizardTests
                 Assert.Equal({"Test connection succeeded."}, w.Messages)
                 w.NextPage()
                 Dim po = w.Page(Of PageObject)()
-                Assert.True(False, $"DEBUG ql={po.QueryListInfoList.Count} sel={po.ComboBoxQueryList.SelectedValue} objs={w.Form.ConnectionData.ObjectInfoList.Count} rows={po.TableObjects.Rows.Count} {String.Join(" | ", w.Messages)}")
                 po.TextBoxFilterName.Text = "wzc_ord"
                 Wizard.Pump()
                 Assert.Equal({"wzc_orders"}, Names(po.TableObjects, po.ColumnObjectName))
@@ -112,11 +112,11 @@ Public Class WizardTests
         Try
             Using w As New Wizard(ConnectDialogMode.ConfigureHttpQuery)
                 Dim pw = w.Page(Of PageConnectWeb)()
-                pw.ComboBoxUrl.Text = $"http://127.0.0.1:{port}/missing.csv"
+                w.Type(pw.ComboBoxUrl, $"http://127.0.0.1:{port}/missing.csv")
                 w.Click(pw.ButtonTestWebConnection)
                 Assert.False(w.Form.ButtonFinish.Enabled)
                 Assert.DoesNotContain("Test connection succeeded.", w.Messages)
-                pw.ComboBoxUrl.Text = $"http://127.0.0.1:{port}/data.csv"
+                w.Type(pw.ComboBoxUrl, $"http://127.0.0.1:{port}/data.csv")
                 w.Click(pw.ButtonTestWebConnection)
                 Assert.Equal("Test connection succeeded.", w.Messages.Last())
                 w.Finish()
@@ -148,14 +148,16 @@ Public Class WizardTests
             w.Page(Of PageDesign)()
             Assert.All(w.Form.ConnectionData.ColumnInfoList, Sub(c) Assert.False(String.IsNullOrEmpty(c.DbDataType)))
             w.NextPage()
-            Assert.Equal("wzp_items", w.Page(Of PageNames)().ComboBoxTableName.Text)
+            Dim pn = w.Page(Of PageNames)()
+            w.Pick(pn.ComboBoxTableSchema, If(server = "MySql", "testdb", "public"))
+            Assert.Equal("wzp_items", pn.ComboBoxTableName.Text)
             w.NextPage()
             Dim ps = w.Page(Of PageSql)()
             Dim sql = w.Form.ConnectionData.SQL
             Assert.Contains("CREATE TABLE", sql, StringComparison.OrdinalIgnoreCase)
             Assert.Contains("'pear''s'", sql)
             w.Click(ps.ButtonExecuteSQL)
-            w.Page(Of PageSqlResults)()
+            Assert.True(w.Form.ButtonFinish.Enabled, sql & w.Page(Of PageSqlResults)().TextBoxSqlResult.Text)
             w.Finish()
         End Using
         Dim t = Query(server, "SELECT id, name, price FROM wzp_items ORDER BY id")

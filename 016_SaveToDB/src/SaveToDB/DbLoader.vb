@@ -12,7 +12,16 @@ Friend NotInheritable Class DbLoader
 
     Friend Shared Property ErrorDialogCaption As String = "SaveToDB Error"
 
-    Private Shared ReadOnly LoadedObjects As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>
+    ''' Object information as loaded from the database, kept per connection, query list and object.
+    ''' </summary>
+    Private Class CachedObject
+        Friend ReadOnly Info As New DbObjectInfo()
+        Friend ReadOnly Fields As New List(Of DbFieldInfo)
+        Friend ReadOnly Parameters As New List(Of DbParameterInfo)
+        Friend ReadOnly Handlers As New List(Of DbHandlerInfo)
+    End Class
+    Private Shared ReadOnly Cache As New Dictionary(Of String, CachedObject)(StringComparer.OrdinalIgnoreCase)
 
     Friend Shared ReadOnly Property LastStatus As DbExecuteStatus
         Get
@@ -31,7 +40,7 @@ Friend NotInheritable Class DbLoader
     End Sub
 
     Friend Shared Sub ClearCache()
-        LoadedObjects.Clear()
+        Cache.Clear()
     End Sub
 
     Private Shared Function GetLoader(ByVal connection As DbObjectConnection, ByVal dataLanguage As String) As DataLoader
@@ -50,36 +59,44 @@ Friend NotInheritable Class DbLoader
     ''' </summary>
     Friend Shared Function LoadObjectInformation(ByVal ci As DbConnectedObjectInfo) As Boolean
         If ci.ObjectType.IsDbObject Then
-            Dim loader As DataLoader = GetLoader(ci)
-            If Not LoadedObjects.Contains(ci.Connection.ServerDatabaseKey & "|" & ci.QueryList & "|" & ci.QueryObject) Then
-                If Not loader.LoadObjectInfo(ci.QueryList, ci.ObjectSchema, ci.ObjectName, ci) Then Return False
+            Dim key As String = ci.Connection.ServerDatabaseKey & "|" & ci.QueryList & "|" & ci.QueryObject
+            Dim cached As CachedObject = Nothing
+            If Not Cache.TryGetValue(key, cached) Then
+                cached = New CachedObject()
+                cached.Info.CopyFromObjectInfo(ci)
+                Dim loader As DataLoader = GetLoader(ci)
+                If Not loader.LoadObjectInfo(ci.QueryList, ci.ObjectSchema, ci.ObjectName, cached.Info) _
+                    OrElse Not loader.LoadFields(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, cached.Fields) _
+                    OrElse Not loader.LoadParameters(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, cached.Parameters) _
+                    OrElse Not loader.LoadHandlers(ci.ObjectSchema, ci.ObjectName, cached.Handlers) Then Return False
+                Cache(key) = cached
             End If
-            Dim fields As New List(Of DbFieldInfo)
-            If Not loader.LoadFields(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, fields) Then Return False
-            Dim parameters As New List(Of DbParameterInfo)
-            If Not loader.LoadParameters(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, parameters) Then Return False
-            Dim handlers As New List(Of DbHandlerInfo)
-            If Not loader.LoadHandlers(ci.ObjectSchema, ci.ObjectName, handlers) Then Return False
+            ci.CopyFromObjectInfo(cached.Info)
             ci.FieldsLoaded = True
             ci.ParametersLoaded = True
             ci.HandlersLoaded = True
             ci.Fields.Clear()
-            For Each field As DbFieldInfo In fields
-                field.ConnectionInfo = ci
-                ci.Fields.Add(field)
+            For Each field As DbFieldInfo In cached.Fields
+                Dim copy As New DbFieldInfo()
+                copy.CopyFrom(field)
+                copy.ConnectionInfo = ci
+                ci.Fields.Add(copy)
             Next
             ci.Parameters.Clear()
-            For Each parameter As DbParameterInfo In parameters
-                parameter.ConnectionInfo = ci
-                ci.Parameters.Add(parameter)
+            For Each parameter As DbParameterInfo In cached.Parameters
+                Dim copy As New DbParameterInfo()
+                copy.CopyFrom(parameter)
+                copy.ConnectionInfo = ci
+                ci.Parameters.Add(copy)
             Next
             ci.Handlers.Clear()
-            For Each handler As DbHandlerInfo In handlers
-                handler.ConnectionInfo = ci
-                ci.Handlers.Add(handler)
+            For Each handler As DbHandlerInfo In cached.Handlers
+                Dim copy As New DbHandlerInfo()
+                copy.CopyFrom(handler)
+                copy.ConnectionInfo = ci
+                ci.Handlers.Add(copy)
             Next
             ci.HasLoadedMetaData = True
-            LoadedObjects.Add(ci.Connection.ServerDatabaseKey & "|" & ci.QueryList & "|" & ci.QueryObject)
             DbSaver.SaveFields(ci.Workbook, ci.Connection, ci.ObjectSchema, ci.ObjectName, ci.Fields)
             DbSaver.SaveParameters(ci.Workbook, ci.Connection, ci.ObjectSchema, ci.ObjectName, ci.Parameters)
             ci.SaveHandlers()

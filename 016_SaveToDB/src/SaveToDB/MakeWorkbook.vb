@@ -77,7 +77,7 @@ Public NotInheritable Class MakeWorkbook
                     If DbLoader.LoadObjectInformation(objectInfo) Then
                     Else
                         DbLoader.ShowLastMessage()
-                        If DbLoader.LastStatus = DbExecuteStatus.ServerNotFound Then
+                        If DbLoader.LastStatus = DbExecuteStatus.ServerNotFound OrElse DbLoader.LastStatus = DbExecuteStatus.DatabaseNotFound OrElse DbLoader.LastStatus = DbExecuteStatus.LoginNotFound Then
                             Continue For
                         End If
                         Return

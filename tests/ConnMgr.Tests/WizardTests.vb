@@ -1,0 +1,62 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ConnectionManager
+
+''' <summary>The "..." button of a row: the connection wizard against the local MariaDB, PostgreSQL and a SQLite file.</summary>
+Public Class WizardTests
+
+    ''' <summary>Clicks the "..." cell of the new row as the grid raises it for a mouse click.</summary>
+    Private Shared Sub ClickChange(ui As Ui)
+        Dim g = ui.Grid()
+        ui.SelectRows(0)
+        g.CurrentCell = g(ui.Form.ColumnChange.Index, g.NewRowIndex) ' from row 0: Mono's grid fails when entering it from the last row
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(ui.Form.ColumnChange.Index, g.NewRowIndex)})
+        Ui.Pump()
+    End Sub
+
+    <Theory, InlineData("MySql.Data.MySqlClient"), InlineData("Npgsql"), InlineData("System.Data.SQLite")>
+    Public Sub Wizard_TestsTheConnection_TheRowHoldsTheNewConnectionString(providerName As String)
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "connmgr-tests", "wizard.sqlite")
+        Dim tested As New List(Of String)
+        Using ui As New Ui(Ui.ConfigFile("wizard.config", "<add name=""Main"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""Other"" connectionString=""Host=b"" providerName=""Npgsql"" />", ""))
+            ui.Dialogs.Enqueue(
+                Sub(f)
+                    Dim w = DirectCast(f, FormConnect)
+                    Dim pp = DirectCast(w.SelectedPage, PageProvider)
+                    Dim i = pp.ProviderList.ToList().FindIndex(Function(p) p.Provider.ProviderName = providerName)
+                    Assert.True(i >= 0, providerName & " is not listed")
+                    pp.TableProviders.ClearSelection()
+                    pp.TableProviders.Rows(i).Selected = True
+                    Ui.Pump()
+                    w.ButtonNext.PerformClick()
+                    Ui.Pump()
+                    Dim pc = DirectCast(w.SelectedPage, PageConnectDB)
+                    If providerName = "System.Data.SQLite" Then
+                        pc.TextBoxFileName.Text = file
+                    Else
+                        pc.ComboBoxServer.Text = "127.0.0.1"
+                        pc.TextBoxUserName.Text = "test"
+                        pc.ComboBoxDatabase.Text = "testdb"
+                        pc.TextBoxPassword.Text = "wrong"
+                        pc.ButtonTestConnection.PerformClick()
+                        Ui.Pump()
+                        tested.AddRange(ui.Messages) : ui.Messages.Clear()
+                        pc.TextBoxPassword.Text = "test"
+                    End If
+                    pc.ButtonTestConnection.PerformClick()
+                    Ui.Pump()
+                    tested.AddRange(ui.Messages) : ui.Messages.Clear()
+                    w.ButtonFinish.PerformClick()
+                End Sub)
+            ClickChange(ui)
+            Assert.Empty(ui.Dialogs)
+            Dim row = ui.Rows().Last()
+            Assert.StartsWith("True|New|" & providerName & "|", row)
+            Assert.Contains(If(providerName = "System.Data.SQLite", file, "testdb"), row)
+            If providerName <> "System.Data.SQLite" Then Assert.Contains("Password=test", row)
+        End Using
+        Assert.Equal("Test connection succeeded.", tested.Last())
+        If providerName <> "System.Data.SQLite" Then Assert.Equal(2, tested.Count) : Assert.NotEqual(tested(1), tested(0))
+    End Sub
+
+End Class
