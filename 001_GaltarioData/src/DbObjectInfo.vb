@@ -12,7 +12,14 @@ End Interface
 Public Class DbQueryListInfo : Implements IDbQueryListInfo
     Public Property ObjectSchema As String Implements IDbQueryListInfo.ObjectSchema
     Public Property ObjectName As String Implements IDbQueryListInfo.ObjectName
+    ''' <summary>The loaders fill schema and name; the query object is made of them.</summary>
     Public Property QueryObject As String Implements IDbQueryListInfo.QueryObject
+        Get
+            Return If(String.IsNullOrEmpty(ObjectSchema), ObjectName, ObjectSchema & "." & ObjectName)
+        End Get
+        Set(value As String)
+        End Set
+    End Property
     Public Property TranslatedName As String Implements IDbQueryListInfo.TranslatedName
     Public Property Version As String Implements IDbQueryListInfo.Version
 End Class

@@ -100,7 +100,13 @@ Friend NotInheritable Class DbProviderList
         Dim result As New Dictionary(Of String, String)
 
         Dim enumerator As New OleDbEnumerator
-        Dim sources = enumerator.GetElements()
+        Dim sources As DataTable
+        Try
+            sources = enumerator.GetElements()
+        Catch ex As NotImplementedException
+            ' Mono has no OLE DB: no OLE DB provider is listed.
+            Return result
+        End Try
         For Each row As DataRow In sources.Rows
             ' Assigning through the indexer keeps the last description when a name repeats,
             ' instead of throwing.

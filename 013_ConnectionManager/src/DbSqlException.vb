@@ -142,7 +142,8 @@ Friend NotInheritable Class DbSqlException
         Dim dbEx As DbException = DirectCast(ex, DbException)
         DbLastExecuteStatus.LastStatus = GetExecuteStatus(provider.ProviderType, dbEx.ErrorCode, dbEx.Message, IsConnectionOpening)
       ElseIf exceptionName = "Npgsql.NpgsqlException" OrElse exceptionName = "Npgsql.PostgresException" Then
-        Dim ErrorCode As Object = CallByName(ex, "Code", CallType.Get)
+        ' Only PostgresException (an error the server sent) has a Code; an NpgsqlException has none.
+        Dim ErrorCode As Object = If(exceptionName = "Npgsql.PostgresException", CallByName(ex, "Code", CallType.Get), Nothing)
         ' The code object is passed as is. The PostgreSQL branch reads it with CStr as a
         ' five-character SQLSTATE, while every other provider branch converts with CInt.
         DbLastExecuteStatus.LastStatus = GetExecuteStatus(provider.ProviderType, ErrorCode, ex.Message, IsConnectionOpening)

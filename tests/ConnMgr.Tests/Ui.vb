@@ -13,12 +13,16 @@ Friend NotInheritable Class Ui
     Friend ReadOnly Messages As New List(Of String)
     Friend ReadOnly FilePaths As New Queue(Of String)
     Friend ReadOnly Dialogs As New Queue(Of Action(Of Form))
+    ''' <summary>What the actions of Dialogs threw (the dialog is then closed).</summary>
+    Friend ReadOnly Errors As New List(Of Exception)
     Private ReadOnly Running As New HashSet(Of Form)
     Private WithEvents Closer As New Timer With {.Interval = 50}
+    Private WithEvents Driver As New Timer With {.Interval = 50}
 
     ''' <summary>Shows the window and opens the file (if given) through File, Open.</summary>
     Friend Sub New(Optional file As String = Nothing)
         Closer.Start()
+        Driver.Start()
         Form.Show()
         Pump()
         Messages.Clear() ' the test runner's first argument was opened as the command line's file
@@ -81,6 +85,25 @@ Friend NotInheritable Class Ui
         Pump()
     End Sub
 
+    ''' <summary>Types into a text box or combo box and leaves it, so its data binding takes the text.</summary>
+    Friend Shared Sub Type(control As Control, text As String)
+        control.Text = text
+        For Each b As Binding In control.DataBindings
+            If b.PropertyName = "Text" Then b.WriteValue()
+        Next
+        Pump()
+    End Sub
+
+    ''' <summary>Opens a combo box's list and picks the item (a drop-down list) or types the text.</summary>
+    Friend Shared Sub Pick(combo As ComboBox, text As String)
+        Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+        GetType(ComboBox).GetMethod("OnDropDown", flags).Invoke(combo, {EventArgs.Empty})
+        Pump()
+        If combo.DropDownStyle = ComboBoxStyle.DropDownList Then combo.SelectedIndex = combo.FindStringExact(text) Else combo.Text = text
+        GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", flags).Invoke(combo, {EventArgs.Empty})
+        Type(combo, combo.Text)
+    End Sub
+
     ''' <summary>Selects whole rows by their row headers.</summary>
     Friend Sub SelectRows(ParamArray indexes() As Integer)
         Dim g = Grid()
@@ -106,14 +129,22 @@ Friend NotInheritable Class Ui
                     GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog).Text = FilePaths.Dequeue()
                     DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
                 Next
-            ElseIf Dialogs.Count > 0 Then
-                Running.Add(f)
-                Try
-                    Dialogs.Dequeue()(f)
-                Finally
-                    Running.Remove(f)
-                End Try
             End If
+        Next
+    End Sub
+
+    ''' <summary>A second timer: its ticks go on (answering message boxes) while the first runs an action.</summary>
+    Private Sub Driver_Tick(sender As Object, e As EventArgs) Handles Driver.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse f Is Form OrElse Running.Contains(f) OrElse Dialogs.Count = 0 OrElse {"MessageBoxForm", "DialogForm"}.Contains(f.GetType().Name) Then Continue For
+            Running.Add(f)
+            Try
+                Dialogs.Dequeue()(f)
+                If f.Visible Then Throw New InvalidOperationException(f.Text & " stayed open: " & String.Join(" | ", Messages))
+            Catch ex As Exception
+                Errors.Add(ex)
+                f.Close()
+            End Try
         Next
     End Sub
 
@@ -121,6 +152,7 @@ Friend NotInheritable Class Ui
         Form.Close()
         Pump()
         Closer.Stop()
+        Driver.Stop()
         Form.Dispose()
         FormConnectionManager.DisplayLanguage = "en-US"
     End Sub

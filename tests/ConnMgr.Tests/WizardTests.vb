@@ -32,23 +32,25 @@ Public Class WizardTests
                     Ui.Pump()
                     Dim pc = DirectCast(w.SelectedPage, PageConnectDB)
                     If providerName = "System.Data.SQLite" Then
-                        pc.TextBoxFileName.Text = file
+                        Ui.Type(pc.TextBoxFileName, file)
                     Else
-                        pc.ComboBoxServer.Text = "127.0.0.1"
-                        pc.TextBoxUserName.Text = "test"
-                        pc.ComboBoxDatabase.Text = "testdb"
-                        pc.TextBoxPassword.Text = "wrong"
+                        Ui.Type(pc.ComboBoxServer, "127.0.0.1")
+                        Ui.Type(pc.TextBoxUserName, "test")
+                        Ui.Type(pc.TextBoxPassword, "wrong")
                         pc.ButtonTestConnection.PerformClick()
                         Ui.Pump()
                         tested.AddRange(ui.Messages) : ui.Messages.Clear()
-                        pc.TextBoxPassword.Text = "test"
+                        Ui.Type(pc.TextBoxPassword, "test")
                     End If
                     pc.ButtonTestConnection.PerformClick()
                     Ui.Pump()
                     tested.AddRange(ui.Messages) : ui.Messages.Clear()
+                    If providerName <> "System.Data.SQLite" Then Ui.Pick(pc.ComboBoxDatabase, "testdb")
+                    Console.WriteLine("WDBG tested=" & String.Join(" // ", tested) & " cs=" & w.ConnectionData.Connection.DatabaseConnectionString)
                     w.ButtonFinish.PerformClick()
                 End Sub)
             ClickChange(ui)
+            If ui.Errors.Count > 0 Then Throw New AggregateException(ui.Errors)
             Assert.Empty(ui.Dialogs)
             Dim row = ui.Rows().Last()
             Assert.StartsWith("True|New|" & providerName & "|", row)

@@ -93,6 +93,10 @@ Friend NotInheritable Class Wizard
             ElseIf TypeOf f Is FormSqlEditor AndAlso f.Visible Then
                 DirectCast(f, FormSqlEditor).TextBoxSQL.Text = EditorSql
                 DirectCast(f, FormSqlEditor).ButtonOK.PerformClick()
+            ElseIf f IsNot Form AndAlso f.Modal Then
+                ' Any other dialog (an unhandled exception, say) is recorded and closed.
+                Messages.Add(f.GetType().Name & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                f.Close()
             End If
         Next
     End Sub

@@ -30,11 +30,11 @@ Public Class WizardTests
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(column.Index).Value)).ToArray()
     End Function
 
-    Private Shared Function Table(server As String, prefix As String) As Action(Of DbConnectionData)
+    Private Shared Function Table(server As String, name As String) As Action(Of DbConnectionData)
         Return Sub(cd)
                    cd.Connection.ExcelConnectionString = ExcelConnectionString(server)
                    cd.ObjectInfo.ObjectSchema = If(server = "MySql", "testdb", "public")
-                   cd.ObjectInfo.ObjectName = prefix
+                   cd.ObjectInfo.ObjectName = name
                    cd.ObjectInfo.ObjectType.TypeName = "TABLE"
                End Sub
     End Function
@@ -90,6 +90,15 @@ Public Class WizardTests
         End Using
     End Sub
 
+    ''' <summary>The user waits until the page has looked the typed URL up (its label hides).</summary>
+    Private Shared Sub WaitForDiscovery(pw As PageConnectWeb)
+        Dim limit = Now.AddSeconds(30)
+        Do While pw.LabelDiscovering.Visible AndAlso Now < limit
+            Threading.Thread.Sleep(20)
+            Wizard.Pump()
+        Loop
+    End Sub
+
     <Fact>
     Public Sub ConfigureHttpQuery_TestsTheUrlOnALocalService()
         Dim listener As New HttpListener()
@@ -113,10 +122,12 @@ Public Class WizardTests
             Using w As New Wizard(ConnectDialogMode.ConfigureHttpQuery)
                 Dim pw = w.Page(Of PageConnectWeb)()
                 w.Type(pw.ComboBoxUrl, $"http://127.0.0.1:{port}/missing.csv")
+                WaitForDiscovery(pw)
                 w.Click(pw.ButtonTestWebConnection)
                 Assert.False(w.Form.ButtonFinish.Enabled)
                 Assert.DoesNotContain("Test connection succeeded.", w.Messages)
                 w.Type(pw.ComboBoxUrl, $"http://127.0.0.1:{port}/data.csv")
+                WaitForDiscovery(pw)
                 w.Click(pw.ButtonTestWebConnection)
                 Assert.Equal("Test connection succeeded.", w.Messages.Last())
                 w.Finish()
@@ -162,6 +173,29 @@ Public Class WizardTests
         End Using
         Dim t = Query(server, "SELECT id, name, price FROM wzp_items ORDER BY id")
         Assert.Equal({"1 apple 2.5", "2 pear's 3.25"}, t.Rows.Cast(Of DataRow)().Select(Function(r) $"{r(0)} {r(1)} {CDbl(r(2)).ToString(Globalization.CultureInfo.InvariantCulture)}"))
+    End Sub
+
+    <Fact>
+    Public Sub PublishColumns_TypesNamesAndKeysFollowTheRules()
+        Dim cd As New DbConnectionData()
+        cd.ColumnInfoList.Add(New DbPublishColumnInfo With {.FieldName = "id", .ExcelColumnName = "id", .ExcelDataType = DbExcelType.IntegerType, .ExcelMaxLength = 2})
+        cd.ColumnInfoList.Add(New DbPublishColumnInfo With {.FieldName = "Price", .ExcelColumnName = "Price", .ExcelDataType = DbExcelType.DoubleType, .ExcelMaxLength = 7, .ExcelMaxScale = 2, .DbDataType = "decimal (10,2)"})
+        Assert.Equal({"integer (2)", "double (7,2)", "", "datetime with timezone", "formula"},
+                     {cd.ColumnInfoList(0).ExcelType, cd.ColumnInfoList(1).ExcelType, New DbPublishColumnInfo().ExcelType,
+                      New DbPublishColumnInfo With {.ExcelDataType = DbExcelType.DateTimeOffsetType}.ExcelType,
+                      New DbPublishColumnInfo With {.ExcelDataType = DbExcelType.DateTimeOffsetType, .IsFormula = True}.ExcelType})
+        ' The create-table field: only " (" cuts the size off; the base type cuts at any "(".
+        Dim field As IDbCreateTableFieldInfo = cd.ColumnInfoList(1)
+        Assert.Equal({"Price", "decimal", "decimal"}, {field.FieldName, field.DataType, cd.ColumnInfoList(1).BaseDbDataType})
+        cd.ColumnInfoList(1).DbDataType = "decimal(10,2)"
+        Assert.Equal({"decimal(10,2)", "decimal"}, {field.DataType, cd.ColumnInfoList(1).BaseDbDataType})
+        ' Setting the server gives the first column the server's first key type and keeps a type the server offers.
+        cd.PublishData.Server = DbProviders.GetProvider("MySql.Data.MySqlClient").Server
+        Assert.Equal({"smallint (2)", "decimal(10,2)"}, cd.ColumnInfoList.Select(Function(c) c.DbDataType))
+        Assert.Equal({"OrderDate", "Field", "price2", "Price"},
+                     {cd.PublishData.GetStrongName("Order Date!", 5), cd.PublishData.GetStrongName("!?", 5),
+                      cd.PublishData.GetStrongName("price", 0), cd.PublishData.GetStrongName("Price", 1)})
+        Assert.StartsWith("The table does not contain primary keys.", cd.PublishData.GenerateSQL("testdb", "t", False, True))
     End Sub
 
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
@@ -279,7 +313,7 @@ Public Class WizardTests
         Using w As New Wizard(ConnectDialogMode.ConnectDB)
             Connect(w, server, "wrong")
             Assert.Single(w.Messages)
-            Assert.NotEqual("Test connection succeeded.", w.Messages(0))
+            Assert.Contains(If(server = "MySql", "Access denied", "password authentication failed"), w.Messages(0))
             Assert.False(w.Form.ButtonNext.Enabled)
             w.Click(w.Form.ButtonNext)
             w.Page(Of PageConnectDB)()
