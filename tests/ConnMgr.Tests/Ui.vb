@@ -117,12 +117,16 @@ Friend NotInheritable Class Ui
 
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Console.WriteLine("TICK " & String.Join(",", Application.OpenForms.Cast(Of Form)().Select(Function(x) x.GetType().Name & ":" & x.Visible & ":" & x.Text)))
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse f Is Form OrElse Running.Contains(f) Then Continue For
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f))) : Console.WriteLine("MSGSTACK " & Environment.StackTrace)
                 Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
                 f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.No, DialogResult.OK))
+            ElseIf TypeOf f Is ThreadExceptionDialog Then
+                Errors.Add(New Exception(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text))))
+                f.DialogResult = DialogResult.Abort
             ElseIf f.GetType().Name = "DialogForm" Then
                 For Each dialog As FileDialog In {Form.OpenFileDialog1, Form.SaveFileDialog1}
                     If dialog.GetType().GetField("form", flags).GetValue(dialog) IsNot f OrElse FilePaths.Count = 0 Then Continue For
