@@ -60,16 +60,3 @@ Public Interface IConnectionWizardHelper
   Function GetUrlList() As String()
 
 End Interface
-
-''' <summary>
-''' Defines the method to find a database name and a database list.  Each different object returns a
-''' specific implementation.
-''' </summary>
-Friend Interface IDbServerQueries
-  ''' <summary>
-  ''' The interface is Friend, so only types in this assembly can implement or call these members.
-  ''' </summary>
-  Function GetDatabaseName() As String
-  Function GetDatabases() As String
-
-End Interface

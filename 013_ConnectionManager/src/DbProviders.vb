@@ -315,7 +315,9 @@ Public NotInheritable Class DbProviders
             providerClassType = DbProviderClassType.Net
             providerType = DbProviderType.PostgreSqlNet
             serverType = DbServerType.PostgreSQL
-        ElseIf String.Equals(providerName, "System.Data.SQLite", StringComparison.OrdinalIgnoreCase) Then
+        ElseIf String.Equals(providerName, "System.Data.SQLite", StringComparison.OrdinalIgnoreCase) _
+                OrElse connectionString.IndexOf("System.Data.SQLite", StringComparison.OrdinalIgnoreCase) >= 0 Then
+            providerName = "System.Data.SQLite"
             providerClassType = DbProviderClassType.Net
             providerType = DbProviderType.SQLiteNet
             serverType = DbServerType.SQLite

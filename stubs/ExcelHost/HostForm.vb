@@ -108,10 +108,10 @@ Friend NotInheritable Class HostForm
         End If
     End Sub
 
-    ''' <summary>An edit goes through Range.Value, which raises SheetChange.</summary>
+    ''' <summary>An edit goes through Range.Enter (Range.Value, which raises SheetChange).</summary>
     Private Sub Grid_CellValuePushed(sender As Object, e As DataGridViewCellValueEventArgs)
         Try
-            CellAt(e.RowIndex, e.ColumnIndex).Value = If(e.Value Is Nothing, "", CStr(e.Value))
+            CellAt(e.RowIndex, e.ColumnIndex).Enter(If(e.Value Is Nothing, "", CStr(e.Value)))
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Excel host")
         End Try

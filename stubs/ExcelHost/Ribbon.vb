@@ -114,7 +114,7 @@ Friend NotInheritable Class RibbonHost
         If gc IsNot Nothing Then
             Dim n = CInt(If(Invoke(gc, c), 0))
             For i = 0 To n - 1
-                Dim lbl = If(Attr(e, "getItemLabel") IsNot Nothing, CStr(Invoke(Attr(e, "getItemLabel"), c, i)), "")
+                Dim lbl = If(Attr(e, "getItemLabel") IsNot Nothing, If(CStr(Invoke(Attr(e, "getItemLabel"), c, i)), ""), "")
                 Dim id = If(Attr(e, "getItemID") IsNot Nothing, CStr(Invoke(Attr(e, "getItemID"), c, i)), i.ToString())
                 l.Add(Tuple.Create(id, lbl))
             Next

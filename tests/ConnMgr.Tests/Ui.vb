@@ -31,6 +31,13 @@ Friend NotInheritable Class Ui
         Click(Form.MenuItemFileOpen)
     End Sub
 
+    ''' <summary>The file's entries as "section|name|providerName|connectionString".</summary>
+    Friend Shared Function Entries(file As String) As String()
+        Return Xml.Linq.XDocument.Load(file).Root.Elements().Where(Function(s) s.Name.LocalName.EndsWith("onnectionStrings")).
+            SelectMany(Function(s) s.Elements("add").Select(Function(a) String.Join("|", s.Name.LocalName, a.@name, a.@providerName, a.@connectionString))).
+            OrderBy(Function(x) x).ToArray()
+    End Function
+
     ''' <summary>A new .config in the temp folder with the given add elements in its two sections.</summary>
     Friend Shared Function ConfigFile(name As String, enabled As String, disabled As String) As String
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "connmgr-tests")
@@ -51,11 +58,6 @@ Friend NotInheritable Class Ui
     Friend Sub Click(item As ToolStripItem)
         item.PerformClick()
         Pump()
-    End Sub
-
-    Friend Sub Dbg(t As String)
-        Dim cm = CType(Grid.BindingContext(Grid.DataSource), CurrencyManager)
-        Console.WriteLine("DBG " & t & " msgs=" & String.Join("/", Messages) & " grid=" & Grid.Rows.Count & " new=" & Grid.NewRowIndex & " view=" & cm.Count & " pos=" & cm.Position & " sel=" & Grid.SelectedRows.Count & " " & String.Join(";", Rows()) & " dt=" & String.Join(";", Form.ConnectionStrings.Rows.Cast(Of DataRow).Select(Function(r) r.RowState.ToString() & If(r.RowState = DataRowState.Deleted, "", ":" & CStr(r(2)) & ":" & CStr(r(1))))))
     End Sub
 
     Friend Function Grid() As DataGridView
@@ -117,11 +119,10 @@ Friend NotInheritable Class Ui
 
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Console.WriteLine("TICK " & String.Join(",", Application.OpenForms.Cast(Of Form)().Select(Function(x) x.GetType().Name & ":" & x.Visible & ":" & x.Text)))
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse f Is Form OrElse Running.Contains(f) Then Continue For
             If f.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f))) : Console.WriteLine("MSGSTACK " & Environment.StackTrace)
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
                 Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
                 f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.No, DialogResult.OK))
             ElseIf TypeOf f Is ThreadExceptionDialog Then

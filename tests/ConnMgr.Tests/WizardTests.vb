@@ -46,7 +46,6 @@ Public Class WizardTests
                     Ui.Pump()
                     tested.AddRange(ui.Messages) : ui.Messages.Clear()
                     If providerName <> "System.Data.SQLite" Then Ui.Pick(pc.ComboBoxDatabase, "testdb")
-                    Console.WriteLine("WDBG tested=" & String.Join(" // ", tested) & " cs=" & w.ConnectionData.Connection.DatabaseConnectionString)
                     w.ButtonFinish.PerformClick()
                 End Sub)
             ClickChange(ui)
@@ -58,7 +57,7 @@ Public Class WizardTests
             If providerName <> "System.Data.SQLite" Then Assert.Contains("Password=test", row)
         End Using
         Assert.Equal("Test connection succeeded.", tested.Last())
-        If providerName <> "System.Data.SQLite" Then Assert.Equal(2, tested.Count) : Assert.NotEqual(tested(1), tested(0))
+        If providerName <> "System.Data.SQLite" Then Assert.Equal(2, tested.Count) : Assert.NotEqual(tested(1), tested(0)) ' the wrong password fails
     End Sub
 
 End Class

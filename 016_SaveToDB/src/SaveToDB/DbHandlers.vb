@@ -24,6 +24,15 @@ Friend NotInheritable Class DbHandlers
     Private Shared Function ColumnName(ByVal dlo As DbListObject, ByVal cell As Excel.Range) As String
         Dim n As Integer = cell.Column - dlo.ListObject.Range.Column
         If n < 0 OrElse n >= dlo.ColumnNames.Count Then Return Nothing
+        Return FieldName(dlo, n)
+    End Function
+
+    ''' <summary>
+    ''' The database name of the column: a translated header gives its field.
+    ''' </summary>
+    Private Shared Function FieldName(ByVal dlo As DbListObject, ByVal n As Integer) As String
+        Dim field As String = Nothing
+        If dlo.HeaderTranslations.TryGetValue(dlo.ColumnNames(n), field) Then Return field
         Return dlo.ColumnNames(n)
     End Function
 
@@ -36,7 +45,7 @@ Friend NotInheritable Class DbHandlers
         If row < 1 OrElse row > dlo.ListObject.ListRows.Count Then Return values
         Dim data As Object(,) = DbListObject.GetRowValues(dlo.ListObject, row)
         For i As Integer = 1 To Math.Min(data.GetUpperBound(1), dlo.ColumnNames.Count)
-            values(dlo.ColumnNames(i - 1)) = data(1, i)
+            values(FieldName(dlo, i - 1)) = data(1, i)
         Next
         Return values
     End Function
@@ -58,6 +67,11 @@ Friend NotInheritable Class DbHandlers
         End If
         Dim ci As DbConnectedObjectInfo = h.HandlerConnectedObject
         If ci Is Nothing Then Return False
+        ' The handler object's fields and parameters come from the database on its first run.
+        If Not ci.HasLoadedMetaData AndAlso Not DbLoader.LoadObjectInformation(ci) Then
+            DbLoader.ShowLastMessage()
+            Return False
+        End If
         ci.SetCommandValues(values)
         If h.IsConfirmParameters AndAlso Not ci.EditParameters(False) Then Return False
         If Not force AndAlso h.EventType = DbHandlerInfo.DbEventType.SelectionChange AndAlso ci.CommandText = h.LastCommandText Then Return False

@@ -65,6 +65,10 @@ Friend NotInheritable Class DbLoader
                 cached = New CachedObject()
                 cached.Info.CopyFromObjectInfo(ci)
                 Dim loader As DataLoader = GetLoader(ci)
+                ' The framework's translation and value query objects, if any (their absence does not stop the load).
+                loader.LoadObjectTranslation()
+                loader.LoadColumnTranslation()
+                loader.LoadValueQueryObject()
                 If Not loader.LoadObjectInfo(ci.QueryList, ci.ObjectSchema, ci.ObjectName, cached.Info) _
                     OrElse Not loader.LoadFields(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, cached.Fields) _
                     OrElse Not loader.LoadParameters(ci.ObjectSchema, ci.ObjectName, ci.ObjectCode, ci.ObjectType, cached.Parameters) _
@@ -72,6 +76,12 @@ Friend NotInheritable Class DbLoader
                 Cache(key) = cached
             End If
             ci.CopyFromObjectInfo(cached.Info)
+            ' The loaders give one edit procedure type: each procedure set takes it, a routine given as SQL text
+            ' is code (as DbSaver.LoadDbListObjects reads workbooks without the three types).
+            For Each p In {Tuple.Create(ci.InsertProcedure, ci.InsertProcedureType), Tuple.Create(ci.UpdateProcedure, ci.UpdateProcedureType), Tuple.Create(ci.DeleteProcedure, ci.DeleteProcedureType)}
+                p.Item2.TypeName = If(String.IsNullOrEmpty(p.Item1), Nothing, ci.EditProcedureType)
+                If p.Item2.IsDbRoutine AndAlso DbSqlParser.IsSqlCode(p.Item1) Then p.Item2.TypeName = "CODE"
+            Next
             ci.FieldsLoaded = True
             ci.ParametersLoaded = True
             ci.HandlersLoaded = True

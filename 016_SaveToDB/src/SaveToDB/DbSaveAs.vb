@@ -395,7 +395,7 @@ Friend NotInheritable Class DbSaveAs
                 End If
                 exportText = cvtCsv.Result
             Else
-                Dim values As Object(,) = Nothing
+                Dim values(0, 0) As Object
                 If Not DbLoader.LoadDataToArray(connectionInfo, values) Then
                     DbLoader.ShowLastMessage()
                     Return False

@@ -30,6 +30,9 @@ Friend NotInheritable Class DbValues
         If Not Lists.TryGetValue(Key(ci, field), list) Then
             list = New ValueList() With {.ConnectionInfo = ci, .Field = field}
             DbSaver.LoadValues(ci, field, list.DefaultValue, list.Values)
+            ' A column whose values were never loaded holds the single empty entry that FormParameters
+            ' takes for "not loaded yet".
+            If list.Values.Count = 0 AndAlso field.IsField Then list.Values.Add(New KeyValuePair(Of String, Object)(String.Empty, Nothing))
             Lists.Add(Key(ci, field), list)
         End If
         Return list
@@ -47,7 +50,7 @@ Friend NotInheritable Class DbValues
     End Sub
 
     Friend Shared Function HasValues(ByVal ci As DbConnectedObjectInfo, ByVal field As DbFieldBaseInfo) As Boolean
-        If Lists.ContainsKey(Key(ci, field)) Then Return Lists(Key(ci, field)).Values.Count > 0
+        If Lists.ContainsKey(Key(ci, field)) Then Return Lists(Key(ci, field)).Values.Any(Function(v) v.Key <> String.Empty)
         Return DbSaver.HasValues(ci, field)
     End Function
 

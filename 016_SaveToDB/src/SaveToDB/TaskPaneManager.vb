@@ -196,8 +196,11 @@ Friend NotInheritable Class TaskPaneManager
     Friend Shared Sub ShowCellEditor(ByVal text As String)
         If Editor Is Nothing Then
             Editor = CreatePane(Globals.ThisAddIn.Application, "SaveToDB Editor")
-            Editor.CustomTaskPane.Height = SaveToDB.AppReg.DbRegistry.CellEditorHeight
-            Editor.CustomTaskPane.Width = SaveToDB.AppReg.DbRegistry.CellEditorWidth
+            ' The size kept is the floating editor's (TaskPaneControl); a docked pane takes only its width or height.
+            If Editor.CustomTaskPane.DockPosition = MsoCTPDockPosition.msoCTPDockPositionFloating Then
+                Editor.CustomTaskPane.Height = SaveToDB.AppReg.DbRegistry.CellEditorHeight
+                Editor.CustomTaskPane.Width = SaveToDB.AppReg.DbRegistry.CellEditorWidth
+            End If
         End If
         Editor.SetCellEditorText(text)
         Editor.CustomTaskPane.Visible = True

@@ -251,7 +251,7 @@ Partial Public NotInheritable Class ThisAddIn
             ' The property is passed ByRef, so VB copies the possibly replaced culture back into
             ' MyRibbon.AddInCultureInfo.
             LoadLanguage(MyRibbon.AddInCultureInfo)
-            DbRibbonUpdate.UpdateRibbonInfo()
+            DbRibbonUpdate.UpdateRibbonStartupInfo()
             TableViews.DvExcelEvents.DvRibbonUpdate.ReloadOptions()
         Catch ex As System.Exception
             ' Only the message is shown, and the remaining startup steps after the failing one are

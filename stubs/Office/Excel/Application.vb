@@ -345,9 +345,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>WorksheetFunction.Match: 1-based position of Arg1 in Arg2 (exact when Arg3 = 0); fails when not found.</summary>
+        ''' <summary>Application.Match: as WorksheetFunction.Match, but where nothing matches it returns the #N/A error value (as an Int32, the way COM hands it to .NET) instead of failing.</summary>
         Public Function Match(Arg1 As Object, Arg2 As Object, Optional Arg3 As Object = Nothing) As Object
-            Return WorksheetFunction.Match(Arg1, Arg2, Arg3)
+            Try
+                Return WorksheetFunction.Match(Arg1, Arg2, Arg3)
+            Catch ex As COMException
+                Return -2146826246 ' CVErr(xlErrNA)
+            End Try
         End Function
 
         Public Sub Quit()

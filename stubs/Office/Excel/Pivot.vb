@@ -143,9 +143,12 @@ Namespace Microsoft.Office.Interop.Excel
                 Dim f = FieldList.Find(Function(x) x.SourceName = n)
                 If f Is Nothing Then f = New PivotField(Me, n) : FieldList.Add(f)
                 Dim seen As New HashSet(Of String)(f.ItemList.Select(Function(i) i.Name))
+                ' Items no longer in the source stay (as Excel keeps them) with no records.
+                f.ItemList.ForEach(Sub(i) i.Records = 0)
                 For r = a.R1 + 1 To a.R2
                     Dim v = Convert.ToString(src.Worksheet.GetValue(r, c))
                     If seen.Add(v) Then f.ItemList.Add(New PivotItem(f, v))
+                    f.ItemList.Find(Function(i) i.Name = v).Records += 1
                 Next
             Next
         End Sub
@@ -455,7 +458,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
         Public ReadOnly Property IsCalculated As Boolean
+        Friend Records As Integer
+        ''' <summary>The source rows holding the item.</summary>
         Public ReadOnly Property RecordCount As Integer
+            Get
+                Return Records
+            End Get
+        End Property
         Public Property ShowDetail As Object = True
         ''' <summary>The last visible item of a field cannot be hidden.</summary>
         Public Property Visible As Boolean

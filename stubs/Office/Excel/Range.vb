@@ -20,7 +20,19 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Function XlUnion(a As Range, b As Range) As Range
             If a Is Nothing OrElse b Is Nothing Then Throw Fail()
             If a.Worksheet IsNot b.Worksheet Then Throw Fail()
-            Return New Range(a.Worksheet, a.Parts.Concat(b.Parts))
+            ' As Excel does, an area that continues the last one into a rectangle joins it (header row + data body is one area).
+            Dim parts = a.Parts.ToList()
+            For Each p In b.Parts
+                Dim l = parts(parts.Count - 1)
+                If l.C1 = p.C1 AndAlso l.C2 = p.C2 AndAlso l.R2 + 1 = p.R1 Then
+                    parts(parts.Count - 1) = New Area(l.R1, l.C1, p.R2, l.C2)
+                ElseIf l.R1 = p.R1 AndAlso l.R2 = p.R2 AndAlso l.C2 + 1 = p.C1 Then
+                    parts(parts.Count - 1) = New Area(l.R1, l.C1, l.R2, p.C2)
+                Else
+                    parts.Add(p)
+                End If
+            Next
+            Return New Range(a.Worksheet, parts)
         End Function
     End Module
 
@@ -319,17 +331,17 @@ Namespace Microsoft.Office.Interop.Excel
                     Case 1
                         If TypeOf RowIndex Is String Then
                             Dim p = CStr(RowIndex).Split(":"c)
-                            Return New Range(Sheet, a.R1 + CInt(p(0)) - 1, a.C1, a.R1 + CInt(p(p.Length - 1)) - 1, a.C2)
+                            Return New Range(Sheet, {New Area(a.R1 + CInt(p(0)) - 1, a.C1, a.R1 + CInt(p(p.Length - 1)) - 1, a.C2)}, 1)
                         End If
                         Dim i = CInt(RowIndex)
-                        Return New Range(Sheet, a.R1 + i - 1, a.C1, a.R1 + i - 1, a.C2)
+                        Return New Range(Sheet, {New Area(a.R1 + i - 1, a.C1, a.R1 + i - 1, a.C2)}, 1)
                     Case 2
                         If TypeOf RowIndex Is String Then
                             Dim p = CStr(RowIndex).Split(":"c)
-                            Return New Range(Sheet, a.R1, a.C1 + ColNum(p(0).Trim("$"c)) - 1, a.R2, a.C1 + ColNum(p(p.Length - 1).Trim("$"c)) - 1)
+                            Return New Range(Sheet, {New Area(a.R1, a.C1 + ColNum(p(0).Trim("$"c)) - 1, a.R2, a.C1 + ColNum(p(p.Length - 1).Trim("$"c)) - 1)}, 2)
                         End If
                         Dim i = CInt(RowIndex)
-                        Return New Range(Sheet, a.R1, a.C1 + i - 1, a.R2, a.C1 + i - 1)
+                        Return New Range(Sheet, {New Area(a.R1, a.C1 + i - 1, a.R2, a.C1 + i - 1)}, 2)
                 End Select
                 If Not Given(ColumnIndex) Then
                     If TypeOf RowIndex Is String Then Return Range(RowIndex)
@@ -549,6 +561,15 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>What typing into this cell does: in the row right below a table without a totals row the table first takes
+        ''' the row in (Excel's AutoCorrect "Include new rows and columns in table"), then Value is set.</summary>
+        Friend Sub Enter(value As Object)
+            Dim a = A0
+            Dim lo = Sheet.Tables.FirstOrDefault(Function(t) Not t.ShowTotals AndAlso t.Area.R2 + 1 = a.R1 AndAlso t.Area.C1 <= a.C1 AndAlso a.C1 <= t.Area.C2)
+            If lo IsNot Nothing AndAlso value IsNot Nothing AndAlso CStr(value) <> "" Then lo.Resize(New Range(Sheet, lo.Area.R1, lo.Area.C1, a.R1, lo.Area.C2))
+            Me.Value = value
+        End Sub
+
         Public Property Value2 As Object
             Get
                 Return Block(Function(r, c)
@@ -716,13 +737,21 @@ Namespace Microsoft.Office.Interop.Excel
             Return True
         End Function
 
+        ''' <summary>The rows and columns a copy takes: the areas of a multi-area range (visible cells) make one block, as in Excel.</summary>
+        Private Sub CopiedCells(ByRef rows As List(Of Integer), ByRef cols As List(Of Integer))
+            rows = Parts.SelectMany(Function(p) Enumerable.Range(p.R1, p.Rows)).Distinct().OrderBy(Function(r) r).ToList()
+            cols = Parts.SelectMany(Function(p) Enumerable.Range(p.C1, p.Cols)).Distinct().OrderBy(Function(c) c).ToList()
+        End Sub
+
         Private Sub PasteInto(dest As Range, valuesOnly As Boolean)
-            Dim a = A0, d0 = dest.Parts(0)
+            Dim d0 = dest.Parts(0)
+            Dim rows As List(Of Integer) = Nothing, cols As List(Of Integer) = Nothing
+            CopiedCells(rows, cols)
             Dim snapshot As New List(Of Tuple(Of Integer, Integer, CellData))
-            For r = a.R1 To a.R2
-                For c = a.C1 To a.C2
-                    Dim cd = Sheet.GetCell(r, c)
-                    snapshot.Add(Tuple.Create(r - a.R1, c - a.C1, cd?.Clone()))
+            For i = 0 To rows.Count - 1
+                For j = 0 To cols.Count - 1
+                    Dim cd = Sheet.GetCell(rows(i), cols(j))
+                    snapshot.Add(Tuple.Create(i, j, cd?.Clone()))
                 Next
             Next
             For Each t In snapshot
@@ -742,13 +771,20 @@ Namespace Microsoft.Office.Interop.Excel
                     dest.Sheet.Store(Worksheet.Key(tr, tc)) = t.Item3
                 End If
             Next
-            dest.Sheet.Changed(New Range(dest.Sheet, d0.R1, d0.C1, Math.Min(Worksheet.MaxRow, d0.R1 + a.Rows - 1), Math.Min(Worksheet.MaxCol, d0.C1 + a.Cols - 1)))
+            dest.Sheet.Changed(New Range(dest.Sheet, d0.R1, d0.C1, Math.Min(Worksheet.MaxRow, d0.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, d0.C1 + cols.Count - 1)))
         End Sub
 
         Public Function PasteSpecial(Optional Paste As XlPasteType = XlPasteType.xlPasteAll, Optional Operation As XlPasteSpecialOperation = XlPasteSpecialOperation.xlPasteSpecialOperationNone, Optional SkipBlanks As Object = Nothing, Optional Transpose As Object = Nothing) As Object
             Dim src = Sheet.Application.CutCopyRange
             If src Is Nothing Then Throw Fail("PasteSpecial method of Range class failed")
             src.PasteInto(Me, Paste = XlPasteType.xlPasteValues OrElse Paste = XlPasteType.xlPasteValuesAndNumberFormats)
+            ' As Excel does, the pasted block becomes the selection of the active sheet.
+            Dim d0 = Parts(0), rows As List(Of Integer) = Nothing, cols As List(Of Integer) = Nothing
+            src.CopiedCells(rows, cols)
+            If Sheet.Book.ActiveSh Is Sheet AndAlso Sheet.Application.ActiveWb Is Sheet.Book Then
+                Dim pasted As New Range(Sheet, d0.R1, d0.C1, Math.Min(Worksheet.MaxRow, d0.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, d0.C1 + cols.Count - 1))
+                pasted.Select()
+            End If
             Return True
         End Function
 
@@ -1081,11 +1117,11 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
             Set(value As Object)
                 For Each a In Parts
-                    If a.IsEntireRows Then
+                    If a.IsEntireRows OrElse Mode = 1 Then
                         For r = a.R1 To a.R2
                             Worksheet.Line(Sheet.RowInfo, r).Hidden = CBool(value)
                         Next
-                    ElseIf a.IsEntireColumns Then
+                    ElseIf a.IsEntireColumns OrElse Mode = 2 Then
                         For c = a.C1 To a.C2
                             Worksheet.Line(Sheet.ColInfo, c).Hidden = CBool(value)
                         Next

@@ -166,6 +166,8 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function NewWindow() As Window
             Dim w As New Window(Me)
+            ' As in Excel, the new window takes the state of the workbook's window (maximized windows stay maximized).
+            If WindowList.Count > 0 Then w.SetState(WindowList(0).WindowState)
             WindowList.Add(w)
             _app.WindowList.Add(w)
             Return w
@@ -555,10 +557,10 @@ Namespace Microsoft.Office.Interop.Excel
                 _top = value : Resized()
             End Set
         End Property
-        ''' <summary>A maximized or minimized window cannot be sized, as in Excel.</summary>
+        ''' <summary>A maximized or minimized window cannot be sized, as in Excel; a maximized one fills the usable area.</summary>
         Public Property Width As Double
             Get
-                Return _width
+                Return If(_state = XlWindowState.xlMaximized, Application.UsableWidth, _width)
             End Get
             Set(value As Double)
                 If _state <> XlWindowState.xlNormal Then Throw Fail("Unable to set the Width property of the Window class")
@@ -567,7 +569,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
         Public Property Height As Double
             Get
-                Return _height
+                Return If(_state = XlWindowState.xlMaximized, Application.UsableHeight, _height)
             End Get
             Set(value As Double)
                 If _state <> XlWindowState.xlNormal Then Throw Fail("Unable to set the Height property of the Window class")
@@ -577,6 +579,10 @@ Namespace Microsoft.Office.Interop.Excel
 
         Private Sub Resized()
             Workbook.Application.OnWindowResize(Me)
+        End Sub
+
+        Friend Sub SetState(state As XlWindowState)
+            _state = state
         End Sub
 
         ''' <summary>For the host: its window got a new size.</summary>

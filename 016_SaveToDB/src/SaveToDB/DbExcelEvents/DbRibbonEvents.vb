@@ -183,6 +183,7 @@ Namespace SaveToDB.DbExcelEvents
 				'Copyright Group
 				AddHandler .ButtonPurchase.Click, AddressOf ButtonRunPage_Click
 				AddHandler .ButtonRegisterProduct.Click, AddressOf ButtonRunForm_Click
+				AddHandler .ButtonRateProduct.Click, AddressOf ButtonRunForm_Click
 				AddHandler .ButtonCheckUpdates.Click, AddressOf ButtonRunPage_Click
 				AddHandler .ButtonAbout.Click, AddressOf ButtonRunForm_Click
 				AddHandler .LabelCopyrightInfo3.Click, AddressOf ButtonRunForm_Click

@@ -116,6 +116,7 @@ Friend Class RibbonSaveToDB
         ButtonWorkbookInfo = CreateRibbonControl("ButtonWorkbookInfo")
         ButtonPurchase = CreateRibbonControl("ButtonPurchase")
         ButtonRegisterProduct = CreateRibbonControl("ButtonRegisterProduct")
+        ButtonRateProduct = CreateRibbonControl("ButtonRateProduct")
         ButtonCheckUpdates = CreateRibbonControl("ButtonCheckUpdates")
         ButtonAbout = CreateRibbonControl("ButtonAbout")
         LabelCopyrightInfo3 = CreateRibbonControl("LabelCopyrightInfo3")
@@ -225,6 +226,7 @@ Friend Class RibbonSaveToDB
     Friend ReadOnly Property ButtonWorkbookInfo As MyRibbonControl
     Friend ReadOnly Property ButtonPurchase As MyRibbonControl
     Friend ReadOnly Property ButtonRegisterProduct As MyRibbonControl
+    Friend ReadOnly Property ButtonRateProduct As MyRibbonControl
     Friend ReadOnly Property ButtonCheckUpdates As MyRibbonControl
     Friend ReadOnly Property ButtonAbout As MyRibbonControl
     Friend ReadOnly Property LabelCopyrightInfo3 As MyRibbonControl

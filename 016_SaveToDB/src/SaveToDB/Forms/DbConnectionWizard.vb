@@ -249,6 +249,8 @@ Public NotInheritable Class DbConnectionWizard
         Dim app As Excel.Application = ws.Application
         Dim wb As Excel.Workbook = CType(ws.Parent, Excel.Workbook)
 
+        ' The query list wizard changes the query definition as ConfigureQuery does.
+        If dialogMode = ConnectDialogMode.ConfigureQueryList Then dialogMode = ConnectDialogMode.ConfigureQuery
         ' A refresh whose schema, name, type or code changed is handled as a new insert of the
         ' same kind. This path needs sd to be non-Nothing.
         If dialogMode = ConnectDialogMode.ConfigureQuery Then 'When a local cached table is reloaded   

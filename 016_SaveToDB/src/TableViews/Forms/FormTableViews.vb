@@ -37,6 +37,8 @@ Friend Class FormTableViews
         ' re-read the list after it was changed in place.
         RemoveHandler ComboBoxListName.SelectedIndexChanged, AddressOf ComboBoxListName_SelectedIndexChanged
         ComboBoxListName.DataSource = Nothing
+        ' The list changed in place: its binding learns the new count before it is bound again.
+        CType(ComboBoxListName.BindingContext(ListNamesList), CurrencyManager).Refresh()
         ComboBoxListName.DataSource = ListNamesList
         ' Leaves nothing selected; the caller picks the index afterwards, and that single change
         ' loads the views.
@@ -49,6 +51,7 @@ Friend Class FormTableViews
         ' UpdateButtons mid-rebind.
         RemoveHandler ListBoxViews.SelectedIndexChanged, AddressOf ListBoxViews_SelectedIndexChanged
         ListBoxViews.DataSource = Nothing
+        CType(ListBoxViews.BindingContext(ViewsList), CurrencyManager).Refresh()
         ListBoxViews.DataSource = ViewsList
         AddHandler ListBoxViews.SelectedIndexChanged, AddressOf ListBoxViews_SelectedIndexChanged
     End Sub

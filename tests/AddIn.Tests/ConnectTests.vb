@@ -1,0 +1,96 @@
+Imports System.Windows.Forms
+Imports Galtario.ConnectionWizard
+Imports SaveToDB.Forms
+
+''' <summary>Issue 11, jobs 1 (Connect) and 4 (query list and parameters), from the ribbon of the add-in in the Excel stand-in.</summary>
+Public Class ConnectTests
+
+    Private Shared Sub CreateObjects(server As String)
+        Dim drop = If(server = "PostgreSQL", " CASCADE", "")
+        Query(server, $"DROP VIEW IF EXISTS ja_orders_v|DROP TABLE IF EXISTS ja_orders{drop}|DROP TABLE IF EXISTS ja_items|DROP TABLE IF EXISTS ja_new|" &
+              "CREATE TABLE ja_orders (id int PRIMARY KEY, name varchar(20))|INSERT INTO ja_orders VALUES (1,'apple'),(2,'pear'),(3,'apple')|" &
+              "CREATE VIEW ja_orders_v AS SELECT id, name FROM ja_orders WHERE id > 1|" &
+              "CREATE TABLE ja_items (id int PRIMARY KEY, item varchar(20))|INSERT INTO ja_items VALUES (7,'plum')")
+        If server = "MySql" Then Query(server, "DROP PROCEDURE IF EXISTS ja_orders_by_name|CREATE PROCEDURE ja_orders_by_name(IN p_name varchar(20)) SELECT id, name FROM ja_orders WHERE name = p_name")
+        If server = "PostgreSQL" Then Query(server, "CREATE OR REPLACE FUNCTION ja_orders_by_name(p_name varchar) RETURNS TABLE (id int, name varchar) AS $$ SELECT id, name FROM ja_orders WHERE name = p_name $$ LANGUAGE sql")
+    End Sub
+
+    ''' <summary>Job 1: a table, a view and a procedure with a parameter, each inserted at the cell given; the parameter
+    ''' combo box on the ribbon shows the value and a new value reloads the rows.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub ConnectToDB_InsertsTableViewAndProcedureRows(server As String)
+        CreateObjects(server)
+        Using s As New AddInSession()
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, AddInSession.Rows(s.Connect(server, "ja_orders")))
+            s.App.ActiveWorkbook.Worksheets.Add()
+            Assert.Equal({"2 pear", "3 apple"}, AddInSession.Rows(s.Connect(server, "ja_orders_v", "$D$5")))
+            s.App.ActiveWorkbook.Worksheets.Add()
+            Dim lo = s.Connect(server, "ja_orders_by_name", values:={"p_name", "apple"})
+            Assert.Equal({"1 apple", "3 apple"}, AddInSession.Rows(lo))
+            Assert.Equal("apple", s.Item("ComboBoxParameter1").Text)
+            s.Select("ComboBoxParameter1", "pear")
+            Assert.Equal({"2 pear"}, AddInSession.Rows(lo))
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
+    ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub QueryListAndParameters_SwitchReloadAndFilterTheTable(server As String)
+        CreateObjects(server)
+        Using s As New AddInSession()
+            Dim rows = Function() AddInSession.Rows(s.Sheet.Range("B3").ListObject)
+            s.Connect(server, "ja_orders")
+            s.SelectCell("C4")
+            Assert.False(s.Enabled("DropDownQueryList"))
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.Ctl(Of CheckBox)(f, "CheckBoxEnableQueryList").Checked = True
+                                           AddInSession.PressButton(f, "ButtonFinish")
+                                       End Sub)
+            s.Click("ButtonConfigureQueryList")
+            Dim schema = If(server = "MySql", "testdb.", "public.")
+            s.Select("DropDownQueryList", schema & "ja_items")
+            Assert.Equal({"7 plum"}, rows())
+            Query(server, "CREATE TABLE ja_new (id int PRIMARY KEY)")
+            Assert.DoesNotContain(schema & "ja_new", s.Items("DropDownQueryList"))
+            s.Click("ButtonReloadQueryList")
+            Assert.Contains(schema & "ja_new", s.Items("DropDownQueryList"))
+            s.Select("DropDownQueryList", schema & "ja_orders")
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, rows())
+
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              AddInSession.Ctl(Of DataGridView)(f, "TableParameters").Rows(1).Cells("ColumnWhere").Value = True
+                                              AddInSession.SetParameterValue(f, "name", "apple")
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonConfigureParameters")
+            Assert.Equal({"1 apple", "3 apple"}, rows())
+            Assert.Equal({"apple", "pear"}, s.Items("DropDownParameter1"))
+            s.Select("DropDownParameter1", "pear")
+            Assert.Equal({"2 pear"}, rows())
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              AddInSession.SetParameterValue(f, "name", "")
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, rows())
+
+            ' Configure Query: the table's query becomes SQL code typed in the wizard's editor.
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.PressButton(f, "ButtonNext")
+                                           AddInSession.PressButton(f, "ButtonSqlCode")
+                                           AddInSession.PressButton(f, "ButtonFinish")
+                                       End Sub)
+            s.OnDialog(Of FormSqlEditor)(Sub(f)
+                                             f.TextBoxSQL.Text = "SELECT id, name FROM ja_orders WHERE id < 3"
+                                             f.ButtonOK.PerformClick()
+                                         End Sub)
+            s.Click("ButtonConfigureQuery")
+            Assert.Equal({"1 apple", "2 pear"}, rows())
+            Assert.Empty(s.Messages)
+        End Using
+        Query(server, "DROP TABLE ja_new")
+    End Sub
+
+End Class

@@ -1,0 +1,196 @@
+Imports System.Windows.Forms
+Imports Galtario.ConnectionWizard
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' Issue 11 jobs 5 and 6 from the ribbon: publish typed cells as a new table, merge them into a table, change the
+''' connection of the workbook's tables; the database framework (install, actions, context menu, double click,
+''' translations, formats, configuration workbook). Database objects: jc_ (and the framework's xls, installed and removed
+''' within one test).
+''' </summary>
+Public Class PublishFrameworkTests
+
+    Private Shared Function Schema(server As String) As String
+        Return If(server = "MySql", "testdb", "public")
+    End Function
+
+    ''' <summary>The first wizard pages: the server's provider, then 127.0.0.1, testdb, test/test; Next.</summary>
+    Private Shared Sub ConnectPages(f As Form, server As String)
+        AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, AddInSession.ProviderName(server))
+        AddInSession.PressButton(f, "ButtonNext")
+        AddInSession.TypeInto(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxServer"), "127.0.0.1")
+        AddInSession.TypeInto(AddInSession.Ctl(Of TextBox)(f, "TextBoxUserName"), "test")
+        AddInSession.TypeInto(AddInSession.Ctl(Of TextBox)(f, "TextBoxPassword"), "test")
+        AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxDatabase"), "testdb")
+        AddInSession.PressButton(f, "ButtonNext")
+    End Sub
+
+    ''' <summary>The SQL page: Execute, then Finish.</summary>
+    Private Shared Sub ExecuteAndFinish(f As Form)
+        AddInSession.PressButton(f, "ButtonExecuteSQL")
+        AddInSession.PressButton(f, "ButtonFinish")
+    End Sub
+
+    ''' <summary>The user types a header and rows at B2 and makes them an Excel table (Insert, Table).</summary>
+    Private Shared Function TypeTable(s As AddInSession, ParamArray rows As String()()) As Excel.ListObject
+        For r = 0 To rows.Length - 1
+            For c = 0 To rows(r).Length - 1
+                s.Type(s.Sheet.Cells(r + 2, c + 2).Address, rows(r)(c))
+            Next
+        Next
+        Dim lo = s.Sheet.ListObjects.Add(Excel.XlListObjectSourceType.xlSrcRange, s.Sheet.Range(s.Sheet.Cells(2, 2), s.Sheet.Cells(rows.Length + 1, rows(0).Length + 1)), , Excel.XlYesNoGuess.xlYes)
+        s.SelectCell("C3")
+        Return lo
+    End Function
+
+    Private Shared Function Rows(server As String, sql As String) As String()
+        Return Query(server, sql).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))).ToArray()
+    End Function
+
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub PublishToDB_MakesATableOfTypedCells_WhichThenSavesEdits(server As String)
+        Query(server, "DROP TABLE IF EXISTS jc_items")
+        Using s As New AddInSession()
+            TypeTable(s, {"id", "name", "price"}, {"1", "apple", "2.5"}, {"2", "pear", "3.25"})
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, server)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
+                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
+                    AddInSession.TypeInto(name, "jc_items")
+                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.StartsWith("Congratulations!", s.Messages.Single())
+            Assert.Equal({"1 apple 2.5", "2 pear 3.25"}, Rows(server, "SELECT id, name, price FROM jc_items ORDER BY id"))
+            ' The new table on a new sheet is the database table: an edit is saved.
+            Assert.Equal("Sheet2", s.Sheet.Name)
+            Dim lo = s.Sheet.ListObjects(1)
+            Dim cell = lo.ListColumns("name").DataBodyRange.Cells(2, 1)
+            s.Type(cell.Address, "plum")
+            s.Click("ButtonDbSave")
+            Assert.Equal({"1 apple", "2 plum"}, Rows(server, "SELECT id, name FROM jc_items ORDER BY id"))
+        End Using
+        Query(server, "DROP TABLE jc_items")
+    End Sub
+
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub MergeToDB_MergesTypedRowsIntoATable(server As String)
+        Query(server, "DROP TABLE IF EXISTS jc_merge|CREATE TABLE jc_merge (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_merge VALUES (1, 'old'), (5, 'kept')")
+        Using s As New AddInSession()
+            TypeTable(s, {"id", "name"}, {"1", "new"}, {"2", "added"})
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    ConnectPages(f, server)
+                    AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableObjects"), Function(r) CStr(r.Cells("ColumnObjectName").Value), "jc_merge")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonMergeToDB")
+            Assert.Empty(s.Messages)
+        End Using
+        Assert.Equal({"1 new", "2 added", "5 kept"}, Rows(server, "SELECT id, name FROM jc_merge ORDER BY id"))
+        Query(server, "DROP TABLE jc_merge")
+    End Sub
+
+    <Fact>
+    Public Sub ChangeConnection_MovesTheWorkbooksTableToAnotherServer()
+        Query("PostgreSQL", "DROP SCHEMA IF EXISTS jc_s CASCADE|CREATE SCHEMA jc_s|CREATE TABLE jc_s.jc_cc (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_s.jc_cc VALUES (1, 'on postgres')")
+        Query("MySql", "DROP DATABASE IF EXISTS jc_s|CREATE DATABASE jc_s|CREATE TABLE jc_s.jc_cc (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_s.jc_cc VALUES (1, 'on mariadb')")
+        Using s As New AddInSession()
+            s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, "MySql", "jc_cc"))
+            s.OnDialog(Of SaveToDB.Forms.FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
+            s.OnInputBox("=$B$3")
+            s.Click("ButtonConnectToDB")
+            Assert.True(s.Sheet.ListObjects.Count = 1, String.Join(vbLf, s.Messages))
+            Dim lo = s.Sheet.ListObjects(1)
+            Assert.Equal("on mariadb", CStr(lo.ListColumns("name").DataBodyRange.Value2))
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    ' The wizard opens on the table's connection; Back leads to the providers.
+                    AddInSession.PressButton(f, "ButtonBack")
+                    ConnectPages(f, "PostgreSQL")
+                    Assert.True(CBool(AddInSession.Ctl(Of DataGridView)(f, "TableChangeConnection").Rows(0).Cells(0).Value))
+                    AddInSession.PressButton(f, "ButtonFinish")
+                End Sub)
+            s.Click("ButtonChangeConnection")
+            Assert.Equal({"1 tables has been changed."}, s.Messages)
+            s.SelectCell("C4")
+            s.Click("ButtonDbLoad")
+            Assert.Equal("on postgres", CStr(lo.ListColumns("name").DataBodyRange.Value2))
+        End Using
+        Query("PostgreSQL", "DROP SCHEMA jc_s CASCADE")
+        Query("MySql", "DROP DATABASE jc_s")
+    End Sub
+
+    ''' <summary>ButtonManageFramework: install (or remove) the framework on testdb.</summary>
+    Private Shared Sub ManageFramework(s As AddInSession, server As String, radio As String)
+        s.OnDialog(Of FormConnect)(
+            Sub(f)
+                ConnectPages(f, server)
+                AddInSession.Ctl(Of RadioButton)(f, radio).Checked = True
+                AddInSession.PressButton(f, "ButtonNext")
+                ExecuteAndFinish(f)
+            End Sub)
+        s.Click("ButtonManageFramework")
+    End Sub
+
+    Private Shared Function Values(lo As Excel.ListObject) As String
+        Return String.Join(",", DirectCast(lo.Range.Value2, Object(,)).Cast(Of Object))
+    End Function
+
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub Framework_InstalledFromTheRibbon_RunsTheTablesHandlersTranslationsAndFormats(server As String)
+        Dim sch = Schema(server)
+        Dim dropFramework = "DROP TABLE IF EXISTS xls.formats|DROP TABLE IF EXISTS xls.translations|DROP TABLE IF EXISTS xls.handlers|DROP TABLE IF EXISTS xls.queries|DROP SCHEMA IF EXISTS xls"
+        Query(server, dropFramework & "|DROP VIEW IF EXISTS jc_fw_view|DROP TABLE IF EXISTS jc_fw|CREATE TABLE jc_fw (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_fw VALUES (1, 'one'), (2, 'two')|CREATE VIEW jc_fw_view AS SELECT id, name, 'detail' AS info FROM jc_fw")
+        Query(server, If(server = "MySql", "DROP PROCEDURE IF EXISTS jc_fw_touch|CREATE PROCEDURE jc_fw_touch(id int) UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = id",
+                         "DROP PROCEDURE IF EXISTS jc_fw_touch|CREATE PROCEDURE jc_fw_touch(id int) LANGUAGE sql AS $$ UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = jc_fw_touch.id $$"))
+        Using s As New AddInSession()
+            ManageFramework(s, server, "RadioButtonInstallFramework6")
+            Assert.Equal({"Are you sure you want to install SaveToDB Framework to testdb?"}, s.Messages)
+            s.Messages.Clear()
+            Query(server, "INSERT INTO xls.handlers (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, EVENT_NAME, HANDLER_SCHEMA, HANDLER_NAME, HANDLER_TYPE, TARGET_WORKSHEET, MENU_ORDER, EDIT_PARAMETERS) VALUES " &
+                  $"('{sch}', 'jc_fw', NULL, 'Actions', '{sch}', 'jc_fw_touch', 'PROCEDURE', '_RELOAD', 1, {If(server = "MySql", "0", "false")}), " &
+                  $"('{sch}', 'jc_fw', NULL, 'ContextMenu', '{sch}', 'jc_fw_view', 'VIEW', 'jc context', 1, NULL), ('{sch}', 'jc_fw', 'name', 'DoubleClick', '{sch}', 'jc_fw_view', 'VIEW', 'jc double', 1, NULL)|" &
+                  $"INSERT INTO xls.translations (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, LANGUAGE_NAME, TRANSLATED_NAME) VALUES ('{sch}', 'jc_fw', 'name', 'en', 'Item name'), ('{sch}', 'jc_fw_touch', NULL, 'en', 'Touch the row')")
+            s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "jc_fw"))
+            s.OnDialog(Of SaveToDB.Forms.FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
+            s.OnInputBox("=$B$3")
+            s.Click("ButtonConnectToDB")
+            Dim lo = s.Sheet.ListObjects(1)
+            ' The column translation names the header.
+            Assert.Equal("_RowNum,id,Item name,0,1,one,1,2,two", Values(lo))
+
+            ' The actions menu runs the procedure with the active row's id, then reloads.
+            s.SelectCell("D5")
+            Dim menu = DirectCast(s.Item("MenuActions"), ToolStripDropDownItem)
+            menu.ShowDropDown() : s.Pump()
+            Assert.Equal({"Touch the row"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+            menu.DropDownItems(0).PerformClick() : s.Pump()
+            Assert.True("_RowNum,id,Item name,0,1,one,1,2,touched" = Values(lo), Values(lo) & String.Join(vbLf, s.Messages))
+
+            ' The context menu of a row shows the view for that row on its sheet.
+            s.App.OnSheetBeforeRightClick(s.Sheet, s.Sheet.Range("D4")) : s.Pump()
+            Dim item = s.App.CommandBars("Cell").Controls.Cast(Of Microsoft.Office.Core.CommandBarControl).Single(Function(c) c.Caption = "jc_fw_view")
+            item.Execute() : s.Pump()
+            Assert.Equal("jc context", s.Sheet.Name)
+            Assert.Equal("_RowNum,id,name,info,0,1,one,detail", Values(s.Sheet.ListObjects(1)))
+
+            ' Double click on a name shows the view for that row; other columns edit the cell.
+            s.App.Workbooks(1).Sheets("Sheet1").Activate() : s.Pump()
+            Assert.False(s.App.OnSheetBeforeDoubleClick(s.Sheet, s.Sheet.Range("C5")))
+            Assert.True(s.App.OnSheetBeforeDoubleClick(s.Sheet, s.Sheet.Range("D5")))
+            s.Pump()
+            Assert.Equal("jc double", s.Sheet.Name)
+            Assert.Equal("_RowNum,id,name,info,0,2,touched,detail", Values(s.Sheet.ListObjects(1)))
+            Assert.Empty(s.Messages)
+        End Using
+        Query(server, dropFramework & "|DROP VIEW jc_fw_view|DROP TABLE jc_fw|DROP PROCEDURE jc_fw_touch")
+    End Sub
+
+End Class
