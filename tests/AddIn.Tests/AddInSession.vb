@@ -127,11 +127,12 @@ Friend NotInheritable Class AddInSession
         CheckErrors("select " & address)
     End Sub
 
-    ''' <summary>Types a value into a cell of the active sheet as the host grid does (Range.Value, raising SheetChange).</summary>
+    ''' <summary>Types a value into a cell of the active sheet as the host grid does (Range.Enter: a table takes in the row
+    ''' right below it, then Range.Value, raising SheetChange).</summary>
     Friend Sub Type(address As String, value As String)
         Dim r = Sheet.Range(address)
         r.Select()
-        r.Value = value
+        r.Enter(value)
         Pump()
         CheckErrors("type " & address)
     End Sub
@@ -282,10 +283,10 @@ Friend NotInheritable Class AddInSession
     End Sub
 #End Region
 
-    ''' <summary>ButtonConnectToDB (or ButtonConnectPivotToDB): the wizard as ConnectWizard, the parameter dialog with values
-    ''' (name, value, ...) and OK, the cell asked for; the list object that is then at cell (Nothing for a pivot table).</summary>
+    ''' <summary>ButtonConnectToDB: the wizard as ConnectWizard, the parameter dialog with values (name, value, ...) and OK,
+    ''' the cell asked for; the list object that is then at cell.</summary>
     Friend Function Connect(server As String, objectName As String, Optional cell As String = "$B$3", Optional queryList As Boolean = False,
-                            Optional pivot As Boolean = False, Optional values As String() = Nothing) As Excel.ListObject
+                            Optional values As String() = Nothing) As Excel.ListObject
         OnDialog(Of Galtario.ConnectionWizard.FormConnect)(Sub(f) ConnectWizard(f, server, objectName, queryList))
         OnDialog(Of SaveToDB.Forms.FormParameters)(Sub(f)
                                                        For i = 0 To If(values, {}).Length - 2 Step 2
@@ -294,9 +295,8 @@ Friend NotInheritable Class AddInSession
                                                        PressButton(f, "ButtonOK")
                                                    End Sub)
         OnInputBox("=" & cell)
-        Click(If(pivot, "ButtonConnectPivotToDB", "ButtonConnectToDB"))
+        Click("ButtonConnectToDB")
         _handlers.Clear()
-        If pivot Then Return Nothing
         Dim lo = Sheet.Range(cell).ListObject
         Assert.True(lo IsNot Nothing, "no table at " & cell & ": " & String.Join(" | ", Messages))
         Return lo

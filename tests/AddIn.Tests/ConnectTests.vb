@@ -44,14 +44,14 @@ Public Class ConnectTests
             s.Connect(server, "ja_orders")
             s.SelectCell("C4")
             Assert.False(s.Enabled("DropDownQueryList"))
-            s.OnDialog(Of FormConnect)(Sub(f)
-                                           AddInSession.Ctl(Of CheckBox)(f, "CheckBoxEnableQueryList").Checked = True
-                                           AddInSession.PressButton(f, "ButtonFinish")
-                                       End Sub)
+            ' Configure Query List opens on the object page: the list enabled and another object chosen.
+            s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "ja_items", queryList:=True))
+            s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
             s.Click("ButtonConfigureQueryList")
-            Dim schema = If(server = "MySql", "testdb.", "public.")
-            s.Select("DropDownQueryList", schema & "ja_items")
             Assert.Equal({"7 plum"}, rows())
+            Dim schema = If(server = "MySql", "testdb.", "public.")
+            s.Select("DropDownQueryList", schema & "ja_orders_v")
+            Assert.Equal({"2 pear", "3 apple"}, rows())
             Query(server, "CREATE TABLE ja_new (id int PRIMARY KEY)")
             Assert.DoesNotContain(schema & "ja_new", s.Items("DropDownQueryList"))
             s.Click("ButtonReloadQueryList")
@@ -76,21 +76,17 @@ Public Class ConnectTests
             s.Click("ButtonParameterDialog")
             Assert.Equal({"1 apple", "2 pear", "3 apple"}, rows())
 
-            ' Configure Query: the table's query becomes SQL code typed in the wizard's editor.
+            ' Configure Query: the wizard opens on the table's connection and object; Finish reloads the rows.
+            Query(server, "INSERT INTO ja_orders VALUES (4,'fig')")
             s.OnDialog(Of FormConnect)(Sub(f)
-                                           AddInSession.PressButton(f, "ButtonNext")
-                                           AddInSession.PressButton(f, "ButtonSqlCode")
-                                           AddInSession.PressButton(f, "ButtonFinish")
+                                           Assert.IsType(Of PageConnectDB)(f.SelectedPage)
+                                           AddInSession.ConnectWizard(f, server, "ja_orders")
                                        End Sub)
-            s.OnDialog(Of FormSqlEditor)(Sub(f)
-                                             f.TextBoxSQL.Text = "SELECT id, name FROM ja_orders WHERE id < 3"
-                                             f.ButtonOK.PerformClick()
-                                         End Sub)
             s.Click("ButtonConfigureQuery")
-            Assert.Equal({"1 apple", "2 pear"}, rows())
+            Assert.Equal({"1 apple", "2 pear", "3 apple", "4 fig"}, rows())
             Assert.Empty(s.Messages)
         End Using
-        Query(server, "DROP TABLE ja_new")
+        Query(server, "DROP TABLE IF EXISTS ja_new")
     End Sub
 
 End Class

@@ -13,13 +13,13 @@ Public Class OptionsViewsTests
 
     Private Const AddInKey As String = "HKEY_CURRENT_USER\Software\Galtario\SaveToDB\5.0"
     Private Const ViewsKey As String = "HKEY_CURRENT_USER\Software\Galtario\TableViews\2.0"
-    Private ReadOnly _saved As New Dictionary(Of String, Dictionary(Of String, Object))
+    Private ReadOnly _saved As New Dictionary(Of String, Dictionary(Of String, Tuple(Of Object, RegistryValueKind)))
 
     ''' <summary>The options the tests change are the user's: they are put back afterwards.</summary>
     Public Sub New()
         For Each k In {AddInKey, ViewsKey}
             Using key = Registry.CurrentUser.CreateSubKey(k.Substring(k.IndexOf("\"c) + 1))
-                _saved(k) = key.GetValueNames().ToDictionary(Function(n) n, Function(n) key.GetValue(n))
+                _saved(k) = key.GetValueNames().ToDictionary(Function(n) n, Function(n) Tuple.Create(key.GetValue(n), key.GetValueKind(n)))
             End Using
         Next
     End Sub
@@ -31,7 +31,7 @@ Public Class OptionsViewsTests
                     If Not _saved(k).ContainsKey(n) Then key.DeleteValue(n)
                 Next
                 For Each p In _saved(k)
-                    key.SetValue(p.Key, p.Value)
+                    key.SetValue(p.Key, p.Value.Item1, p.Value.Item2)
                 Next
             End Using
         Next
@@ -171,9 +171,8 @@ Public Class OptionsViewsTests
 
     <Fact>
     Public Sub AboutShowsTheTrialDaysLeft()
-        Dim installed = Date.FromBinary(CLng(Registry.GetValue(AddInKey, "InstallDate", 0L)))
         Using s As New AddInSession()
-            installed = Date.FromBinary(CLng(Registry.GetValue(AddInKey, "InstallDate", 0L)))
+            Dim installed = Date.FromBinary(CLng(Registry.GetValue(AddInKey, "InstallDate", 0L)))
             Dim days = 30 - (Date.Today - installed).Days
             Dim shown As String = Nothing
             s.OnDialog(Of Form)(Sub(f)
@@ -244,12 +243,17 @@ Public Class OptionsViewsTests
         End Using
     End Sub
 
+    ''' <summary>The Tools menu shows the programs installed beside the add-in and starts them: gwebcmd (its usage, without
+    ''' arguments, on the output it shares) and the connection manager (ended by the test).</summary>
     <Fact>
-    Public Sub ToolsMenuStartsWebCmd()
+    Public Sub ToolsMenuStartsTheProgramsBesideTheAddIn()
         Using s As New AddInSession()
-            Assert.True(s.Item("MenuWebCmd").Available)
+            Assert.True(s.Item("MenuWebCmd").Available AndAlso s.Item("MenuConnectionManager").Available)
+            Assert.False(s.Item("MenuSqlCmd").Available)
             Dim output = CaptureOutput(Sub() s.Click("ButtonWebCmdStart"), "Usage: gwebcmd")
             Assert.Contains("Usage: gwebcmd <url or file>", output)
+            s.Click("ButtonConnectionManagerStart")
+            Assert.NotNull(EndChild("gConnectionManager.exe"))
             Assert.Empty(s.Messages)
         End Using
     End Sub

@@ -16,6 +16,8 @@ Public Class PublishFrameworkTests
 
     ''' <summary>The first wizard pages: the server's provider, then 127.0.0.1, testdb, test/test; Next.</summary>
     Private Shared Sub ConnectPages(f As Form, server As String)
+        ' A wizard that opens on the connection of the active table goes Back to the providers.
+        If Not f.Controls.Find("TableProviders", True).Any(Function(c) c.Visible) Then AddInSession.PressButton(f, "ButtonBack")
         AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, AddInSession.ProviderName(server))
         AddInSession.PressButton(f, "ButtonNext")
         AddInSession.TypeInto(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxServer"), "127.0.0.1")
@@ -98,6 +100,15 @@ Public Class PublishFrameworkTests
     End Sub
 
     <Fact>
+    Public Sub ChangeConnection_WithOnlyPlainTables_SaysThereIsNothingToChange()
+        Using s As New AddInSession()
+            TypeTable(s, {"id"}, {"1"})
+            s.Click("ButtonChangeConnection")
+            Assert.Equal({"There are no tables in the active workbook to change connection strings."}, s.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChangeConnection_MovesTheWorkbooksTableToAnotherServer()
         Query("PostgreSQL", "DROP SCHEMA IF EXISTS jc_s CASCADE|CREATE SCHEMA jc_s|CREATE TABLE jc_s.jc_cc (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_s.jc_cc VALUES (1, 'on postgres')")
         Query("MySql", "DROP DATABASE IF EXISTS jc_s|CREATE DATABASE jc_s|CREATE TABLE jc_s.jc_cc (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_s.jc_cc VALUES (1, 'on mariadb')")
@@ -111,8 +122,6 @@ Public Class PublishFrameworkTests
             Assert.Equal("on mariadb", CStr(lo.ListColumns("name").DataBodyRange.Value2))
             s.OnDialog(Of FormConnect)(
                 Sub(f)
-                    ' The wizard opens on the table's connection; Back leads to the providers.
-                    AddInSession.PressButton(f, "ButtonBack")
                     ConnectPages(f, "PostgreSQL")
                     Assert.True(CBool(AddInSession.Ctl(Of DataGridView)(f, "TableChangeConnection").Rows(0).Cells(0).Value))
                     AddInSession.PressButton(f, "ButtonFinish")
@@ -149,13 +158,13 @@ Public Class PublishFrameworkTests
         Dim dropFramework = "DROP TABLE IF EXISTS xls.formats|DROP TABLE IF EXISTS xls.translations|DROP TABLE IF EXISTS xls.handlers|DROP TABLE IF EXISTS xls.queries|DROP SCHEMA IF EXISTS xls"
         Query(server, dropFramework & "|DROP VIEW IF EXISTS jc_fw_view|DROP TABLE IF EXISTS jc_fw|CREATE TABLE jc_fw (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_fw VALUES (1, 'one'), (2, 'two')|CREATE VIEW jc_fw_view AS SELECT id, name, 'detail' AS info FROM jc_fw")
         Query(server, If(server = "MySql", "DROP PROCEDURE IF EXISTS jc_fw_touch|CREATE PROCEDURE jc_fw_touch(id int) UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = id",
-                         "DROP PROCEDURE IF EXISTS jc_fw_touch|CREATE PROCEDURE jc_fw_touch(id int) LANGUAGE sql AS $$ UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = jc_fw_touch.id $$"))
+                         "DROP FUNCTION IF EXISTS jc_fw_touch|CREATE FUNCTION jc_fw_touch(id int) RETURNS void LANGUAGE sql AS $$ UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = jc_fw_touch.id $$"))
         Using s As New AddInSession()
             ManageFramework(s, server, "RadioButtonInstallFramework6")
             Assert.Equal({"Are you sure you want to install SaveToDB Framework to testdb?"}, s.Messages)
             s.Messages.Clear()
             Query(server, "INSERT INTO xls.handlers (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, EVENT_NAME, HANDLER_SCHEMA, HANDLER_NAME, HANDLER_TYPE, TARGET_WORKSHEET, MENU_ORDER, EDIT_PARAMETERS) VALUES " &
-                  $"('{sch}', 'jc_fw', NULL, 'Actions', '{sch}', 'jc_fw_touch', 'PROCEDURE', '_RELOAD', 1, {If(server = "MySql", "0", "false")}), " &
+                  $"('{sch}', 'jc_fw', NULL, 'Actions', '{sch}', 'jc_fw_touch', {If(server = "MySql", "'PROCEDURE', '_RELOAD', 1, 0", "'FUNCTION', '_RELOAD', 1, false")}), " &
                   $"('{sch}', 'jc_fw', NULL, 'ContextMenu', '{sch}', 'jc_fw_view', 'VIEW', 'jc context', 1, NULL), ('{sch}', 'jc_fw', 'name', 'DoubleClick', '{sch}', 'jc_fw_view', 'VIEW', 'jc double', 1, NULL)|" &
                   $"INSERT INTO xls.translations (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, LANGUAGE_NAME, TRANSLATED_NAME) VALUES ('{sch}', 'jc_fw', 'name', 'en', 'Item name'), ('{sch}', 'jc_fw_touch', NULL, 'en', 'Touch the row')")
             s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "jc_fw"))
@@ -189,8 +198,45 @@ Public Class PublishFrameworkTests
             Assert.Equal("jc double", s.Sheet.Name)
             Assert.Equal("_RowNum,id,name,info,0,2,touched,detail", Values(s.Sheet.ListObjects(1)))
             Assert.Empty(s.Messages)
+
+            ' Manage Formats saves the table's format to the database and loads it back.
+            s.App.Workbooks(1).Sheets("Sheet1").Activate() : s.Pump()
+            Dim ids = lo.ListColumns("id").DataBodyRange
+            ids.NumberFormat = "0.00"
+            For Each button In {"ButtonSaveFormatsInDatabase", "ButtonRestoreFormatsFromDatabase"}
+                s.OnDialog(Of Form)(
+                    Sub(f)
+                        Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableFormats")
+                        Dim row = grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(AddInSession.Prop(r.DataBoundItem, "SheetName")) = "Sheet1")
+                        grid.CurrentCell = row.Cells(0)
+                        row.Cells(0).Value = True
+                        AddInSession.PressButton(f, button)
+                        AddInSession.PressButton(f, "ButtonOK")
+                    End Sub)
+                s.Click("ButtonManageFormats")
+                If button.Contains("Save") Then ids.NumberFormat = "General"
+            Next
+            Assert.Equal({"1 table formats have been successfully saved to the database", "1 table formats have been successfully restored from the database"}, s.Messages)
+            Assert.Contains("0.00", CStr(Query(server, "SELECT TABLE_EXCEL_FORMAT_XML FROM xls.formats WHERE TABLE_NAME = 'jc_fw'").Rows(0)(0)))
+            Assert.Equal("0.00", CStr(ids.NumberFormat))
+
+            ' The configuration workbook has a sheet with a table for each framework table.
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    ConnectPages(f, server)
+                    AddInSession.PressButton(f, "ButtonFinish")
+                End Sub)
+            s.Click("ButtonMakeFrameworkWorkbook")
+            Assert.Equal(2, s.App.Workbooks.Count)
+            Dim handlers = DirectCast(s.App.ActiveWorkbook.Sheets("handlers"), Excel.Worksheet).ListObjects(1)
+            Assert.Contains("jc_fw_touch", Values(handlers))
+
+            ' Removing the framework drops its tables.
+            s.Messages.Clear()
+            ManageFramework(s, server, "RadioButtonRemoveFramework")
+            Assert.Equal(0L, Convert.ToInt64(Query(server, "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = 'xls'").Rows(0)(0)))
         End Using
-        Query(server, dropFramework & "|DROP VIEW jc_fw_view|DROP TABLE jc_fw|DROP PROCEDURE jc_fw_touch")
+        Query(server, dropFramework & "|DROP VIEW jc_fw_view|DROP TABLE jc_fw|DROP " & If(server = "MySql", "PROCEDURE", "FUNCTION") & " jc_fw_touch")
     End Sub
 
 End Class

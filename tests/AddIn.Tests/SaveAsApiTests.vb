@@ -133,6 +133,9 @@ Public Class SaveAsApiTests
             Assert.Equal(1.0, CDbl(s.App.Range(cursorName).Value))
             api.MoveNext()
             Assert.Equal({"2", "pear", "2.25"}, fields())
+            ' A value typed into a form field goes into the cursor row of the table.
+            s.Type("G2", "pear9")
+            Assert.Equal("pear9", CStr(s.Sheet.Range("B3").Value))
 
             s.Click("ButtonRemoveFormFields")
             Assert.DoesNotContain(s.Sheet.Names.Cast(Of Excel.Name)(), Function(n) n.Name.Contains("field_"))

@@ -14,7 +14,12 @@ Friend Class ConnectionWizardHelper
 
     Private Function ConnectedObjects() As IList(Of DbListObject)
         If Workbook Is Nothing Then Return New List(Of DbListObject)
-        Return DbListObjects.GetListObjects(Workbook)
+        Return WithConnection(DbListObjects.GetListObjects(Workbook)).ToList()
+    End Function
+
+    ''' <summary>The objects that have a connection (a plain Excel table has none).</summary>
+    Friend Shared Function WithConnection(objects As IEnumerable(Of DbListObject)) As IEnumerable(Of DbListObject)
+        Return objects.Where(Function(d) d.Connection.Provider.ProviderClassType <> DbProviderClassType.NotInitialized)
     End Function
 
     Public Function GetServerList(server As DbServer) As ICollection(Of String) Implements IConnectionWizardHelper.GetServerList

@@ -195,7 +195,8 @@ Friend NotInheritable Class DbLoader
     Friend Shared Function SaveTableFormat(ByVal connection As DbObjectConnection, ByVal queryObject As String, ByVal format As String) As Boolean
         Dim schema As String = Nothing, name As String = Nothing
         SplitQueryObject(queryObject, schema, name)
-        Return GetLoader(connection, Nothing).SaveTableFormat(schema, name, format)
+        ' The format comes as SQL literal text (quotes doubled); the data layer quotes values itself.
+        Return GetLoader(connection, Nothing).SaveTableFormat(schema, name, format?.Replace("''", "'"))
     End Function
 
 End Class

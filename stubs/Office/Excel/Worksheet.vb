@@ -126,7 +126,7 @@ Namespace Microsoft.Office.Interop.Excel
             Return GetCell(r, c)?.Value
         End Function
 
-        ''' <summary>Stores a value as Excel does: numbers become Double, "" and Nothing empty the cell, "=..." is a formula, numeric text becomes a number unless the cell is formatted as text.</summary>
+        ''' <summary>Stores a value as Excel does: numbers become Double, "" and Nothing empty the cell, "=..." is a formula, "'..." is text, numeric text becomes a number unless the cell is formatted as text.</summary>
         Friend Sub SetCellValue(r As Integer, c As Integer, v As Object)
             If TypeOf v Is ErrorWrapper Then v = DirectCast(v, ErrorWrapper).ErrorCode
             If TypeOf v Is DBNull Then v = Nothing
@@ -145,6 +145,8 @@ Namespace Microsoft.Office.Interop.Excel
                 If s.Length > 1 AndAlso s(0) = "="c Then
                     d.Formula = s : d.Value = CellFormat.ConstantOf(s) : Return
                 End If
+                ' A leading apostrophe is Excel's text prefix: the rest is kept as text.
+                If s(0) = "'"c Then d.Value = s.Substring(1) : Return
                 Dim n As Double
                 If CStr(GetFmt(r, c, "NumberFormat")) <> "@" AndAlso s.Trim() = s AndAlso s.Length < 20 AndAlso
                    Double.TryParse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, n) Then

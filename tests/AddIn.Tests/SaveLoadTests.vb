@@ -1,0 +1,168 @@
+Imports System.Windows.Forms
+Imports SaveToDB.Forms
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>Issue 11, jobs 2 (Save), 3 (Load) and 11 (a harmless mistake), from the ribbon of the add-in in the Excel
+''' stand-in, on a table jb_items (id key, name, qty) inserted at B3 (_RowNum B, id C, name D, qty E).</summary>
+Public Class SaveLoadTests
+
+    Private Shared Function Start(server As String, ByRef lo As Excel.ListObject) As AddInSession
+        Query(server, "DROP TABLE IF EXISTS jb_items|CREATE TABLE jb_items (id int PRIMARY KEY, name varchar(20), qty int)|" &
+              "INSERT INTO jb_items VALUES (1,'apple',10),(2,'pear',20),(3,'plum',30)")
+        Dim s As New AddInSession()
+        lo = s.Connect(server, "jb_items")
+        Return s
+    End Function
+
+    Private Shared Function Db(server As String) As String()
+        Return Query(server, "SELECT id, name, qty FROM jb_items ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
+    End Function
+
+    Private Shared Function Sorted(rows As String()) As String()
+        Return rows.OrderBy(Function(r) r, StringComparer.Ordinal).ToArray()
+    End Function
+
+    ''' <summary>The ids of the data rows the filter shows.</summary>
+    Private Shared Function Shown(lo As Excel.ListObject) As String()
+        Return lo.DataBodyRange.Rows.Cast(Of Excel.Range)().Where(Function(r) Not CBool(r.Hidden)).Select(Function(r) CStr(CType(r.Cells(1, 2), Excel.Range).Value)).ToArray()
+    End Function
+
+    ''' <summary>The address of a column's cell (3 id, 4 name, 5 qty) in the row of the id (a reload keeps the database's order).</summary>
+    Private Shared Function Cell(lo As Excel.ListObject, id As Integer, column As Integer) As String
+        Dim row = lo.DataBodyRange.Rows.Cast(Of Excel.Range)().First(Function(r) CInt(CType(r.Cells(1, 2), Excel.Range).Value) = id)
+        Return CType(lo.Range.Worksheet.Cells(row.Row, column), Excel.Range).Address(False, False)
+    End Function
+
+    ''' <summary>FormSaveLoad: Start, wait for the tables to finish, Finish; gives the status of each listed table.</summary>
+    Private Shared Function RunSaveLoad(s As AddInSession, button As String) As String()
+        Dim status As String() = Nothing
+        s.OnDialog(Of FormSaveLoad)(Sub(f)
+                                        AddInSession.PressButton(f, "ButtonStart")
+                                        Dim finish = AddInSession.Ctl(Of Button)(f, "ButtonFinish")
+                                        Dim limit = Now.AddSeconds(60)
+                                        Do Until finish.Enabled OrElse Now > limit
+                                            Threading.Thread.Sleep(20) : AddInSession.PumpEvents()
+                                        Loop
+                                        status = AddInSession.Ctl(Of DataGridView)(f, "TableObjects").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("ColumnStatus").Value)).ToArray()
+                                        AddInSession.PressButton(f, "ButtonFinish")
+                                    End Sub)
+        s.Click(button)
+        Return status
+    End Function
+
+    ''' <summary>Job 2: a changed, a typed-in and a deleted row; the change filters show them; Save SQL shows the three
+    ''' commands without running them; Save runs them and clears the change marks (Load asks nothing afterwards).</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub Save_WritesEditedAddedAndDeletedRows(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            s.Type("D4", "apricot")
+            s.Type("C7", "4") : s.Type("D7", "fig") : s.Type("E7", "40")
+            s.Sheet.Range("B5").EntireRow.Delete()
+            Assert.Equal({"1 apricot 10", "3 plum 30", "4 fig 40"}, AddInSession.Rows(lo))
+
+            s.Click("ButtonFilterChangedRows")
+            Assert.Equal({"1"}, Shown(lo))
+            s.Click("ButtonFilterNewRows")
+            Assert.Equal({"4"}, Shown(lo))
+            s.Click("ButtonFilterNewAndChangedRows")
+            Assert.Equal({"1", "4"}, Shown(lo))
+            s.Click("ButtonFilterClear")
+            Assert.Equal({"1", "3", "4"}, Shown(lo))
+
+            Dim sql As String = Nothing
+            s.OnDialog("FormHtml", Sub(f)
+                                       sql = CStr(AddInSession.Prop(f, "HtmlText"))
+                                       f.Close()
+                                   End Sub)
+            s.Click("ButtonDbSaveSQL")
+            Dim commands = sql.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(c) c.ToLowerInvariant()).ToArray()
+            Assert.Equal(3, commands.Length)
+            Assert.True(commands(0).StartsWith("update") AndAlso commands(0).Contains("'apricot'"), sql)
+            Assert.True(commands(1).StartsWith("insert into") AndAlso commands(1).Contains("'fig'"), sql)
+            Assert.True(commands(2).StartsWith("delete from") AndAlso commands(2).EndsWith("= 2;"), sql)
+            Assert.Equal({"1 apple 10", "2 pear 20", "3 plum 30"}, Db(server))
+
+            s.Click("ButtonDbSave")
+            Assert.Equal({"1 apricot 10", "3 plum 30", "4 fig 40"}, Db(server))
+            Assert.Equal(Db(server), Sorted(AddInSession.Rows(lo)))
+            s.Click("ButtonDbLoad")
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>Job 2: Save by merge (SQL, then run), Save Sheet, and Save Workbook through FormSaveLoad.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub SaveByMergeSheetAndWorkbook_WriteTheTable(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            s.Type("E4", "11")
+            Dim sql As String = Nothing
+            s.OnDialog("FormHtml", Sub(f)
+                                       sql = CStr(AddInSession.Prop(f, "HtmlText"))
+                                       f.Close()
+                                   End Sub)
+            s.Click("ButtonDbSaveByMergeSQL")
+            ' Merge sends every row: an update and an insert where it is missing.
+            Assert.Equal(3, sql.ToLowerInvariant().Split({"insert into"}, StringSplitOptions.None).Length - 1)
+            Query(server, "DELETE FROM jb_items WHERE id = 3")
+            s.Click("ButtonDbSaveByMerge")
+            Assert.Equal({"1 apple 11", "2 pear 20", "3 plum 30"}, Db(server))
+
+            s.Type(Cell(lo, 2, 5), "21")
+            s.Click("ButtonDbSaveSheet")
+            Assert.Equal("2 pear 21", Db(server)(1))
+
+            s.Type(Cell(lo, 3, 5), "31")
+            Assert.Equal({"OK"}, RunSaveLoad(s, "ButtonDbSaveWorkbook"))
+            Assert.Equal("3 plum 31", Db(server)(2))
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>Job 3: rows changed outside appear on Load, Load Table Full, Load Sheet and Load Workbook (FormSaveLoad);
+    ''' a table with unsaved changes is saved first when the user answers Yes.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub Load_ShowsRowsChangedOutside(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            Dim n = 40
+            For Each button In {"ButtonDbLoad", "ButtonDbLoadTableFull", "ButtonDbLoadSheet"}
+                n += 1
+                Query(server, $"UPDATE jb_items SET qty = {n} WHERE id = 3|INSERT INTO jb_items VALUES ({n}, 'new', {n})")
+                s.Click(button)
+                Assert.Equal(Db(server), Sorted(AddInSession.Rows(lo)))
+            Next
+            Assert.Empty(s.Messages)
+
+            Query(server, "UPDATE jb_items SET qty = 50 WHERE id = 3")
+            s.Type(Cell(lo, 1, 4), "apricot")
+            Assert.Equal({"OK"}, RunSaveLoad(s, "ButtonDbLoadWorkbook"))
+            Assert.Single(s.Messages)
+            Assert.Contains("before reload", s.Messages(0))
+            Assert.Equal("1 apricot 10", Db(server)(0))
+            Assert.Equal(Db(server), Sorted(AddInSession.Rows(lo)))
+        End Using
+    End Sub
+
+    ''' <summary>Job 11: an emptied key cell or text in a number column: the add-in shows the database's refusal and the
+    ''' database keeps its rows (also the valid change saved in the same batch); the edit stays in the table.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub Save_WithEmptiedKeyOrWrongType_ShowsMessageAndKeepsDatabase(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            For Each mistake In {"C5", "E5"}
+                s.Messages.Clear()
+                s.Type("D4", "apricot")
+                s.Type(mistake, If(mistake = "C5", "", "many"))
+                s.Click("ButtonDbSave")
+                Assert.Single(s.Messages)
+                Assert.Contains(If(mistake = "C5", "id", "many"), s.Messages(0))
+                Assert.Equal({"1 apple 10", "2 pear 20", "3 plum 30"}, Db(server))
+                Assert.Contains("1 apricot 10", AddInSession.Rows(lo))
+                s.Type(mistake, If(mistake = "C5", "2", "20"))
+            Next
+        End Using
+    End Sub
+
+End Class
