@@ -34,6 +34,22 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>Cancel in the parameter dialog or in the cell prompt after the wizard inserts nothing and says nothing.</summary>
+    <Fact>
+    Public Sub ConnectToDB_CancelledAfterTheWizard_InsertsNothing()
+        CreateObjects("MySql")
+        Using s As New AddInSession()
+            For Each cancelCell In {False, True}
+                s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, "MySql", "ja_orders"))
+                s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, If(cancelCell, "ButtonOK", "ButtonCancel")))
+                If cancelCell Then s.OnInputBox(Nothing)
+                s.Click("ButtonConnectToDB")
+                Assert.Equal(0, s.Sheet.ListObjects.Count)
+            Next
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
     ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
     ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>

@@ -181,7 +181,7 @@ Public Class PublishFrameworkTests
             menu.ShowDropDown() : s.Pump()
             Assert.Equal({"Touch the row"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
             menu.DropDownItems(0).PerformClick() : s.Pump()
-            Assert.True("_RowNum,id,Item name,0,1,one,1,2,touched" = Values(lo), Values(lo) & String.Join(vbLf, s.Messages))
+            Assert.Equal("_RowNum,id,Item name,0,1,one,1,2,touched", Values(lo))
 
             ' The context menu of a row shows the view for that row on its sheet.
             s.App.OnSheetBeforeRightClick(s.Sheet, s.Sheet.Range("D4")) : s.Pump()
@@ -224,6 +224,7 @@ Public Class PublishFrameworkTests
             s.OnDialog(Of FormConnect)(
                 Sub(f)
                     ConnectPages(f, server)
+                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxFrameworkLanguage"), "English")
                     AddInSession.PressButton(f, "ButtonFinish")
                 End Sub)
             s.Click("ButtonMakeFrameworkWorkbook")
@@ -232,7 +233,6 @@ Public Class PublishFrameworkTests
             Assert.Contains("jc_fw_touch", Values(handlers))
 
             ' Removing the framework drops its tables.
-            s.Messages.Clear()
             ManageFramework(s, server, "RadioButtonRemoveFramework")
             Assert.Equal(0L, Convert.ToInt64(Query(server, "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = 'xls'").Rows(0)(0)))
         End Using
