@@ -110,10 +110,10 @@ Public Class DbObjectType
             Return [Is]("MENUSEPARATOR")
         End Get
     End Property
-    ''' <summary>Objects whose rows are read through a SELECT or a web request (so a query list may hold them).</summary>
+    ''' <summary>Objects whose rows are read through a SELECT or a web request (so a query list may hold them); no type yet: the object is still to be chosen.</summary>
     Public ReadOnly Property IsQueryListSupported As Boolean
         Get
-            Return IsDb OrElse IsWeb OrElse IsText
+            Return IsEmpty OrElse IsDb OrElse IsWeb OrElse IsText
         End Get
     End Property
     ''' <summary>Objects that take parameters: routines, code, web and text commands.</summary>

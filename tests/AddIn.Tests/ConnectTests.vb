@@ -59,7 +59,7 @@ Public Class ConnectTests
             Dim rows = Function() AddInSession.Rows(s.Sheet.Range("B3").ListObject)
             s.Connect(server, "ja_orders")
             s.SelectCell("C4")
-            Assert.False(s.Enabled("DropDownQueryList"))
+            Assert.True(s.Enabled("DropDownQueryList"))
             ' Configure Query List opens on the object page: the list enabled and another object chosen.
             s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "ja_items", queryList:=True))
             s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))

@@ -114,8 +114,9 @@ Public Class SaveLoadTests
             Assert.Equal("2 pear 21", Db(server)(1))
 
             s.Type(Cell(lo, 3, 5), "31")
+            Dim before = String.Join("|", AddInSession.Rows(lo))
             Assert.Equal({"OK"}, RunSaveLoad(s, "ButtonDbSaveWorkbook"))
-            Assert.Equal("3 plum 31", Db(server)(2))
+            Assert.True("3 plum 31" = Db(server)(2), before & " / " & String.Join("|", AddInSession.Rows(lo)) & " / " & String.Join("|", Db(server)) & " / " & String.Join("|", s.Messages))
             Assert.Empty(s.Messages)
         End Using
     End Sub

@@ -89,6 +89,7 @@ Friend NotInheritable Class TaskPaneManager
     End Sub
 
     Friend Shared Function AllPartsClosed(ByVal dlo As DbListObject) As Boolean
+        If dlo.ListObject Is Nothing Then Return False ' a pivot table has no task parts
         Dim list As List(Of TaskPartInfo) = ListObjectInfos(dlo.ListObject)
         Return list.Count > 0 AndAlso list.All(Function(i) i.Closed)
     End Function

@@ -55,6 +55,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property QueryType As XlQueryType
             Get
                 If SourceTypeValue <> XlPivotTableSourceType.xlExternal Then Throw Fail("Unable to get the QueryType property of the PivotCache class")
+                If Recordset IsNot Nothing Then Return XlQueryType.xlADORecordset
                 Return If(CStr(If(Connection, "")).StartsWith("ODBC;", StringComparison.OrdinalIgnoreCase), XlQueryType.xlODBCQuery, XlQueryType.xlOLEDBQuery)
             End Get
         End Property
@@ -76,7 +77,34 @@ Namespace Microsoft.Office.Interop.Excel
             Return Nothing
         End Function
 
-        ''' <summary>External data cannot be read here (no OLE DB/ODBC); worksheet sources refresh their pivot tables.</summary>
+        ''' <summary>The source's columns, each its field name followed by its values: those of an ADO recordset (read through its
+        ''' Fields, MoveFirst, MoveNext and EOF) or of a worksheet source range.</summary>
+        Friend Function SourceColumns() As List(Of List(Of String))
+            Dim cols As New List(Of List(Of String))
+            Dim rs = Recordset
+            If rs IsNot Nothing Then
+                For i = 0 To CInt(rs.Fields.Count) - 1
+                    cols.Add(New List(Of String) From {CStr(rs.Fields(i).Name)})
+                Next
+                If rs.RecordCount > 0 Then rs.MoveFirst()
+                Do Until CBool(rs.EOF)
+                    For i = 0 To cols.Count - 1
+                        cols(i).Add(Convert.ToString(rs.Fields(i).Value))
+                    Next
+                    rs.MoveNext()
+                Loop
+                Return cols
+            End If
+            Dim src = SourceRange()
+            If src Is Nothing Then Return cols
+            Dim a = src.Parts(0)
+            For c = a.C1 To a.C2
+                cols.Add(Enumerable.Range(a.R1, a.R2 - a.R1 + 1).Select(Function(r) Convert.ToString(src.Worksheet.GetValue(r, c))).ToList())
+            Next
+            Return cols
+        End Function
+
+        ''' <summary>External data cannot be read here (no OLE DB/ODBC) but from an ADO recordset; recordset and worksheet sources refresh their pivot tables.</summary>
         Public Sub Refresh()
             If SourceTypeValue = XlPivotTableSourceType.xlExternal AndAlso Recordset Is Nothing Then Throw New COMException("The OLE DB/ODBC provider of this pivot cache is not available in this Excel host.", &H80004005)
             For Each ws In Book.SheetList.OfType(Of Worksheet)()
@@ -135,18 +163,14 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Friend Sub LoadFields()
-            Dim src = Cache.SourceRange()
-            If src Is Nothing Then Return
-            Dim a = src.Parts(0)
-            For c = a.C1 To a.C2
-                Dim n = Convert.ToString(src.Worksheet.GetValue(a.R1, c))
+            For Each col In Cache.SourceColumns()
+                Dim n = col(0)
                 Dim f = FieldList.Find(Function(x) x.SourceName = n)
                 If f Is Nothing Then f = New PivotField(Me, n) : FieldList.Add(f)
                 Dim seen As New HashSet(Of String)(f.ItemList.Select(Function(i) i.Name))
                 ' Items no longer in the source stay (as Excel keeps them) with no records.
                 f.ItemList.ForEach(Sub(i) i.Records = 0)
-                For r = a.R1 + 1 To a.R2
-                    Dim v = Convert.ToString(src.Worksheet.GetValue(r, c))
+                For Each v In col.Skip(1)
                     If seen.Add(v) Then f.ItemList.Add(New PivotItem(f, v))
                     f.ItemList.Find(Function(i) i.Name = v).Records += 1
                 Next

@@ -1,0 +1,40 @@
+Imports Galtario.ConnectionWizard
+Imports SaveToDB.Forms
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>Issue 11, job 1 (last part): ButtonConnectPivotToDB inserts a table's data as a pivot table.</summary>
+Public Class PivotTests
+
+    ''' <summary>The wizard's table is loaded into a pivot table at the cell given: its fields are the table's columns, with
+    ''' the values as items; ButtonDbLoad reloads it.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub ConnectPivotToDB_InsertsAPivotTableOfTheTable(server As String)
+        Query(server, "DROP TABLE IF EXISTS jf_sales|CREATE TABLE jf_sales (id int PRIMARY KEY, fruit varchar(20), qty int)|" &
+              "INSERT INTO jf_sales VALUES (1,'apple',5),(2,'pear',3),(3,'apple',2)")
+        Try
+            Using s As New AddInSession()
+                s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "jf_sales"))
+                s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
+                s.OnInputBox("=$C$4")
+                s.Click("ButtonConnectPivotToDB")
+                Assert.True(CType(s.Sheet.PivotTables(), Excel.PivotTables).Count = 1, "no pivot table: " & String.Join(" | ", s.Messages))
+                Dim pt = s.Sheet.Range("C4").PivotTable
+                Assert.Equal("$C$4", CType(pt.TableRange1.Cells(1, 1), Excel.Range).Address)
+                Dim fields = CType(pt.PivotFields(), Excel.PivotFields).Cast(Of Excel.PivotField)()
+                Assert.Equal({"id", "fruit", "qty"}, fields.Select(Function(f) f.SourceName))
+                Dim fruit = CType(pt.PivotFields("fruit"), Excel.PivotField)
+                Dim items = Function() CType(fruit.PivotItems(), Excel.PivotItems).Cast(Of Excel.PivotItem)().Select(Function(i) i.Name & i.RecordCount)
+                Assert.Equal({"apple2", "pear1"}, items())
+                ' Load reloads the pivot table's data from the database.
+                Query(server, "INSERT INTO jf_sales VALUES (4,'fig',1)")
+                s.SelectCell("D5")
+                s.Click("ButtonDbLoad")
+                Assert.Equal({"apple2", "pear1", "fig1"}, items())
+                Assert.True(s.Messages.Count = 0, String.Join(" | ", s.Messages))
+            End Using
+        Finally
+            Query(server, "DROP TABLE IF EXISTS jf_sales")
+        End Try
+    End Sub
+
+End Class
