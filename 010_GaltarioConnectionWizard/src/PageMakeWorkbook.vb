@@ -51,6 +51,8 @@ Public Class PageMakeWorkbook
                 ' so the list is never empty.
                 Me.LanguageList.Insert(0, New CultureInfo("en-Us"))
             End If
+            ' Mono's combo box does not move to the first item added to its empty data source.
+            If Me.ComboBoxFrameworkLanguage.SelectedIndex < 0 Then Me.ComboBoxFrameworkLanguage.SelectedIndex = 0
         Else
             ' Cleared before reloading so sheets from an earlier run are not listed twice.
             ConnectionData.SheetObjectInfoList.Clear()

@@ -3,19 +3,29 @@ Imports SaveToDB.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>Issue 11, jobs 2 (Save), 3 (Load) and 11 (a harmless mistake), from the ribbon of the add-in in the Excel
-''' stand-in, on a table jb_items (id key, name, qty) inserted at B3 (_RowNum B, id C, name D, qty E).</summary>
+''' stand-in, on a table jb_items&lt;process id&gt; (id key, name, qty) inserted at B3 (_RowNum B, id C, name D, qty E).</summary>
 Public Class SaveLoadTests
+    Implements IDisposable
 
-    Private Shared Function Start(server As String, ByRef lo As Excel.ListObject) As AddInSession
-        Query(server, "DROP TABLE IF EXISTS jb_items|CREATE TABLE jb_items (id int PRIMARY KEY, name varchar(20), qty int)|" &
-              "INSERT INTO jb_items VALUES (1,'apple',10),(2,'pear',20),(3,'plum',30)")
+    ' One table a test process, so that runs at the same time do not share it; dropped after each test.
+    Private Shared ReadOnly Table As String = "jb_items" & Process.GetCurrentProcess().Id
+    Private _server As String
+
+    Private Function Start(server As String, ByRef lo As Excel.ListObject) As AddInSession
+        _server = server
+        Query(server, $"DROP TABLE IF EXISTS {Table}|CREATE TABLE {Table} (id int PRIMARY KEY, name varchar(20), qty int)|" &
+              $"INSERT INTO {Table} VALUES (1,'apple',10),(2,'pear',20),(3,'plum',30)")
         Dim s As New AddInSession()
-        lo = s.Connect(server, "jb_items")
+        lo = s.Connect(server, Table)
         Return s
     End Function
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _server IsNot Nothing Then Query(_server, "DROP TABLE IF EXISTS " & Table)
+    End Sub
+
     Private Shared Function Db(server As String) As String()
-        Return Query(server, "SELECT id, name, qty FROM jb_items ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
+        Return Query(server, $"SELECT id, name, qty FROM {Table} ORDER BY id").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
     End Function
 
     Private Shared Function Sorted(rows As String()) As String()
@@ -105,7 +115,7 @@ Public Class SaveLoadTests
             s.Click("ButtonDbSaveByMergeSQL")
             ' Merge sends every row: an update and an insert where it is missing.
             Assert.Equal(3, sql.ToLowerInvariant().Split({"insert into"}, StringSplitOptions.None).Length - 1)
-            Query(server, "DELETE FROM jb_items WHERE id = 3")
+            Query(server, $"DELETE FROM {Table} WHERE id = 3")
             s.Click("ButtonDbSaveByMerge")
             Assert.Equal({"1 apple 11", "2 pear 20", "3 plum 30"}, Db(server))
 
@@ -114,9 +124,8 @@ Public Class SaveLoadTests
             Assert.Equal("2 pear 21", Db(server)(1))
 
             s.Type(Cell(lo, 3, 5), "31")
-            Dim before = String.Join("|", AddInSession.Rows(lo))
             Assert.Equal({"OK"}, RunSaveLoad(s, "ButtonDbSaveWorkbook"))
-            Assert.True("3 plum 31" = Db(server)(2), before & " / " & String.Join("|", AddInSession.Rows(lo)) & " / " & String.Join("|", Db(server)) & " / " & String.Join("|", s.Messages))
+            Assert.Equal("3 plum 31", Db(server)(2))
             Assert.Empty(s.Messages)
         End Using
     End Sub
@@ -130,13 +139,13 @@ Public Class SaveLoadTests
             Dim n = 40
             For Each button In {"ButtonDbLoad", "ButtonDbLoadTableFull", "ButtonDbLoadSheet"}
                 n += 1
-                Query(server, $"UPDATE jb_items SET qty = {n} WHERE id = 3|INSERT INTO jb_items VALUES ({n}, 'new', {n})")
+                Query(server, $"UPDATE {Table} SET qty = {n} WHERE id = 3|INSERT INTO {Table} VALUES ({n}, 'new', {n})")
                 s.Click(button)
                 Assert.Equal(Db(server), Sorted(AddInSession.Rows(lo)))
             Next
             Assert.Empty(s.Messages)
 
-            Query(server, "UPDATE jb_items SET qty = 50 WHERE id = 3")
+            Query(server, $"UPDATE {Table} SET qty = 50 WHERE id = 3")
             s.Type(Cell(lo, 1, 4), "apricot")
             Assert.Equal({"OK"}, RunSaveLoad(s, "ButtonDbLoadWorkbook"))
             Assert.Single(s.Messages)
