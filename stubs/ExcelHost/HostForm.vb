@@ -53,6 +53,8 @@ Friend NotInheritable Class HostForm
         Next
         AddHandler _timer.Tick, Sub() RefreshView()
         AddHandler Application.Idle, Sub() _ribbon?.RefreshPending()
+        ' Office reads the controls' states when the ribbon first shows, after the add-in's Startup.
+        AddHandler Shown, Sub() _ribbon?.Invalidate()
         _timer.Start()
     End Sub
 
@@ -91,6 +93,7 @@ Friend NotInheritable Class HostForm
             _ribbon?.RefreshPending()
         Next
         If Not list Then Return
+        _ribbon?.RefreshPending()
         RefreshView()
         If _ribbon IsNot Nothing Then Console.Write(_ribbon.Describe())
         Console.WriteLine("sheet " & CStr(If(Sheet?.Name, "")) & ", task panes " & _panes.Count)
