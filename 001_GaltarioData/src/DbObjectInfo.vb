@@ -45,7 +45,16 @@ Public Class DbObjectInfo : Implements IDbObjectInfo
     Public Property UpdateProcedure As String Implements IDbObjectInfo.UpdateProcedure
     Public Property DeleteProcedure As String Implements IDbObjectInfo.DeleteProcedure
     Public Property EditProcedureType As String Implements IDbObjectInfo.EditProcedureType
+    Private _TranslatedName As String
     Public Property TranslatedName As String Implements IDbObjectInfo.TranslatedName
+        Get
+            ' Falls back to the object's name when there is no translation, as field infos do.
+            Return If(String.IsNullOrEmpty(_TranslatedName), ObjectName, _TranslatedName)
+        End Get
+        Set(value As String)
+            _TranslatedName = value
+        End Set
+    End Property
     Public Property TranslatedDescription As String Implements IDbObjectInfo.TranslatedDescription
     Public Property TranslatedComment As String Implements IDbObjectInfo.TranslatedComment
 

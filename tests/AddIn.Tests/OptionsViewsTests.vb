@@ -390,7 +390,7 @@ Public Class OptionsViewsTests
                 Dim pane = Panes(s).Single(Function(p) p.Title = "SaveToDB")
                 Dim image = AllControls(pane.Control).OfType(Of PictureBox)().Single()
                 For i = 1 To 100
-                    If image.Image IsNot Nothing Then Exit For
+                    If image.Image IsNot Nothing AndAlso image.Image.Width = 4 Then Exit For ' LoadAsync shows its initial image first
                     s.Pump() : Threading.Thread.Sleep(50)
                 Next
                 Assert.True(pane.Visible AndAlso pane.Control.Parent IsNot Nothing AndAlso image.Image IsNot Nothing)
