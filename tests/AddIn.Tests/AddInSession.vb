@@ -209,6 +209,15 @@ Friend NotInheritable Class AddInSession
         PumpEvents()
     End Sub
 
+    ''' <summary>Types text into a control key by key, as the keyboard does (WM_CHAR), so its KeyPress handlers run.</summary>
+    Friend Shared Sub TypeKeys(c As Control, text As String)
+        c.Focus()
+        For Each ch In text
+            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+        Next
+        PumpEvents()
+    End Sub
+
     Friend Shared Sub PressButton(f As Form, name As String)
         Dim b = Ctl(Of Button)(f, name)
         Assert.True(b.Enabled, name & " is disabled")

@@ -306,6 +306,24 @@ Public Class OptionsViewsTests
         End Using
     End Sub
 
+    ''' <summary>The parameter-values limit takes only the digits typed, as the timeouts do: OK saves the number.</summary>
+    <Fact>
+    Public Sub ParameterHistoryLimitTakesOnlyTypedDigits()
+        Using s As New AddInSession()
+            s.OnDialog(Of Form)(Sub(f)
+                                    Dim tabs = AddInSession.Ctl(Of TabControl)(f, "TabControl")
+                                    tabs.SelectedTab = tabs.TabPages("TabPageTabPageRibbonOptions")
+                                    Dim box = AddInSession.Ctl(Of TextBox)(f, "TextBoxParameterHistoryLimit")
+                                    box.Clear()
+                                    AddInSession.TypeKeys(box, "4x2")
+                                    AddInSession.PressButton(f, "ButtonOK")
+                                End Sub)
+            s.Click("ButtonOptions")
+            Assert.Equal(42, CInt(Registry.GetValue(AddInKey, "ParameterHistoryLimit", 0)))
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
     ''' <summary>Hiding the advanced items leaves the compact ribbon, also after a restart, with the options still at hand.</summary>
     <Fact>
     Public Sub HideAdvancedMenuItemsMakesTheRibbonCompact()

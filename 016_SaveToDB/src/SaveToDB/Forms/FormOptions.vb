@@ -75,8 +75,8 @@ Partial Public Class FormOptions
         DbRegistry.SetValue("ShowInfoGroup", CheckBoxShowInfoGroup.Checked)
 
         ' Empty text falls back to 50. The "0" prefix leaves the value unchanged: "0" & "120"
-        ' parses as 120. Text that is not digits, or a value above Integer.MaxValue, makes
-        ' Integer.Parse throw.
+        ' parses as 120. Only digits can be typed (TextBoxTimeout_KeyPress), but pasted text that
+        ' is not digits, or a value above Integer.MaxValue, still makes Integer.Parse throw.
         DbRegistry.ParameterHistoryLimit = If(String.IsNullOrEmpty(TextBoxParameterHistoryLimit.Text),
             50, Integer.Parse("0" & TextBoxParameterHistoryLimit.Text, CultureInfo.InvariantCulture))
 
@@ -271,7 +271,7 @@ Partial Public Class FormOptions
     End Sub
 
     Private Sub TextBoxTimeout_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) _
-        Handles TextBoxConnectionTimeout.KeyPress, TextBoxCommandTimeout.KeyPress
+        Handles TextBoxConnectionTimeout.KeyPress, TextBoxCommandTimeout.KeyPress, TextBoxParameterHistoryLimit.KeyPress
         ' Only digits and control keys such as Backspace pass. Text pasted into the box does not
         ' raise KeyPress.
         If Char.IsDigit(e.KeyChar) = False And Char.IsControl(e.KeyChar) = False Then
