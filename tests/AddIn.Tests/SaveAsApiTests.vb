@@ -131,7 +131,9 @@ Public Class SaveAsApiTests
             api.MoveFirst()
             Assert.Equal({"1", "apple", "1.5"}, fields())
             Assert.Equal(1.0, CDbl(s.App.Range(cursorName).Value))
-            api.MoveNext()
+            ' MoveNext and MovePrevious tell whether the cursor moved (a macro's Do While loop).
+            Assert.False(api.MovePrevious())
+            Assert.True(api.MoveNext())
             Assert.Equal({"2", "pear", "2.25"}, fields())
             ' A value typed into a form field goes into the cursor row of the table.
             s.Type("G2", "pear9")

@@ -224,11 +224,13 @@ Public Class AddInUtilities
 
         If sd Is Nothing Then Exit Function
 
-        ' The target row is not range-checked here. The ribbon is refreshed only when
-        ' UpdateCursorRow accepts it.
-        If Not sd.UpdateCursorRow(sd.CursorRow + 1) Then Exit Function
+        ' The target row is not range-checked here: UpdateCursorRow leaves the cursor where it is
+        ' outside the table. It returns True only when the move reloaded detail tables through the
+        ' cursor fields (the ribbon is refreshed then), so the cursor row tells whether it moved.
+        Dim row As Integer = sd.CursorRow
+        If sd.UpdateCursorRow(row + 1) Then DbExcelEvents.DbRibbonUpdate.UpdateRibbon()
 
-        DbExcelEvents.DbRibbonUpdate.UpdateRibbon()
+        Return sd.CursorRow <> row
     End Function
 
     Public Function MovePrevious(Optional ByVal ListObject As Microsoft.Office.Interop.Excel.ListObject = Nothing) As Boolean Implements IAddInUtilities.MovePrevious
@@ -236,10 +238,10 @@ Public Class AddInUtilities
 
         If sd Is Nothing Then Exit Function
 
-        If Not sd.UpdateCursorRow(sd.CursorRow - 1) Then Exit Function
+        Dim row As Integer = sd.CursorRow
+        If sd.UpdateCursorRow(row - 1) Then DbExcelEvents.DbRibbonUpdate.UpdateRibbon()
 
-        DbExcelEvents.DbRibbonUpdate.UpdateRibbon()
-
+        Return sd.CursorRow <> row
     End Function
 End Class
 End Namespace
