@@ -28,6 +28,9 @@ Partial Class FormCalendar
         '
         'MonthCalendar1
         '
+        ' 8 pt, not the form's 8.25: Mono makes the date cells Font.Height high (13 px at 8.25 pt, a pixel short of the
+        ' line libgdiplus lays out), and a line that does not fit is not drawn, leaving no days to pick.
+        Me.MonthCalendar1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!)
         Me.MonthCalendar1.Location = New System.Drawing.Point(0, 0)
         Me.MonthCalendar1.MaxSelectionCount = 1
         Me.MonthCalendar1.Name = "MonthCalendar1"
