@@ -24,9 +24,9 @@ Public Class FormCalendar
                 value = DateTime.Now
             End If
             ' MonthCalendar throws for dates outside its MinDate to MaxDate range, so today is
-            ' used as a fallback.
+            ' used as a fallback. SetDate, as Mono's SelectionEnd does not show the date's month.
             Try
-                MonthCalendar1.SelectionEnd = value
+                MonthCalendar1.SetDate(value)
             Catch aoorgeEx As ArgumentOutOfRangeException
                 MonthCalendar1.SelectionEnd = DateTime.Now
             End Try
