@@ -379,7 +379,7 @@ Public Class ParserHtml : Implements IParser
       Return False
     End If
 
-    If text.IndexOf("<html", StringComparison.OrdinalIgnoreCase) > 0 AndAlso text.IndexOf("<body", StringComparison.OrdinalIgnoreCase) > 0 Then
+    If text.IndexOf("<html", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso text.IndexOf("<body", StringComparison.OrdinalIgnoreCase) > 0 Then
       Return True
     End If
 

@@ -14,7 +14,7 @@ Public Class WebDataTests
             server.Add("/p1", "{""d"":{""results"":[{""Name"":""a"",""Qty"":1},{""Name"":""b"",""Qty"":2}],""__next"":""" & server.Url & "p2""}}", "application/json")
             server.Add("/p2", "{""d"":{""results"":[{""Name"":""c"",""Qty"":3}]}}", "application/json")
             server.Add("/x", "<?xml version=""1.0""?><items><item><Name>a</Name><Qty>1</Qty></item><item><Name>b</Name><Qty>2</Qty></item></items>", "application/xml")
-            server.Add("/h", "<!DOCTYPE html><html><body><table><tr><th>Name</th><th>Qty</th></tr><tr><td>a</td><td>1</td></tr><tr><td>b</td><td>2</td></tr></table></body></html>", "text/html")
+            server.Add("/h", "<html><body><table><tr><th>Name</th><th>Qty</th></tr><tr><td>a</td><td>1</td></tr><tr><td>b</td><td>2</td></tr></table></body></html>", "text/html")
             server.Add("/c", "Name,Qty" & vbCrLf & """a, x"",1" & vbCrLf & "b,2" & vbCrLf, "text/csv")
 
             Dim text As String = Nothing
