@@ -22,7 +22,7 @@ Public Class WizardTests
             ui.Dialogs.Enqueue(
                 Sub(f)
                     Dim w = DirectCast(f, FormConnect)
-                    Dim pp = DirectCast(w.SelectedPage, PageProvider)
+                    Dim pp = DirectCast(w.SelectedPage, Galtario.ConnectionWizard.PageProvider)
                     Dim i = pp.ProviderList.ToList().FindIndex(Function(p) p.Provider.ProviderName = providerName)
                     Assert.True(i >= 0, providerName & " is not listed")
                     pp.TableProviders.ClearSelection()
