@@ -3,7 +3,9 @@ Imports System.Net
 Imports Galtario.Data
 Imports Galtario.WebData
 Imports Galtario.WebAuth
-Imports Microsoft.OData
+Imports Microsoft.Data.Edm
+Imports Microsoft.Data.OData
+Imports Microsoft.OData.Core
 
 
 Namespace Galtario.Data

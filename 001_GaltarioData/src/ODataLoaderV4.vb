@@ -1,5 +1,5 @@
 Imports System.Xml
-Imports Microsoft.OData
+Imports Microsoft.OData.Core
 Imports Microsoft.OData.Edm
 Imports Microsoft.OData.Edm.Expressions
 

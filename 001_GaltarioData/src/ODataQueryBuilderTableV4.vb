@@ -1,6 +1,6 @@
 Imports System.Globalization
 Imports System.Text
-Imports Microsoft.OData
+Imports Microsoft.OData.Core
 Imports Microsoft.OData.Edm
 
 Namespace Galtario.Data

@@ -11,9 +11,6 @@ Imports SaveToDB.ExcelApp
 Imports Galtario.Data.DataModule
 Imports Galtario.Core.DialogForms
 Imports TableViews.DvOptions
-Imports Galtario.Core.LocalizationManager
-Imports Galtario.Core.AppHelp
-Imports Path = System.IO.Path
 
 Namespace SaveToDB.DbExcelEvents
 	''' <summary>
