@@ -39,9 +39,14 @@ Friend NotInheritable Class HostForm
         AddHandler _grid.CellDoubleClick, AddressOf Grid_CellDoubleClick
         AddHandler _grid.CellMouseClick, AddressOf Grid_CellMouseClick
         AddHandler _grid.KeyDown, AddressOf Grid_KeyDown
-        ' Excel disables its built-in "New" control (id 18) while a cell is being edited.
-        AddHandler _grid.CellBeginEdit, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = False
-        AddHandler _grid.CellEndEdit, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = True
+        ' Mono's grid raises no cell click for its headers: a right-click on a row or column header shows Excel's commands for it.
+        AddHandler _grid.MouseUp, Sub(s, e)
+                                      Dim hit = _grid.HitTest(e.X, e.Y)
+                                      If e.Button = MouseButtons.Right AndAlso Sheet IsNot Nothing AndAlso hit.Type = DataGridViewHitTestType.RowHeader Then HeaderMenu(hit.RowIndex, -1)
+                                      If e.Button = MouseButtons.Right AndAlso Sheet IsNot Nothing AndAlso hit.Type = DataGridViewHitTestType.ColumnHeader Then HeaderMenu(-1, hit.ColumnIndex)
+                                  End Sub
+        ' Excel disables its built-in "New" control (id 18) while a cell is being edited (Mono's grid does not pair its begin- and end-edit events).
+        AddHandler Application.Idle, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = Not _grid.IsCurrentCellInEditMode
         AddHandler _grid.ColumnWidthChanged, Sub(s, e) If Not _syncing Then CType(Sheet.Columns(e.Column.Index + 1), Excel.Range).ColumnWidth = e.Column.Width / 7.0
         Controls.Add(_content)
         Controls.Add(_sheetTabs)
@@ -86,11 +91,12 @@ Friend NotInheritable Class HostForm
     ''' <summary>Presses the given ribbon controls, then (for --list) prints the ribbon and closes.</summary>
     Public Sub RunScript(clicks As List(Of String), list As Boolean)
         For Each id In clicks
+            ' The states the add-in gives after its start apply first: a control disabled when the ribbon was built takes no click.
+            _ribbon?.RefreshPending()
             Dim it = _ribbon?.Find(id)
             Console.WriteLine("click " & id & If(it Is Nothing, ": not found", ""))
             it?.PerformClick()
             Application.DoEvents()
-            _ribbon?.RefreshPending()
         Next
         If Not list Then Return
         _ribbon?.RefreshPending()
@@ -153,6 +159,69 @@ Friend NotInheritable Class HostForm
         Next
         If menu.Items.Count > 0 Then menu.Show(_grid, _grid.PointToClient(Cursor.Position))
     End Sub
+
+    ''' <summary>A header outside the selection is selected; rows are deleted; columns are hidden or unhidden, and the
+    ''' table under a column is sorted or filtered to one of its values, through the table's Sort and AutoFilter.</summary>
+    Private Sub HeaderMenu(row As Integer, col As Integer)
+        Dim target = DirectCast(If(row < 0, Sheet.Columns(col + 1), Sheet.Rows(row + 1)), Excel.Range)
+        Dim sel = TryCast(_app.Selection, Excel.Range)
+        If sel Is Nothing OrElse _app.Intersect(sel, target) Is Nothing Then target.Select() : sel = target
+        Dim menu As New ContextMenuStrip()
+        Dim add = Sub(items As ToolStripItemCollection, text As String, action As Action)
+                      items.Add(text, Nothing, Sub()
+                                                   Try
+                                                       action()
+                                                   Catch ex As Exception
+                                                       MessageBox.Show(ex.Message, "Excel host")
+                                                   End Try
+                                               End Sub)
+                  End Sub
+        If row >= 0 Then
+            add(menu.Items, "Delete", Sub() sel.EntireRow.Delete())
+        Else
+            add(menu.Items, "Hide", Sub() sel.EntireColumn.Hidden = True)
+            add(menu.Items, "Unhide", Sub() sel.EntireColumn.Hidden = False)
+            Dim lo = Sheet.ListObjects.Cast(Of Excel.ListObject)().FirstOrDefault(Function(t) _app.Intersect(t.Range, target) IsNot Nothing)
+            If lo IsNot Nothing Then
+                Dim field = col + 2 - lo.Range.Column
+                Dim sort = Sub(order As Excel.XlSortOrder)
+                               lo.Sort.SortFields.Clear()
+                               lo.Sort.SortFields.Add(lo.ListColumns(field).Range, , order)
+                               lo.Sort.Apply()
+                           End Sub
+                add(menu.Items, "Sort Ascending", Sub() sort(Excel.XlSortOrder.xlAscending))
+                add(menu.Items, "Sort Descending", Sub() sort(Excel.XlSortOrder.xlDescending))
+                Dim filter As New ToolStripMenuItem("Filter")
+                If lo.DataBodyRange IsNot Nothing Then
+                    For Each v In lo.ListColumns(field).DataBodyRange.Cells.Cast(Of Excel.Range)().Select(Function(c) CStr(c.Text)).Distinct().OrderBy(Function(t) t)
+                        add(filter.DropDownItems, If(v = "", "(Blanks)", v), Sub() lo.Range.AutoFilter(field, "=" & v))
+                    Next
+                End If
+                add(filter.DropDownItems, "Clear Filter", Sub() lo.Range.AutoFilter(field))
+                menu.Items.Add(filter)
+            End If
+        End If
+        menu.Show(_grid, _grid.PointToClient(Cursor.Position))
+    End Sub
+
+    ''' <summary>Escape cancels a cell edit (nothing is entered); Ctrl+T makes a table of the selection (Excel's Insert, Table).</summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
+        If keyData = Keys.Escape AndAlso _grid.IsCurrentCellInEditMode Then
+            _grid.CancelEdit()
+            _grid.InvalidateCell(_grid.CurrentCell)
+            _grid.Focus()
+            Return True
+        End If
+        If keyData = (Keys.Control Or Keys.T) AndAlso Not _grid.IsCurrentCellInEditMode AndAlso Sheet IsNot Nothing Then
+            Try
+                Sheet.ListObjects.Add(Excel.XlListObjectSourceType.xlSrcRange, _app.Selection, , Excel.XlYesNoGuess.xlYes)
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Excel host")
+            End Try
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
     Private Sub Grid_KeyDown(sender As Object, e As KeyEventArgs)
         If e.KeyCode = Keys.Delete AndAlso Not _grid.IsCurrentCellInEditMode Then

@@ -147,6 +147,11 @@ Friend NotInheritable Class RibbonHost
         Dim columns As New FlowLayoutPanel() With {.Dock = DockStyle.Fill, .AutoSize = True, .FlowDirection = FlowDirection.TopDown, .WrapContents = True, .MaximumSize = New Drawing.Size(0, 92), .Padding = New Padding(0)}
         box.Controls.Add(columns)
         flow.Controls.Add(box)
+        ' Mono's flow panel does not widen to its wrapped columns: it is made as wide as its last column reaches.
+        AddHandler columns.Layout, Sub()
+                                       Dim w = columns.Controls.Cast(Of Control)().Where(Function(x) x.Visible).Select(Function(x) x.Right + x.Margin.Right).DefaultIfEmpty(0).Max()
+                                       If columns.MinimumSize.Width <> w Then columns.MinimumSize = New Drawing.Size(w, 0)
+                                   End Sub
         Register(g, c, Sub()
                            box.Text = Label(g, c)
                            box.Visible = Visible(g, c)
@@ -160,7 +165,7 @@ Friend NotInheritable Class RibbonHost
             strip.Items.Add(it)
             columns.Controls.Add(strip)
             ' A hidden control takes no place in its group.
-            AddHandler it.AvailableChanged, Sub() strip.Visible = it.Available
+            AddHandler it.VisibleChanged, Sub() strip.Visible = it.Available
             strip.Visible = it.Available
         Next
     End Sub

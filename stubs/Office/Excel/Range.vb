@@ -201,7 +201,8 @@ Namespace Microsoft.Office.Interop.Excel
                 Return Convert.ToString(v)
             End If
             Try
-                Return Microsoft.VisualBasic.Strings.Format(v, fmt.Replace("mm", "MM").Replace("hh:MM", "hh:mm").Replace("HH:MM", "HH:mm").Replace(":MM:", ":mm:"))
+                ' Excel's m is the month (.NET's M) unless it stands after h or before s, where it is the minute.
+                Return Microsoft.VisualBasic.Strings.Format(v, Regex.Replace(fmt, "m+", Function(m) If(Regex.IsMatch(fmt.Substring(0, m.Index), "h[^A-Za-z]*$", RegexOptions.IgnoreCase) OrElse Regex.IsMatch(fmt.Substring(m.Index + m.Length), "^[^A-Za-z]*s", RegexOptions.IgnoreCase), m.Value, m.Value.ToUpperInvariant())))
             Catch ex As Exception
                 Return Convert.ToString(v)
             End Try
