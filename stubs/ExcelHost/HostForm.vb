@@ -39,6 +39,8 @@ Friend NotInheritable Class HostForm
         AddHandler _grid.CellDoubleClick, AddressOf Grid_CellDoubleClick
         AddHandler _grid.CellMouseClick, AddressOf Grid_CellMouseClick
         AddHandler _grid.KeyDown, AddressOf Grid_KeyDown
+        ' A click in Mono's grid leaves the keyboard focus where it was (a tool strip, a closed menu): the grid takes it.
+        AddHandler _grid.MouseDown, Sub() If Not _grid.ContainsFocus Then _grid.Focus()
         ' Mono's grid raises no cell click for its headers: a right-click on a row or column header shows Excel's commands for it.
         AddHandler _grid.MouseUp, Sub(s, e)
                                       Dim hit = _grid.HitTest(e.X, e.Y)
@@ -204,20 +206,12 @@ Friend NotInheritable Class HostForm
         menu.Show(_grid, _grid.PointToClient(Cursor.Position))
     End Sub
 
-    ''' <summary>Escape cancels a cell edit (nothing is entered); Ctrl+T makes a table of the selection (Excel's Insert, Table).</summary>
+    ''' <summary>Escape cancels a cell edit (nothing is entered).</summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
         If keyData = Keys.Escape AndAlso _grid.IsCurrentCellInEditMode Then
             _grid.CancelEdit()
             _grid.InvalidateCell(_grid.CurrentCell)
             _grid.Focus()
-            Return True
-        End If
-        If keyData = (Keys.Control Or Keys.T) AndAlso Not _grid.IsCurrentCellInEditMode AndAlso Sheet IsNot Nothing Then
-            Try
-                Sheet.ListObjects.Add(Excel.XlListObjectSourceType.xlSrcRange, _app.Selection, , Excel.XlYesNoGuess.xlYes)
-            Catch ex As Exception
-                MessageBox.Show(ex.Message, "Excel host")
-            End Try
             Return True
         End If
         Return MyBase.ProcessCmdKey(msg, keyData)
@@ -227,6 +221,16 @@ Friend NotInheritable Class HostForm
         If e.KeyCode = Keys.Delete AndAlso Not _grid.IsCurrentCellInEditMode Then
             TryCast(_app.Selection, Excel.Range)?.ClearContents()
             e.Handled = True
+        End If
+        ' Ctrl+T makes a table of the selection (Excel's Insert, Table); Mono's grid has already begun an edit on the key.
+        If e.KeyData = (Keys.Control Or Keys.T) Then
+            _grid.CancelEdit()
+            e.SuppressKeyPress = True
+            Try
+                Sheet.ListObjects.Add(Excel.XlListObjectSourceType.xlSrcRange, _app.Selection, , Excel.XlYesNoGuess.xlYes)
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Excel host")
+            End Try
         End If
     End Sub
 #End Region

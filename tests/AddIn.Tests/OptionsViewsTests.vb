@@ -410,13 +410,14 @@ Public Class OptionsViewsTests
 #End Region
 
 #Region "Job 9: TableViews"
-    ''' <summary>A view of a typed table is saved (FormSaveViewAs), Show All shows the hidden column, the view picked again
-    ''' hides it; FormTableViews renames and deletes it.</summary>
+    ''' <summary>A view of a typed table is saved (FormSaveViewAs), Show All shows the hidden column and the filtered row, the
+    ''' view picked again hides them; FormTableViews renames and deletes it.</summary>
     <Fact>
     Public Sub TableViewIsSavedPickedAndOrganized()
         Using s As New AddInSession()
             TypeTable(s)
             s.Sheet.Range("D2").EntireColumn.Hidden = True
+            s.Sheet.ListObjects(1).Range.AutoFilter(2, "=apple")
             s.OnDialog(Of Form)(Sub(f)
                                     TypeName(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxName"), "narrow")
                                     AddInSession.PressButton(f, "ButtonOK")
@@ -425,8 +426,10 @@ Public Class OptionsViewsTests
             Assert.Equal({"narrow"}, s.Items("DropDownTableView"))
             s.Click("ButtonShowAll")
             Assert.False(CBool(s.Sheet.Range("D2").EntireColumn.Hidden))
+            Assert.False(CBool(s.Sheet.Range("B4").EntireRow.Hidden))
             s.Select("DropDownTableView", "narrow")
             Assert.True(CBool(s.Sheet.Range("D2").EntireColumn.Hidden))
+            Assert.True(CBool(s.Sheet.Range("B4").EntireRow.Hidden))
 
             s.OnDialog(Of Form)(Sub(f)
                                     Dim views = AddInSession.Ctl(Of ListBox)(f, "ListBoxViews")

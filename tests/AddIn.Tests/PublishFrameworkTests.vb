@@ -159,12 +159,16 @@ Public Class PublishFrameworkTests
         Query(server, dropFramework & "|DROP VIEW IF EXISTS jc_fw_view|DROP TABLE IF EXISTS jc_fw|CREATE TABLE jc_fw (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_fw VALUES (1, 'one'), (2, 'two')|CREATE VIEW jc_fw_view AS SELECT id, name, 'detail' AS info FROM jc_fw")
         Query(server, If(server = "MySql", "DROP PROCEDURE IF EXISTS jc_fw_touch|CREATE PROCEDURE jc_fw_touch(id int) UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = id",
                          "DROP FUNCTION IF EXISTS jc_fw_touch|CREATE FUNCTION jc_fw_touch(id int) RETURNS void LANGUAGE sql AS $$ UPDATE jc_fw SET name = 'touched' WHERE jc_fw.id = jc_fw_touch.id $$"))
+        ' An action whose SQL fails: the table it updates is dropped after it is made.
+        Query(server, If(server = "MySql", "DROP PROCEDURE IF EXISTS jc_fw_fail|CREATE TABLE IF NOT EXISTS jc_fw_gone (id int)|CREATE PROCEDURE jc_fw_fail(id int) UPDATE jc_fw_gone SET id = id|DROP TABLE jc_fw_gone",
+                         "DROP FUNCTION IF EXISTS jc_fw_fail|CREATE TABLE IF NOT EXISTS jc_fw_gone (id int)|CREATE FUNCTION jc_fw_fail(id int) RETURNS void LANGUAGE sql AS $$ UPDATE jc_fw_gone SET id = jc_fw_fail.id $$|DROP TABLE jc_fw_gone"))
         Using s As New AddInSession()
             ManageFramework(s, server, "RadioButtonInstallFramework6")
             Assert.Equal({"Are you sure you want to install SaveToDB Framework to testdb?"}, s.Messages)
             s.Messages.Clear()
             Query(server, "INSERT INTO xls.handlers (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, EVENT_NAME, HANDLER_SCHEMA, HANDLER_NAME, HANDLER_TYPE, TARGET_WORKSHEET, MENU_ORDER, EDIT_PARAMETERS) VALUES " &
                   $"('{sch}', 'jc_fw', NULL, 'Actions', '{sch}', 'jc_fw_touch', {If(server = "MySql", "'PROCEDURE', '_RELOAD', 1, 0", "'FUNCTION', '_RELOAD', 1, false")}), " &
+                  $"('{sch}', 'jc_fw', NULL, 'Actions', '{sch}', 'jc_fw_fail', {If(server = "MySql", "'PROCEDURE', '_RELOAD', 2, 0", "'FUNCTION', '_RELOAD', 2, false")}), " &
                   $"('{sch}', 'jc_fw', NULL, 'ContextMenu', '{sch}', 'jc_fw_view', 'VIEW', 'jc context', 1, NULL), ('{sch}', 'jc_fw', 'name', 'DoubleClick', '{sch}', 'jc_fw_view', 'VIEW', 'jc double', 1, NULL)|" &
                   $"INSERT INTO xls.translations (TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, LANGUAGE_NAME, TRANSLATED_NAME) VALUES ('{sch}', 'jc_fw', 'name', 'en', 'Item name'), ('{sch}', 'jc_fw_touch', NULL, 'en', 'Touch the row')")
             s.OnDialog(Of FormConnect)(Sub(f) AddInSession.ConnectWizard(f, server, "jc_fw"))
@@ -179,9 +183,15 @@ Public Class PublishFrameworkTests
             s.SelectCell("D5")
             Dim menu = DirectCast(s.Item("MenuActions"), ToolStripDropDownItem)
             menu.ShowDropDown() : s.Pump()
-            Assert.Equal({"Touch the row"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+            Assert.Equal({"Touch the row", "jc_fw_fail"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
             menu.DropDownItems(0).PerformClick() : s.Pump()
             Assert.Equal("_RowNum,id,Item name,0,1,one,1,2,touched", Values(lo))
+            ' The failing action shows the database's error and changes nothing.
+            menu.ShowDropDown() : s.Pump()
+            menu.DropDownItems(1).PerformClick() : s.Pump()
+            Assert.Contains("jc_fw_gone", s.Messages.Single())
+            Assert.Equal({"1 one", "2 touched"}, Rows(server, "SELECT id, name FROM jc_fw ORDER BY id"))
+            s.Messages.Clear()
 
             ' The context menu of a row shows the view for that row on its sheet.
             s.App.OnSheetBeforeRightClick(s.Sheet, s.Sheet.Range("D4")) : s.Pump()
@@ -236,7 +246,7 @@ Public Class PublishFrameworkTests
             ManageFramework(s, server, "RadioButtonRemoveFramework")
             Assert.Equal(0L, Convert.ToInt64(Query(server, "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = 'xls'").Rows(0)(0)))
         End Using
-        Query(server, dropFramework & "|DROP VIEW jc_fw_view|DROP TABLE jc_fw|DROP " & If(server = "MySql", "PROCEDURE", "FUNCTION") & " jc_fw_touch")
+        Query(server, dropFramework & "|DROP VIEW jc_fw_view|DROP TABLE jc_fw|DROP " & If(server = "MySql", "PROCEDURE", "FUNCTION") & " jc_fw_touch|DROP " & If(server = "MySql", "PROCEDURE", "FUNCTION") & " jc_fw_fail")
     End Sub
 
 End Class
