@@ -111,7 +111,8 @@ Public Class FormConnectionManager
 
     ''' <summary>
     ''' args(0) is the program path and is skipped. Only the first non-switch argument becomes the
-    ''' file name. A one-character argument, even "/" or "-", counts as a file name.
+    ''' file name. A one-character argument, even "/" or "-", counts as a file name, and so does an
+    ''' argument that names an existing file (an absolute path starts with "/" on Linux).
     ''' </summary>
     Private Sub ReadCommandLineArgs()
         Dim args() As String = Environment.GetCommandLineArgs()
@@ -121,7 +122,7 @@ Public Class FormConnectionManager
 
         Dim i As Int32
         For i = 1 To args.Length() - 1
-            If args(i).Length() = 1 Then
+            If args(i).Length() = 1 OrElse File.Exists(args(i)) Then
                 optNoSwitchList.Add(args(i))
             ElseIf args(i).StartsWith("/", StringComparison.Ordinal) OrElse args(i).StartsWith("-", StringComparison.Ordinal) Then
                 optSwitchList.Add(args(i))
@@ -175,8 +176,9 @@ Public Class FormConnectionManager
         ' shown.
         Me.TableConnections.DataSource = Me.ConnectionStrings
 
+        ' Mono's GetPreferredWidth gives only the column's minimum width: the header's width is the least.
         For Each column As DataGridViewColumn In Me.TableConnections.Columns
-            column.Width = column.GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, False)
+            column.Width = Math.Max(column.GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, False), column.HeaderCell.PreferredSize.Width)
         Next column
 
         ' If the font cannot be created, the column keeps its default font.
@@ -213,10 +215,11 @@ Public Class FormConnectionManager
         ' чтение строк интерфейса
         LocalizationManager.Load(Me)
 
-        ' Each item's current text is used as the lookup key for its translation.
-        For i As Int32 = 0 To Me.ToolStripComboBoxProtection.Items.Count - 1
+        ' The English texts of the first three items are the lookup keys of their translations.
+        Dim protectionKeys() As String = {"Unprotected", "User protected", "Machine protected"}
+        For i As Int32 = 0 To protectionKeys.Length - 1
             Me.ToolStripComboBoxProtection.Items(i) = _
-                LocalizationManager.GetString(CStr(Me.ToolStripComboBoxProtection.Items(i)))
+                LocalizationManager.GetString(protectionKeys(i))
         Next i
 
         Dim langName As String = LocalizationManager.CultureInfo.TwoLetterISOLanguageName
@@ -403,10 +406,12 @@ Public Class FormConnectionManager
         ' A failed open clears FileName, which also resets the title and the status bar. The grid
         ' is unbound while the table is refilled and then bound afresh: Mono's grid maps its
         ' columns when bound, and its old binding adds rows of its own or hides the last one.
+        ' Mono's grid sizes its AllCells and Fill columns only in its layout.
         Me.TableConnections.DataSource = Nothing
         If Not ConnectionConfiguration.OpenConfiguration(Me.FileName, Me.ConnectionStrings, Me.ProtectionProviderName) Then Me.FileName = Nothing
         Me.TableConnections.BindingContext = New BindingContext()
         Me.TableConnections.DataSource = Me.ConnectionStrings
+        Me.TableConnections.PerformLayout()
 
         ' This must run after OpenConfiguration has filled ProtectionProviderName, because this
         ' setter rebuilds the protection combo from both values.

@@ -9,6 +9,7 @@ Public Class ConfigFileTests
             ' The entries of machine.config (Mono's: LocalSqlServer, LocalSqliteServer) are not the file's.
             Assert.Equal({"True|Main|MySql.Data.MySqlClient|Server=a;Database=db1", "True|Gone|Npgsql|Host=b", "True|Keep|Npgsql|Host=k", "False|Old|System.Data.SQLite|Data Source=c.db"}, ui.Rows())
             Dim f = ui.Form
+            Assert.All({f.ColumnProviderName, f.ColumnConnectionString}, Sub(c) Assert.True(c.Width > 100, c.Name & " " & c.Width)) ' sized to the file's rows
             ui.Edit(0, f.ColumnName, "Main2")
             ui.Edit(3, f.ColumnConnectionString, "Data Source=d.db")
             ui.Edit(0, f.ColumnEnable, False)

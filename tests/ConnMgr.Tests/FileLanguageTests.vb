@@ -30,7 +30,7 @@ Public Class FileLanguageTests
             ui.Click(f.MenuItemHelpAbout)
             Assert.Equal("A propos de gConnectionManager|gConnectionManager 1.0", about)
             ui.Click(f.MenuItemLanguageEnglish)
-            Assert.Equal({"&File", "Name", "False"}, {f.MenuItemFile.Text, f.ColumnName.HeaderText, CStr(f.MenuItemLanguageFrench.Checked)})
+            Assert.Equal({"&File", "Name", "False", "Unprotected"}, {f.MenuItemFile.Text, f.ColumnName.HeaderText, CStr(f.MenuItemLanguageFrench.Checked), CStr(f.ToolStripComboBoxProtection.Items(0))})
             ui.Click(f.MenuItemHelpContents) ' no .chm here: nothing opens, nothing fails
             Assert.Empty(ui.Messages)
             Assert.Empty(ui.Errors)
