@@ -382,6 +382,9 @@ Friend NotInheritable Class DbSqlException
         ' This prefix is checked only when the SQLSTATE matched none of the cases above.
         If message.StartsWith("Failed to establish a connection to", StringComparison.Ordinal) Then Return DbExecuteStatus.ServerNotFound
 
+      Case DbProviderType.SQLiteNet, DbProviderType.SQLiteOleDb, DbProviderType.SQLiteOdbc
+        ' SQLite's codes name no server, database or login: its message is the reason.
+
       Case Else
         ' This is thrown out of ProcessException after LastMessage has been set and LastStatus
         ' has been set to GeneralError.

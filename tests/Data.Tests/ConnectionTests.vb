@@ -20,6 +20,13 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
+    Public Sub SQLiteFileThatCannotBeOpened_GivesSQLitesReason()
+        Dim c = Connect("System.Data.SQLite", "Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no-such-folder", "x.sqlite"))
+        Assert.Equal(DbExecuteStatus.BadConnectionString, Loader(c).TestConnection(True, 5))
+        Assert.Contains("unable to open", DbLastExecuteStatus.LastMessage, StringComparison.OrdinalIgnoreCase)
+    End Sub
+
+    <Fact>
     Public Sub SQLiteHelperCreatesDatabaseFile()
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "galtario-created.sqlite")
         IO.File.Delete(file)
