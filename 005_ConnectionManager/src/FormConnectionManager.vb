@@ -54,7 +54,7 @@ Public Class FormConnectionManager
         End Set
     End Property
 
-    Private _ConnectionStrings As DataTable
+    Private WithEvents _ConnectionStrings As DataTable
     Public ReadOnly Property ConnectionStrings() As DataTable
         Get
             Return _ConnectionStrings
@@ -86,6 +86,12 @@ Public Class FormConnectionManager
     End Property
 
     Private DoNotShowConnectionWizard As Boolean = False
+
+    ''' <summary>
+    ''' Mono: the table row behind the grid's new row while it is typed in (see EnterCell).
+    ''' </summary>
+    Private NewRowView As DataRowView
+    Private Shared ReadOnly NewRowColumns() As String = {"Name", "ProviderName", "ConnectionString"}
 
 
 #Region "UserSettings"
@@ -491,7 +497,6 @@ Public Class FormConnectionManager
         Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnConnectionString.Index).Value = connectionString
         Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnEnable.Index).Value = True
 
-        ' Mono's grid gives Nothing, not DBNull, for the cells of the new row.
         If GetCellStringValue(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Is Nothing Then
             Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value = _
                 ConnectionConfiguration.GetNewName(Me.ConnectionStrings, "Name", "New")
@@ -581,6 +586,7 @@ Public Class FormConnectionManager
     Private Sub TableConnections_CellEnter(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellEnter
 
         If e.RowIndex >= 0 Then
+            Me.EnterCell(e)
 
             Select Case e.ColumnIndex
                 Case Me.ColumnProviderName.Index, Me.ColumnConnectionString.Index
@@ -596,6 +602,69 @@ Public Class FormConnectionManager
         End If
 
 
+    End Sub
+
+    ''' <summary>
+    ''' Mono's grid enters its new row before a table row stands behind it (Windows adds one first), and its own
+    ''' AddNew then fails ("Column 'Name' does not allow nulls"). The row is added here, with the new row hidden
+    ''' meanwhile, so that a fresh new row follows it. Mono commits it as soon as another row is entered:
+    ''' TableConnections_RowLeave gives its empty cells "" for that, emptied again while it stays current; a
+    ''' row left with nothing typed in it is dropped, one left with no name is named as the wizard names it.
+    ''' </summary>
+    Private Sub EnterCell(ByVal e As DataGridViewCellEventArgs)
+        If Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        Dim row As DataGridViewRow = Me.TableConnections.Rows(e.RowIndex)
+        If Me.NewRowView IsNot Nothing AndAlso row.DataBoundItem Is Me.NewRowView Then
+            For Each name As String In NewRowColumns
+                If Me.NewRowView.IsNew AndAlso "".Equals(Me.NewRowView(name)) Then Me.NewRowView(name) = DBNull.Value
+            Next
+            Exit Sub
+        ElseIf Me.NewRowView IsNot Nothing Then
+            If Me.NewRowView.IsNew OrElse Me.NewRowView.Row.RowState <> DataRowState.Detached Then
+                If NewRowColumns.All(Function(name) "".Equals(Me.NewRowView(name))) Then
+                    If Me.NewRowView.IsNew Then Me.NewRowView.CancelEdit() Else Me.NewRowView.Row.Delete()
+                ElseIf "".Equals(Me.NewRowView("Name")) Then
+                    Me.NewRowView.Row("Name") = ConnectionConfiguration.GetNewName(Me.ConnectionStrings, "Name", "New")
+                End If
+            End If
+            Me.NewRowView = Nothing
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.RefillGrid))
+        End If
+        If Me.TableConnections.DataSource Is Nothing OrElse row.DataBoundItem IsNot Nothing Then Exit Sub
+        Me.TableConnections.AllowUserToAddRows = False
+        With CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager)
+            .AddNew()
+            Me.NewRowView = CType(.Current, DataRowView)
+            Me.TableConnections.AllowUserToAddRows = True
+            Me.TableConnections.CurrentCell = Me.TableConnections(e.ColumnIndex, .Position)
+        End With
+    End Sub
+
+    Private Sub ConnectionStrings_RowChanged(ByVal sender As Object, ByVal e As DataRowChangeEventArgs) Handles _ConnectionStrings.RowChanged
+        If e.Action = DataRowAction.Add AndAlso Me.TableConnections.DataSource IsNot Nothing Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.RefillGrid))
+    End Sub
+
+    ''' <summary>
+    ''' Mono's grid keeps rows of its own (no table row behind them) when the row behind its new row is committed
+    ''' or dropped: the grid is filled again, on the same cell.
+    ''' </summary>
+    Private Sub RefillGrid()
+        If Me.TableConnections.Rows.Count <= Me.ConnectionStrings.DefaultView.Count + 1 Then Exit Sub
+        Dim newRowView As DataRowView = Me.NewRowView
+        Dim cell As Point = Me.TableConnections.CurrentCellAddress
+        Me.NewRowView = Nothing
+        Me.TableConnections.DataSource = Nothing
+        Me.TableConnections.BindingContext = New BindingContext()
+        Me.TableConnections.DataSource = Me.ConnectionStrings
+        Me.NewRowView = newRowView
+        If cell.Y >= 0 AndAlso cell.Y < Me.TableConnections.Rows.Count Then Me.TableConnections.CurrentCell = Me.TableConnections(cell.X, cell.Y)
+    End Sub
+
+    Private Sub TableConnections_RowLeave(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.RowLeave
+        If Me.NewRowView Is Nothing OrElse Not Me.NewRowView.IsNew OrElse Me.TableConnections.Rows(e.RowIndex).DataBoundItem IsNot Me.NewRowView Then Exit Sub
+        For Each name As String In NewRowColumns
+            If IsDBNull(Me.NewRowView(name)) Then Me.NewRowView(name) = ""
+        Next
     End Sub
 
     Private Sub TableConnections_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellClick

@@ -17,9 +17,8 @@ Public Class ConfigFileTests
             ui.Click(f.MenuItemEditCut)
             ui.SelectRows(2)
             ui.Click(f.MenuItemEditCopy)
-            ui.SelectRows(0)
             ui.Grid.ClearSelection()
-            ui.Grid.CurrentCell = ui.Grid(0, ui.Grid.NewRowIndex) ' from row 0: Mono's grid fails when entering it from the last row
+            ui.Grid.CurrentCell = ui.Grid(0, ui.Grid.NewRowIndex)
             ui.Click(f.MenuItemEditPaste)
             Dim expected = {"False|Main2|MySql.Data.MySqlClient|Server=a;Database=db1", "True|Keep|Npgsql|Host=k", "False|Old|System.Data.SQLite|Data Source=d.db", "False|Old1|System.Data.SQLite|Data Source=d.db"}
             Assert.Equal(expected, ui.Rows())
@@ -28,6 +27,27 @@ Public Class ConfigFileTests
             Assert.Equal(expected.OrderBy(Function(r) r), ui.Rows().OrderBy(Function(r) r)) ' reloaded from the file
         End Using
         Assert.Equal({"connectionStrings|Keep|Npgsql|Host=k", "disabledConnectionStrings|Main2|MySql.Data.MySqlClient|Server=a;Database=db1", "disabledConnectionStrings|Old|System.Data.SQLite|Data Source=d.db", "disabledConnectionStrings|Old1|System.Data.SQLite|Data Source=d.db"}, Ui.Entries(file))
+    End Sub
+
+    <Fact>
+    Public Sub NewRow_TypedInAnEmptyFile_IsSaved()
+        Dim file = Ui.ConfigFile("new-row.config", "", "")
+        Using ui As New Ui(file)
+            Dim f = ui.Form
+            For Each row In {({"First", "Npgsql", "Host=a"}), ({"Second", "MySql.Data.MySqlClient", "Server=b"})}
+                ui.Edit(ui.Grid.NewRowIndex, f.ColumnName, row(0)) ' entered from the last row the second time
+                ui.Edit(ui.Grid.NewRowIndex - 1, f.ColumnProviderName, row(1))
+                ui.Edit(ui.Grid.NewRowIndex - 1, f.ColumnConnectionString, row(2))
+            Next
+            ui.Grid.CurrentCell = ui.Grid(1, ui.Grid.NewRowIndex) ' left again with nothing typed
+            ui.Grid.CurrentCell = ui.Grid(1, 0)
+            Ui.Pump()
+            Assert.Equal({"False|First|Npgsql|Host=a", "False|Second|MySql.Data.MySqlClient|Server=b"}, ui.Rows())
+            ui.Click(f.MenuItemFileSave)
+            Assert.Empty(ui.Messages)
+            Assert.Empty(ui.Errors)
+        End Using
+        Assert.Equal({"disabledConnectionStrings|First|Npgsql|Host=a", "disabledConnectionStrings|Second|MySql.Data.MySqlClient|Server=b"}, Ui.Entries(file))
     End Sub
 
 End Class

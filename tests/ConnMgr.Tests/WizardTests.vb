@@ -8,9 +8,9 @@ Public Class WizardTests
     ''' <summary>Clicks the "..." cell of the new row as the grid raises it for a mouse click.</summary>
     Private Shared Sub ClickChange(ui As Ui)
         Dim g = ui.Grid()
-        ui.SelectRows(0)
-        g.CurrentCell = g(ui.Form.ColumnChange.Index, g.NewRowIndex) ' from row 0: Mono's grid fails when entering it from the last row
-        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(ui.Form.ColumnChange.Index, g.NewRowIndex)})
+        Dim e As New DataGridViewCellEventArgs(ui.Form.ColumnChange.Index, g.NewRowIndex) ' the cell under the mouse, taken before it is entered
+        g.CurrentCell = g(e.ColumnIndex, e.RowIndex)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {e})
         Ui.Pump()
     End Sub
 
