@@ -49,7 +49,8 @@ Friend NotInheritable Class HostForm
                                   End Sub
         ' Excel disables its built-in "New" control (id 18) while a cell is being edited (Mono's grid does not pair its begin- and end-edit events).
         AddHandler Application.Idle, Sub() _app.CommandBars.FindControl(Id:=18).Enabled = Not _grid.IsCurrentCellInEditMode
-        AddHandler _grid.ColumnWidthChanged, Sub(s, e) If Not _syncing Then CType(Sheet.Columns(e.Column.Index + 1), Excel.Range).ColumnWidth = e.Column.Width / 7.0
+        AddHandler _grid.ColumnWidthChanged, Sub(s, e) If Not _syncing Then CType(Sheet.Columns(e.Column.Index + 1), Excel.Range).ColumnWidth = e.Column.Width / 7.0 - 1
+        _app.HostSheetOrigin = AddressOf SheetOrigin
         Controls.Add(_content)
         Controls.Add(_sheetTabs)
         Controls.Add(_status)
@@ -257,7 +258,7 @@ Friend NotInheritable Class HostForm
                 Dim col = _grid.Columns(c)
                 col.HeaderText = CStr(CType(ws.Cells(1, c + 1), Excel.Range).Address(False, False)).TrimEnd("0123456789".ToCharArray())
                 col.SortMode = DataGridViewColumnSortMode.NotSortable
-                col.Width = CInt(CDbl(CType(ws.Columns(c + 1), Excel.Range).ColumnWidth) * 7)
+                col.Width = CInt((CDbl(CType(ws.Columns(c + 1), Excel.Range).ColumnWidth) + 1) * 7)
                 Dim hidden = CBool(CType(ws.Columns(c + 1), Excel.Range).Hidden)
                 If col.Visible = hidden Then col.Visible = Not hidden
             Next
@@ -269,6 +270,8 @@ Friend NotInheritable Class HostForm
                 Catch ex As InvalidOperationException
                 End Try
                 row.HeaderCell.Value = (r + 1).ToString()
+                Dim height = CInt(CDbl(CType(ws.Rows(r + 1), Excel.Range).RowHeight) * 4 / 3)
+                If row.Height <> height Then row.Height = height
             Next
             Dim act = _app.ActiveCell
             If act IsNot Nothing AndAlso act.Row <= rows AndAlso act.Column <= cols Then
@@ -281,6 +284,17 @@ Friend NotInheritable Class HostForm
             _syncing = False
         End Try
     End Sub
+
+    ''' <summary>Where the sheet's top left corner is on screen: the first cell the grid shows less its place on the sheet
+    ''' (the grid's columns and rows have the sheet's widths and heights, 4/3 pixels a point; Mono's grid scrolls by whole cells).</summary>
+    Private Function SheetOrigin() As Drawing.Point
+        Dim corner = _grid.GetCellDisplayRectangle(-1, -1, False)
+        Dim hit = _grid.HitTest(corner.Right + 1, corner.Bottom + 1)
+        If Sheet Is Nothing OrElse hit.Type <> DataGridViewHitTestType.Cell Then Return _grid.PointToScreen(New Drawing.Point(corner.Right, corner.Bottom))
+        Dim first = _grid.GetCellDisplayRectangle(hit.ColumnIndex, hit.RowIndex, False)
+        Dim cell = CellAt(hit.RowIndex, hit.ColumnIndex)
+        Return _grid.PointToScreen(New Drawing.Point(first.X - CInt(CDbl(cell.Left) * 4 / 3), first.Y - CInt(CDbl(cell.Top) * 4 / 3)))
+    End Function
 
     Private Sub RefreshSheetTabs()
         _sheetTabs.Items.Clear()

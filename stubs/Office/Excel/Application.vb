@@ -41,8 +41,9 @@ Namespace Microsoft.Office.Interop.Excel
         Friend CutCopyRange As Range
         Friend ReadOnly AddIns As New COMAddIns()
         Friend ReadOnly RecentList As New RecentFiles()
-        ''' <summary>For the host: the handle of its window and a counter of changes to repaint after.</summary>
+        ''' <summary>For the host: the handle of its window, where the sheet's top left corner is on screen (as its grid shows the sheet) and a counter of changes to repaint after.</summary>
         Friend HostHwnd As Integer
+        Friend HostSheetOrigin As Func(Of System.Drawing.Point) = Function() System.Drawing.Point.Empty
         Friend ChangeCount As Integer
         Friend Event HostInputNeeded As EventHandler
 

@@ -644,13 +644,13 @@ Namespace Microsoft.Office.Interop.Excel
             Return True
         End Function
 
-        ''' <summary>Screen pixels of a point distance; no screen offset is known here.</summary>
+        ''' <summary>The screen pixel of a place on the sheet given, as Excel's window takes it, in the sheet's pixels: the host's sheet origin on screen plus the place.</summary>
         Public Function PointsToScreenPixelsX(Points As Integer) As Integer
-            Return CInt(Points * 96 / 72)
+            Return Application.HostSheetOrigin().X + Points
         End Function
 
         Public Function PointsToScreenPixelsY(Points As Integer) As Integer
-            Return CInt(Points * 96 / 72)
+            Return Application.HostSheetOrigin().Y + Points
         End Function
 
         Public Function SmallScroll(Optional Down As Object = Nothing, Optional Up As Object = Nothing, Optional ToRight As Object = Nothing, Optional ToLeft As Object = Nothing) As Object
@@ -701,11 +701,12 @@ Namespace Microsoft.Office.Interop.Excel
                 Return _w.VisibleRange
             End Get
         End Property
+        ''' <summary>A pane takes points (4/3 pixels each), unlike its window.</summary>
         Public Function PointsToScreenPixelsX(Points As Integer) As Integer
-            Return _w.PointsToScreenPixelsX(Points)
+            Return _w.PointsToScreenPixelsX(CInt(Points * 96 / 72))
         End Function
         Public Function PointsToScreenPixelsY(Points As Integer) As Integer
-            Return _w.PointsToScreenPixelsY(Points)
+            Return _w.PointsToScreenPixelsY(CInt(Points * 96 / 72))
         End Function
     End Class
 
