@@ -18,6 +18,7 @@ Friend NotInheritable Class HostForm
     Private _ribbon As RibbonHost
     Private _lastChange As Integer = -1
     Private _syncing As Boolean
+    Private _clicking As Boolean
     Private _shownSheet As Excel.Worksheet
     Public AddIn As AddInBase
 
@@ -41,6 +42,12 @@ Friend NotInheritable Class HostForm
         AddHandler _grid.KeyDown, AddressOf Grid_KeyDown
         ' A click in Mono's grid leaves the keyboard focus where it was (a tool strip, a closed menu): the grid takes it.
         AddHandler _grid.MouseDown, Sub() If Not _grid.ContainsFocus Then _grid.Focus()
+        ' Excel begins no cell edit on a click; Mono's grid begins one on a click of the current cell (so also on the second
+        ' click of a double-click, leaving an edit the add-in's Cancel did not ask for), before it raises CellMouseDown.
+        AddHandler _grid.MouseDown, Sub() _clicking = True
+        AddHandler _grid.CellMouseDown, Sub() _clicking = False
+        AddHandler _grid.MouseUp, Sub() _clicking = False
+        AddHandler _grid.CellBeginEdit, Sub(s, e) e.Cancel = _clicking
         ' Mono's grid raises no cell click for its headers: a right-click on a row or column header shows Excel's commands for it.
         AddHandler _grid.MouseUp, Sub(s, e)
                                       Dim hit = _grid.HitTest(e.X, e.Y)
