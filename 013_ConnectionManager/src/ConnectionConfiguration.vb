@@ -122,6 +122,9 @@ Public NotInheritable Class ConnectionConfiguration
                     If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                         Continue For
                     End If
+                    ' Mono writes a section's entries only if one of them was set, else the section leaves
+                    ' the file: each entry of the file is set to itself.
+                    connection.Name = connection.Name
                     Dim row As DataRow = Nothing
                     ' An entry with no matching loaded row is kept as it is and marked done,
                     ' so the add pass skips it.

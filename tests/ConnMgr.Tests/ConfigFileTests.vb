@@ -25,6 +25,7 @@ Public Class ConfigFileTests
             ui.Click(f.MenuItemFileSave)
             Assert.Empty(ui.Messages)
             Assert.Equal(expected.OrderBy(Function(r) r), ui.Rows().OrderBy(Function(r) r)) ' reloaded from the file
+            ui.Click(f.MenuItemFileSave) ' again: no row moves into or out of a section
         End Using
         Assert.Equal({"connectionStrings|Keep|Npgsql|Host=k", "disabledConnectionStrings|Main2|MySql.Data.MySqlClient|Server=a;Database=db1", "disabledConnectionStrings|Old|System.Data.SQLite|Data Source=d.db", "disabledConnectionStrings|Old1|System.Data.SQLite|Data Source=d.db"}, Ui.Entries(file))
     End Sub
