@@ -334,15 +334,16 @@ Partial Public Class PageConnectDB
     ''' <summary>
     ''' Update all the bound controls to the current properties
     ''' </summary>
-    Private Sub UpdateBindedControls()
-        ' Re-reads only bindings whose source is this page or a DbServer. Bindings to the
-        ' connection are not re-read here.
-        For Each ctrl As Control In Me.Controls
+    Private Sub UpdateBindedControls(Optional ByVal parent As Control = Nothing)
+        ' Re-reads the bindings whose source is this page, a DbServer or the connection (Mono's
+        ' bindings do not follow its PropertyChanged), in the panels too.
+        For Each ctrl As Control In If(parent, Me).Controls
+            UpdateBindedControls(ctrl)
             For Each controlBinding As Binding In ctrl.DataBindings
                 If controlBinding.DataSource IsNot Nothing Then
                     If controlBinding.DataSource Is Me Then
                         controlBinding.ReadValue()
-                    ElseIf TypeOf controlBinding.DataSource Is DbServer Then
+                    ElseIf TypeOf controlBinding.DataSource Is DbServer OrElse controlBinding.DataSource Is ConnectionData.Connection Then
                         controlBinding.ReadValue()
                     End If
                 End If
@@ -1294,7 +1295,15 @@ Partial Public Class PageConnectDB
 
         ' A CheckBox with Button appearance has already toggled Checked when Click runs.
         If ButtonProperties.Checked Then
-            ConnectionStringBuilder.ConnectionString = ConnectionData.Connection.DatabaseConnectionString
+            Try
+                ConnectionStringBuilder.ConnectionString = ConnectionData.Connection.DatabaseConnectionString
+            Catch ex As SystemException
+                ' A key the provider refuses (Npgsql: integrated security on Mono) ends in a message.
+                ButtonProperties.Checked = False
+                PropertyEditor.Visible = False
+                MsgBox(ex.Message(), MsgBoxStyle.Exclamation, Me.ParentForm.Text)
+                Return
+            End Try
             ' This is the starting point for the edit check in
             ' PropertyGrid_SelectedGridItemChanged.
             LastConnectionStringBuilderValue = ConnectionStringBuilder.ConnectionString

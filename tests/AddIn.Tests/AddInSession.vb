@@ -202,10 +202,11 @@ Friend NotInheritable Class AddInSession
         Return c
     End Function
 
-    ''' <summary>Types into a control and leaves it, so its bindings take the value.</summary>
+    ''' <summary>Types into a control and leaves it with Tab, so its bindings take the value; it must be enabled.</summary>
     Friend Shared Sub TypeInto(c As Control, text As String)
+        Assert.True(c.Enabled, c.Name & " is disabled")
         c.Focus() : c.Text = text
-        c.FindForm().ValidateChildren()
+        c.FindForm().SelectNextControl(c, True, True, True, True)
         PumpEvents()
     End Sub
 
@@ -258,6 +259,14 @@ Friend NotInheritable Class AddInSession
         PumpEvents()
     End Sub
 
+    ''' <summary>The connect page: 127.0.0.1, "Use the following user name and password", test and the password.</summary>
+    Friend Shared Sub SignIn(f As Form, password As String)
+        TypeInto(Ctl(Of ComboBox)(f, "ComboBoxServer"), "127.0.0.1")
+        Ctl(Of RadioButton)(f, "RadioButtonNativeAuth").PerformClick()
+        TypeInto(Ctl(Of TextBox)(f, "TextBoxUserName"), "test")
+        TypeInto(Ctl(Of TextBox)(f, "TextBoxPassword"), password)
+    End Sub
+
     ''' <summary>FormConnect: the server's .NET provider, 127.0.0.1 and testdb as test/test, then the named table, view or
     ''' procedure; Finish. (The pages show only what the mode asks: a page that is not shown is skipped.)</summary>
     Friend Shared Sub ConnectWizard(f As Form, server As String, objectName As String, Optional queryList As Boolean = False)
@@ -266,9 +275,7 @@ Friend NotInheritable Class AddInSession
             PressButton(f, "ButtonNext")
         End If
         If f.Controls.Find("ComboBoxServer", True).Any(Function(c) c.Visible) Then
-            TypeInto(Ctl(Of ComboBox)(f, "ComboBoxServer"), "127.0.0.1")
-            TypeInto(Ctl(Of TextBox)(f, "TextBoxUserName"), "test")
-            TypeInto(Ctl(Of TextBox)(f, "TextBoxPassword"), "test")
+            SignIn(f, "test")
             Pick(Ctl(Of ComboBox)(f, "ComboBoxDatabase"), "testdb")
             PressButton(f, "ButtonNext")
         End If

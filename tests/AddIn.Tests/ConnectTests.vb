@@ -34,6 +34,27 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>Issue 14: on PostgreSQL the wizard signs in with the user name and password typed after "Use the following
+    ''' user name and password": a wrong password gets the driver's message, the right one the rows.</summary>
+    <Fact>
+    Public Sub ConnectToDB_PostgreSqlSignsInWithTheTypedUserNameAndPassword()
+        CreateObjects("PostgreSQL")
+        Using s As New AddInSession()
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, "Npgsql")
+                                           AddInSession.PressButton(f, "ButtonNext")
+                                           AddInSession.SignIn(f, "wrong")
+                                           AddInSession.PressButton(f, "ButtonTestConnection")
+                                           Assert.Contains("password authentication failed for user ""test""", s.Messages.Single())
+                                           AddInSession.ConnectWizard(f, "PostgreSQL", "ja_orders")
+                                       End Sub)
+            s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
+            s.OnInputBox("=$B$3")
+            s.Click("ButtonConnectToDB")
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, AddInSession.Rows(s.Sheet.Range("B3").ListObject))
+        End Using
+    End Sub
+
     ''' <summary>Cancel in the parameter dialog or in the cell prompt after the wizard inserts nothing and says nothing.</summary>
     <Fact>
     Public Sub ConnectToDB_CancelledAfterTheWizard_InsertsNothing()

@@ -20,9 +20,7 @@ Public Class PublishFrameworkTests
         If Not f.Controls.Find("TableProviders", True).Any(Function(c) c.Visible) Then AddInSession.PressButton(f, "ButtonBack")
         AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, AddInSession.ProviderName(server))
         AddInSession.PressButton(f, "ButtonNext")
-        AddInSession.TypeInto(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxServer"), "127.0.0.1")
-        AddInSession.TypeInto(AddInSession.Ctl(Of TextBox)(f, "TextBoxUserName"), "test")
-        AddInSession.TypeInto(AddInSession.Ctl(Of TextBox)(f, "TextBoxPassword"), "test")
+        AddInSession.SignIn(f, "test")
         AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxDatabase"), "testdb")
         AddInSession.PressButton(f, "ButtonNext")
     End Sub
