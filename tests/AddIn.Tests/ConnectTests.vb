@@ -71,6 +71,29 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>Issue 14: a value typed into the parameter dialog's Value cell is the one the procedure loads with (on Mono a
+    ''' click on OK ends the grid's edit before the box validates).</summary>
+    <Fact>
+    Public Sub ParameterDialog_TypedValueReloadsTheRows()
+        CreateObjects("PostgreSQL")
+        Using s As New AddInSession()
+            Dim lo = s.Connect("PostgreSQL", "ja_orders_by_name", values:={"p_name", "apple"})
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
+                                              ' A click on the cell (Mono ends a form's first edit of a combo cell at once), typing, a click on OK.
+                                              For i = 1 To 2
+                                                  grid.CurrentCell = grid.Rows(0).Cells("ColumnValue")
+                                                  grid.BeginEdit(True)
+                                              Next
+                                              grid.EditingControl.Focus() : grid.EditingControl.Text = "pear"
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"2 pear"}, AddInSession.Rows(lo))
+        End Using
+    End Sub
+
     ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
     ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>

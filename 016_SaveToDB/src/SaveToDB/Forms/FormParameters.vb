@@ -426,7 +426,9 @@ Public Class FormParameters
 
     Private Sub ValueComboBox_Validating(ByVal sender As Object, e As System.ComponentModel.CancelEventArgs)
         Dim cmb = DirectCast(sender, ComboBox)
-        If cmb Is Nothing Then Return
+        ' Mono validates the control only after the grid has ended the edit, put the value into the cell and
+        ' cleared the control.
+        If cmb Is Nothing OrElse Not TableParameters.IsCurrentCellInEditMode Then Return
 
         Dim field = Fields(TableParameters.CurrentCell.RowIndex)
 
