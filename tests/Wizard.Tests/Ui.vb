@@ -44,11 +44,11 @@ Friend NotInheritable Class Wizard
         Click(Form.ButtonFinish)
     End Sub
 
-    ''' <summary>Types into a control and leaves it, so its bindings take the value.</summary>
+    ''' <summary>Types into a control and leaves it with Tab, so its bindings take the value.</summary>
     Friend Sub Type(control As Control, text As String)
         control.Focus()
         control.Text = text
-        Form.ValidateChildren()
+        Form.SelectNextControl(control, True, True, True, True)
         Pump()
     End Sub
 

@@ -19,6 +19,7 @@ Public Class WizardTests
         w.NextPage()
         Dim pc = w.Page(Of PageConnectDB)()
         w.Type(pc.ComboBoxServer, "127.0.0.1")
+        pc.RadioButtonNativeAuth.PerformClick()
         w.Type(pc.TextBoxUserName, "test")
         w.Type(pc.TextBoxPassword, password)
         ' With a wrong password the database list stays empty.
