@@ -34,6 +34,27 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>Issue 14: on PostgreSQL the wizard signs in with the user name and password typed after "Use the following
+    ''' user name and password": a wrong password gets the driver's message, the right one the rows.</summary>
+    <Fact>
+    Public Sub ConnectToDB_PostgreSqlSignsInWithTheTypedUserNameAndPassword()
+        CreateObjects("PostgreSQL")
+        Using s As New AddInSession()
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, "Npgsql")
+                                           AddInSession.PressButton(f, "ButtonNext")
+                                           AddInSession.SignIn(f, "wrong")
+                                           AddInSession.PressButton(f, "ButtonTestConnection")
+                                           Assert.Contains("password authentication failed for user ""test""", s.Messages.Single())
+                                           AddInSession.ConnectWizard(f, "PostgreSQL", "ja_orders")
+                                       End Sub)
+            s.OnDialog(Of FormParameters)(Sub(f) AddInSession.PressButton(f, "ButtonOK"))
+            s.OnInputBox("=$B$3")
+            s.Click("ButtonConnectToDB")
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, AddInSession.Rows(s.Sheet.Range("B3").ListObject))
+        End Using
+    End Sub
+
     ''' <summary>Cancel in the parameter dialog or in the cell prompt after the wizard inserts nothing and says nothing.</summary>
     <Fact>
     Public Sub ConnectToDB_CancelledAfterTheWizard_InsertsNothing()
@@ -47,6 +68,29 @@ Public Class ConnectTests
                 Assert.Equal(0, s.Sheet.ListObjects.Count)
             Next
             Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>Issue 14: a value typed into the parameter dialog's Value cell is the one the procedure loads with (on Mono a
+    ''' click on OK ends the grid's edit before the box validates).</summary>
+    <Fact>
+    Public Sub ParameterDialog_TypedValueReloadsTheRows()
+        CreateObjects("PostgreSQL")
+        Using s As New AddInSession()
+            Dim lo = s.Connect("PostgreSQL", "ja_orders_by_name", values:={"p_name", "apple"})
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
+                                              ' A click on the cell (Mono ends a form's first edit of a combo cell at once), typing, a click on OK.
+                                              For i = 1 To 2
+                                                  grid.CurrentCell = grid.Rows(0).Cells("ColumnValue")
+                                                  grid.BeginEdit(True)
+                                              Next
+                                              grid.EditingControl.Focus() : grid.EditingControl.Text = "pear"
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"2 pear"}, AddInSession.Rows(lo))
         End Using
     End Sub
 
