@@ -441,23 +441,27 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function Match(Arg1 As Object, Arg2 As Object, Optional Arg3 As Object = Nothing) As Double
-            ' In a range only the cells that hold something can match: a whole column is not walked cell by cell.
+            Dim target = If(TypeOf Arg1 Is String, "=" & CStr(Arg1), Arg1)
+            ' In a range only the cells that hold something can match, the first in row order: a whole column is not
+            ' walked cell by cell.
             Dim r = TryCast(Arg2, Range)
             If r IsNot Nothing AndAlso r.Parts.Length = 1 Then
                 Dim a = r.Parts(0)
-                For Each k In r.Sheet.UsedKeys(a)
+                Dim keys = r.Sheet.UsedKeys(a)
+                keys.Sort()
+                For Each k In keys
                     Dim row, col As Integer
                     Worksheet.RC(k, row, col)
                     Dim v = r.Sheet.GetValue(row, col)
-                    If v IsNot Nothing AndAlso Matches(v, If(TypeOf Arg1 Is String, "=" & CStr(Arg1), Arg1)) Then Return (row - a.R1) * a.Cols + col - a.C1 + 1
+                    If v IsNot Nothing AndAlso Matches(v, target) Then Return (row - a.R1) * a.Cols + col - a.C1 + 1
                 Next
-                Throw New COMException("Unable to get the Match property of the WorksheetFunction class", &H800A03EC)
+            Else
+                Dim i As Integer = 0
+                For Each v In Values(Arg2)
+                    i += 1
+                    If v IsNot Nothing AndAlso Matches(v, target) Then Return i
+                Next
             End If
-            Dim i As Integer = 0
-            For Each v In Values(Arg2)
-                i += 1
-                If v IsNot Nothing AndAlso Matches(v, If(TypeOf Arg1 Is String, "=" & CStr(Arg1), Arg1)) Then Return i
-            Next
             Throw New COMException("Unable to get the Match property of the WorksheetFunction class", &H800A03EC)
         End Function
     End Class
