@@ -278,7 +278,8 @@ Partial Public Class PageChange
         MsgBox(LocalizationManager.GetString("{0} tables has been changed.", countSuccess), vbInformation, Me.ParentForm.Text)
     End Sub
 
-    Private Sub TableChangeConnection_CellValidated(sender As Object, e As DataGridViewCellEventArgs) Handles TableChangeConnection.CellValidated
+    Private Sub TableChangeConnection_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles TableChangeConnection.CellValueChanged
+        ' Raised once the tick is written to Apply (Mono raises CellValidated before that).
         ' Header cells (RowIndex -1) and the read-only columns cannot change Apply, so they are
         ' ignored.
         If e.RowIndex >= 0 AndAlso e.ColumnIndex = ColumnChangeUpdate.Index Then

@@ -64,8 +64,8 @@ Friend NotInheritable Class Wizard
         Pump()
     End Sub
 
-    Private Shared Sub Raise(control As Control, handler As String)
-        control.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+    Private Shared Sub Raise(control As Control, handler As String, Optional e As EventArgs = Nothing)
+        control.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {If(e, EventArgs.Empty)})
     End Sub
 
     Friend Shared Sub Pump()
@@ -80,6 +80,16 @@ Friend NotInheritable Class Wizard
         grid.ClearSelection()
         grid.CurrentCell = row.Cells(column.Index)
         row.Selected = True
+        Pump()
+    End Sub
+
+    ''' <summary>Clicks the middle of a grid cell with the left mouse button.</summary>
+    Friend Shared Sub ClickCell(grid As DataGridView, column As Integer, row As Integer)
+        Dim r = grid.GetCellDisplayRectangle(column, row, False)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width \ 2, r.Y + r.Height \ 2, 0)
+        For Each handler In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            Raise(grid, handler, e)
+        Next
         Pump()
     End Sub
 

@@ -272,11 +272,16 @@ Public Class WizardTests
             Dim pc = w.Page(Of PageChange)()
             Assert.Equal({"Table1", "Table2"}, Names(pc.TableChangeConnection, pc.ColumnChangeTable))
             Assert.Equal({True, False}, {onTestdb.Apply, other.Apply})
+            ' A row's tick counts once its cell is left: untick Table1 by its box, then tick Table2's and leave it.
+            Wizard.ClickCell(pc.TableChangeConnection, 0, 0)
+            Wizard.ClickCell(pc.TableChangeConnection, 0, 1)
+            Assert.False(w.Form.ButtonFinish.Enabled)
+            Wizard.ClickCell(pc.TableChangeConnection, pc.ColumnChangeTable.Index, 1)
             w.Finish()
             Assert.Equal("1 tables has been changed.", w.Messages.Last())
         End Using
-        Assert.Contains("testdb", onTestdb.Changed)
-        Assert.Null(other.Changed)
+        Assert.Null(onTestdb.Changed)
+        Assert.Contains("testdb", other.Changed)
     End Sub
 
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
