@@ -661,7 +661,7 @@ Public Class FormConnectionManager
     End Sub
 
     Private Sub TableConnections_RowLeave(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.RowLeave
-        If Me.NewRowView Is Nothing OrElse Not Me.NewRowView.IsNew OrElse Me.TableConnections.Rows(e.RowIndex).DataBoundItem IsNot Me.NewRowView Then Exit Sub
+        If Me.NewRowView Is Nothing OrElse Not Me.NewRowView.IsNew Then Exit Sub
         For Each name As String In NewRowColumns
             If IsDBNull(Me.NewRowView(name)) Then Me.NewRowView(name) = ""
         Next

@@ -51,4 +51,18 @@ Public Class ConfigFileTests
         Assert.Equal({"disabledConnectionStrings|First|Npgsql|Host=a", "disabledConnectionStrings|Second|MySql.Data.MySqlClient|Server=b"}, Ui.Entries(file))
     End Sub
 
+    <Fact>
+    Public Sub Cut_AfterTheNewRowsBoxIsTicked_LeavesNoNamelessRow()
+        Dim file = Ui.ConfigFile("tick-cut.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" />", "")
+        Using ui As New Ui(file)
+            ui.Edit(ui.Grid.NewRowIndex, ui.Form.ColumnEnable, True)
+            ui.Grid.EndEdit() ' as a click on the box leaves it
+            ui.Grid.Rows(0).Selected = True ' by its row header: the current cell stays in the ticked row
+            ui.Click(ui.Form.MenuItemEditCut)
+            ui.Grid.CurrentCell = ui.Grid(1, 0)
+            ui.Click(ui.Form.MenuItemFileSave)
+        End Using
+        Assert.Equal({"connectionStrings|B|Npgsql|Host=b"}, Ui.Entries(file))
+    End Sub
+
 End Class
