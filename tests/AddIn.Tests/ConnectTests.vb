@@ -149,4 +149,32 @@ Public Class ConnectTests
         Query(server, "DROP TABLE IF EXISTS ja_new")
     End Sub
 
+    ''' <summary>Issue 22: a table the wizard inserts from Web Data (a JSON file on a local server) reloads with Load after the
+    ''' file changes.</summary>
+    <Fact>
+    Public Sub WebDataTable_ReloadsWithLoad()
+        Using server As New LocalServer(), s As New AddInSession()
+            server.Add("/data.json", "[{""id"":1,""name"":""apple""}]", "application/json")
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.PickRow(AddInSession.Ctl(Of DataGridView)(f, "TableProviders"), Function(r) CType(AddInSession.Prop(r.DataBoundItem, "Provider"), Galtario.Data.DbProvider).ProviderName, "Galtario.Data.Web")
+                                           AddInSession.PressButton(f, "ButtonNext")
+                                           AddInSession.TypeInto(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxUrl"), server.Url & "data.json")
+                                           Dim limit = Now.AddSeconds(30)
+                                           Do Until AddInSession.Ctl(Of Button)(f, "ButtonFinish").Enabled OrElse Now > limit
+                                               Threading.Thread.Sleep(20) : AddInSession.PumpEvents()
+                                           Loop
+                                           AddInSession.PressButton(f, "ButtonFinish")
+                                       End Sub)
+            s.OnInputBox("=$B$3")
+            s.Click("ButtonConnectToDB")
+            Dim lo = s.Sheet.Range("B3").ListObject
+            Assert.Equal({"1 apple"}, AddInSession.Rows(lo))
+            server.Add("/data.json", "[{""id"":1,""name"":""apple""},{""id"":2,""name"":""pear""}]", "application/json")
+            s.SelectCell("D4")
+            s.Click("ButtonDbLoad")
+            Assert.Equal({"1 apple", "2 pear"}, AddInSession.Rows(lo))
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
 End Class

@@ -136,10 +136,10 @@ Friend NotInheritable Class DbListObjects
     End Function
 
     ''' <summary>
-    ''' The tables and pivot tables of the sheet that are connected to a database.
+    ''' The tables and pivot tables of the sheet that are connected to a data source.
     ''' </summary>
     Friend Shared Function GetListObjects(ByVal ws As Excel.Worksheet) As IList(Of DbListObject)
-        Return GetAllListObjects(ws).Where(Function(d) d.IsConnectedTable).ToList()
+        Return ConnectionWizardHelper.WithConnection(GetAllListObjects(ws)).ToList()
     End Function
 
     Friend Shared Function GetListObjects(ByVal wb As Excel.Workbook) As IList(Of DbListObject)
