@@ -40,6 +40,12 @@ Friend NotInheritable Class HostForm
         AddHandler _grid.CellDoubleClick, AddressOf Grid_CellDoubleClick
         AddHandler _grid.CellMouseClick, AddressOf Grid_CellMouseClick
         AddHandler _grid.KeyDown, AddressOf Grid_KeyDown
+        ' Keys sent while the sender waits (SendKeys.SendWait: Mono's DoEvents) reach the cell's edit box without the grid's
+        ' dialog-key processing: Enter there enters the edit, as a typed Enter does.
+        AddHandler _grid.EditingControlShowing, Sub(s, e)
+                                                    RemoveHandler e.Control.KeyPress, AddressOf EditKeyPress
+                                                    AddHandler e.Control.KeyPress, AddressOf EditKeyPress
+                                                End Sub
         ' A click in Mono's grid leaves the keyboard focus where it was (a tool strip, a closed menu): the grid takes it.
         AddHandler _grid.MouseDown, Sub() If Not _grid.ContainsFocus Then _grid.Focus()
         ' Excel begins no cell edit on a click; Mono's grid begins one on a click of the current cell (so also on the second
@@ -240,6 +246,10 @@ Friend NotInheritable Class HostForm
                 MessageBox.Show(ex.Message, "Excel host")
             End Try
         End If
+    End Sub
+
+    Private Sub EditKeyPress(sender As Object, e As KeyPressEventArgs)
+        If e.KeyChar = ChrW(13) Then _grid.EndEdit()
     End Sub
 #End Region
 

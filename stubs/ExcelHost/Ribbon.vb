@@ -161,7 +161,12 @@ Friend NotInheritable Class RibbonHost
         For Each it In holder.Items.Cast(Of ToolStripItem)().ToList()
             If TypeOf it Is ToolStripSeparator Then Continue For
             Dim strip As New ToolStrip() With {.GripStyle = ToolStripGripStyle.Hidden, .AutoSize = True, .CanOverflow = False, .Dock = DockStyle.None, .Margin = New Padding(0)}
-            If TypeOf it Is ToolStripComboBox OrElse TypeOf it Is ToolStripTextBox Then strip.Items.Add(New ToolStripLabel(it.ToolTipText))
+            If TypeOf it Is ToolStripComboBox OrElse TypeOf it Is ToolStripTextBox Then
+                ' The box's label (kept in its tool tip) is read again with the box when the ribbon is invalidated.
+                Dim lb As New ToolStripLabel(it.ToolTipText)
+                strip.Items.Add(lb)
+                _items.Add(New Item() With {.Id = it.Name, .Refresh = Sub() lb.Text = it.ToolTipText})
+            End If
             strip.Items.Add(it)
             columns.Controls.Add(strip)
             ' A hidden control takes no place in its group.

@@ -1,4 +1,4 @@
-' Stands in for Galtario.WinAPI (user32/kernel32 window, keyboard and hook calls, shell ITaskbarList): managed, answering as Windows does when nothing is done.
+' Stands in for Galtario.WinAPI (user32/kernel32 window, keyboard and hook calls, shell ITaskbarList): managed (but for X's input focus, through libX11), answering as Windows does when nothing is done.
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
@@ -87,11 +87,23 @@ Namespace Galtario.WinAPI
             Return True
         End Function
 
+        ' As Windows, the window gets the keyboard focus: X's input focus (where SendKeys sends; X without a window manager
+        ' leaves it where it was) and, within the form, its active control.
         Public Shared Function SetForegroundWindow(hWnd As IntPtr) As Boolean
             Dim f = TryCast(Control.FromHandle(hWnd), Form)
             If f Is Nothing Then Return False
             f.Activate()
+            Dim d = If(f.Visible, XOpenDisplay(IntPtr.Zero), IntPtr.Zero)
+            If d <> IntPtr.Zero Then XSetInputFocus(d, hWnd, 1, IntPtr.Zero) : XCloseDisplay(d)
+            If f.ActiveControl IsNot Nothing Then f.ActiveControl.Focus() Else f.Focus()
             Return True
+        End Function
+
+        <DllImport("libX11")> Private Shared Function XOpenDisplay(name As IntPtr) As IntPtr
+        End Function
+        <DllImport("libX11")> Private Shared Function XSetInputFocus(display As IntPtr, w As IntPtr, revertTo As Integer, time As IntPtr) As Integer
+        End Function
+        <DllImport("libX11")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
         End Function
 
         Public Shared Function SetForegroundWindow(hWnd As Integer) As Boolean
