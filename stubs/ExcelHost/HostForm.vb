@@ -73,6 +73,8 @@ Friend NotInheritable Class HostForm
             AddHandler c.PanesChanged, Sub() SyncPanes(c)
         Next
         AddHandler _timer.Tick, Sub() RefreshView()
+        ' As in Excel, keys go to a cell as soon as it is selected (the add-in selects one, then types into it).
+        AddHandler _app.SheetSelectionChange, Sub() RefreshView()
         AddHandler Application.Idle, Sub() _ribbon?.RefreshPending()
         ' Office reads the controls' states when the ribbon first shows, after the add-in's Startup.
         AddHandler Shown, Sub() _ribbon?.Invalidate()
