@@ -971,6 +971,11 @@ Public Class FormConnectionManager
         Dim columnCount As Int32 = 0
         Dim clipboardData As List(Of List(Of String)) = ParseClipboardText(Clipboard.GetText(), columnCount)
         Dim topLeftCell As DataGridViewCell = GetTopLeftCell(table)
+        ' Mono's row header click leaves the current cell where it was: the new row is entered here, so a table row stands behind it (EnterCell).
+        If topLeftCell.RowIndex = table.NewRowIndex Then
+            table.CurrentCell = topLeftCell
+            topLeftCell = table.CurrentCell
+        End If
 
         ' For example, four fields pasted at column 0 of this five-column grid give 0 + 4 = 5,
         ' which fits. The same four fields pasted at column 2 give 6 and are refused.

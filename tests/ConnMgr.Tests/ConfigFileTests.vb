@@ -65,4 +65,18 @@ Public Class ConfigFileTests
         Assert.Equal({"connectionStrings|B|Npgsql|Host=b"}, Ui.Entries(file))
     End Sub
 
+    <Fact>
+    Public Sub Paste_IntoTheNewRowSelectedByItsHeader_AddsTheRow()
+        Dim file = Ui.ConfigFile("header-paste.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" />", "")
+        Using ui As New Ui(file)
+            ui.SelectRows(1)
+            ui.Click(ui.Form.MenuItemEditCopy)
+            ui.Grid.ClearSelection()
+            ui.Grid.Rows(ui.Grid.NewRowIndex).Selected = True ' by its row header: the current cell stays in row 1
+            ui.Click(ui.Form.MenuItemEditPaste)
+            ui.Click(ui.Form.MenuItemFileSave)
+        End Using
+        Assert.Equal({"connectionStrings|A|Npgsql|Host=a", "connectionStrings|B|Npgsql|Host=b", "connectionStrings|B1|Npgsql|Host=b"}, Ui.Entries(file))
+    End Sub
+
 End Class
