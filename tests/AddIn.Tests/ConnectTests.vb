@@ -174,6 +174,24 @@ Public Class ConnectTests
             s.Click("ButtonDbLoad")
             Assert.Equal({"1 apple", "2 pear"}, AddInSession.Rows(lo))
             Assert.Empty(s.Messages)
+            ' Issue 26: Change Connection lists database tables only, not a Web Data table alone or beside a MySQL table.
+            s.Click("ButtonChangeConnection")
+            Assert.Equal({"There are no tables in the active workbook to change connection strings."}, s.Messages)
+            CreateObjects("MySql")
+            s.App.ActiveWorkbook.Worksheets.Add()
+            s.Connect("MySql", "ja_orders")
+            s.OnDialog(Of FormConnect)(Sub(f)
+                                           AddInSession.SignIn(f, "test")
+                                           AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxDatabase"), "testdb")
+                                           AddInSession.PressButton(f, "ButtonNext")
+                                           Assert.Equal(1, AddInSession.Ctl(Of DataGridView)(f, "TableChangeConnection").Rows.Count)
+                                           AddInSession.PressButton(f, "ButtonFinish")
+                                       End Sub)
+            s.Click("ButtonChangeConnection")
+            s.App.Workbooks(1).Sheets("Sheet1").Activate() : s.Pump()
+            s.SelectCell("D4")
+            s.Click("ButtonDbLoad")
+            Assert.Equal({"There are no tables in the active workbook to change connection strings.", "1 tables has been changed."}, s.Messages)
         End Using
     End Sub
 

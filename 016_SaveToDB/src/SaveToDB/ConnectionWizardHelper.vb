@@ -55,7 +55,7 @@ Friend Class ConnectionWizardHelper
     End Sub
 
     Public Function GetObjectsToChangeConnection(connection As DbObjectConnection) As ICollection(Of IChangeConnectionInfo) Implements IConnectionWizardHelper.GetObjectsToChangeConnection
-        Return ConnectedObjects().Select(Function(d) CType(New ChangeConnectionInfo(d), IChangeConnectionInfo)).ToList()
+        Return ConnectedObjects().Where(Function(d) d.IsConnectedTable).Select(Function(d) CType(New ChangeConnectionInfo(d), IChangeConnectionInfo)).ToList()
     End Function
 
     Public Function GetUrlList() As String() Implements IConnectionWizardHelper.GetUrlList

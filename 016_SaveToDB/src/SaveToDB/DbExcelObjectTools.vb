@@ -12,7 +12,7 @@ Friend NotInheritable Class DbExcelObjectTools
 
     Friend Shared Function HasDatabaseQueryTables(ByVal wb As Excel.Workbook) As Boolean
         ' Tables of .NET providers are plain tables: they count as the connected objects the wizard lists.
-        If ConnectionWizardHelper.WithConnection(DbListObjects.GetListObjects(wb)).Any() Then Return True
+        If DbListObjects.GetListObjects(wb).Any(Function(d) d.IsConnectedTable) Then Return True
         For Each ws As Excel.Worksheet In wb.Worksheets
             For Each lo As Excel.ListObject In ws.ListObjects
                 If lo.HasDatabaseQueryTable() Then Return True
