@@ -174,7 +174,7 @@ Public Class ConnectTests
             s.Click("ButtonDbLoad")
             Assert.Equal({"1 apple", "2 pear"}, AddInSession.Rows(lo))
             Assert.Empty(s.Messages)
-            ' Issue 26: Change Connection lists database tables only, not a Web Data table alone or beside a MySQL table.
+            ' Change Connection lists database tables only, not a Web Data table alone or beside a MySQL table.
             s.Click("ButtonChangeConnection")
             Assert.Equal({"There are no tables in the active workbook to change connection strings."}, s.Messages)
             CreateObjects("MySql")
