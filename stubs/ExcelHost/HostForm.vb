@@ -73,8 +73,9 @@ Friend NotInheritable Class HostForm
             AddHandler c.PanesChanged, Sub() SyncPanes(c)
         Next
         AddHandler _timer.Tick, Sub() RefreshView()
-        ' As in Excel, keys go to a cell as soon as it is selected (the add-in selects one, then types into it).
-        AddHandler _app.SheetSelectionChange, Sub() RefreshView()
+        ' As in Excel, keys go to a cell as soon as it is selected (the add-in selects one, then types into it); the grid's own
+        ' selection, which it passes to Excel while it handles a click or key, stays as the grid has it.
+        AddHandler _app.SheetSelectionChange, Sub() If Not _syncing Then RefreshView()
         AddHandler Application.Idle, Sub() _ribbon?.RefreshPending()
         ' Office reads the controls' states when the ribbon first shows, after the add-in's Startup.
         AddHandler Shown, Sub() _ribbon?.Invalidate()
@@ -152,10 +153,13 @@ Friend NotInheritable Class HostForm
         Dim r1 = cells.Min(Function(c) c.RowIndex), r2 = cells.Max(Function(c) c.RowIndex)
         Dim c1 = cells.Min(Function(c) c.ColumnIndex), c2 = cells.Max(Function(c) c.ColumnIndex)
         Try
+            _syncing = True
             Sheet.Range(CellAt(r1, c1), CellAt(r2, c2)).Select()
             CellAt(_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColumnIndex).Activate()
         Catch ex As Exception
             Console.Error.WriteLine(ex)
+        Finally
+            _syncing = False
         End Try
     End Sub
 

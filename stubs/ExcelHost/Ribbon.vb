@@ -169,6 +169,8 @@ Friend NotInheritable Class RibbonHost
             End If
             strip.Items.Add(it)
             columns.Controls.Add(strip)
+            ' Mono's tool strips take no focus: a click on one takes it from a box of the ribbon, so the box's Leave commits its text first.
+            AddHandler strip.MouseDown, Sub() If Tabs.ContainsFocus AndAlso Not strip.ContainsFocus Then Tabs.Focus()
             ' A hidden control takes no place in its group.
             AddHandler it.VisibleChanged, Sub() strip.Visible = it.Available
             strip.Visible = it.Available
@@ -238,6 +240,8 @@ Friend NotInheritable Class RibbonHost
                 AddHandler cb.KeyDown, Sub(s, k)
                                            If isCombo AndAlso k.KeyCode = Keys.Enter AndAlso onChange IsNot Nothing Then Invoke(onChange, c, cb.Text)
                                        End Sub
+                ' As in Office, typed text is also committed when the box loses the focus (a click on the sheet or the ribbon), if changed.
+                AddHandler cb.Leave, Sub() If isCombo AndAlso onChange IsNot Nothing AndAlso cb.Text <> CStr(Value(e, c, "getText", "text", "")) Then Invoke(onChange, c, cb.Text)
                 Register(e, c, Sub()
                                    _refreshing = True
                                    Try
