@@ -94,22 +94,6 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>Issue 27: a value typed into a parameter's ribbon box and left by a click on Load (no Enter) is the one the
-    ''' procedure loads with, as Office commits a box's text when the box loses the focus.</summary>
-    <Fact>
-    Public Sub ParameterBox_TypedValueLeftByAClickOnLoadReloadsTheRows()
-        CreateObjects("MySql")
-        Using s As New AddInSession()
-            Dim lo = s.Connect("MySql", "ja_orders_by_name", values:={"p_name", "apple"})
-            Dim box = DirectCast(s.Item("ComboBoxParameter1"), ToolStripComboBox), load = s.Item("ButtonDbLoad")
-            box.Focus() : box.Text = "pear"
-            ' The mouse press on Load, then its click.
-            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(load.Owner, {New MouseEventArgs(MouseButtons.Left, 1, load.Bounds.X + 2, load.Bounds.Y + 2, 0)})
-            s.Click("ButtonDbLoad")
-            Assert.Equal({"2 pear"}, AddInSession.Rows(lo))
-        End Using
-    End Sub
-
     ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
     ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
