@@ -219,6 +219,17 @@ Friend NotInheritable Class AddInSession
         PumpEvents()
     End Sub
 
+    ''' <summary>Clicks the middle of a grid cell with the left mouse button, as the mouse does (WM_LBUTTONDOWN, WM_LBUTTONUP):
+    ''' the grid takes the focus, which validates the control that had it, then gets the click.</summary>
+    Friend Shared Sub ClickCell(grid As DataGridView, column As String, row As Integer)
+        Dim r = grid.GetCellDisplayRectangle(grid.Columns(column).Index, row, False)
+        Dim xy = New IntPtr((r.Y + r.Height \ 2) << 16 Or (r.X + r.Width \ 2))
+        For Each msg In {&H201, &H202}
+            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {Message.Create(grid.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), xy)})
+        Next
+        PumpEvents()
+    End Sub
+
     Friend Shared Sub PressButton(f As Form, name As String)
         Dim b = Ctl(Of Button)(f, name)
         Assert.True(b.Enabled, name & " is disabled")

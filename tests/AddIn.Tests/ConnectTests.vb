@@ -80,17 +80,39 @@ Public Class ConnectTests
             Dim lo = s.Connect("PostgreSQL", "ja_orders_by_name", values:={"p_name", "apple"})
             s.OnDialog(Of FormParameters)(Sub(f)
                                               Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
-                                              ' A click on the cell (Mono ends a form's first edit of a combo cell at once), typing, a click on OK.
-                                              For i = 1 To 2
-                                                  grid.CurrentCell = grid.Rows(0).Cells("ColumnValue")
-                                                  grid.BeginEdit(True)
-                                              Next
+                                              ' A click on the cell, typing, a click on OK.
+                                              grid.CurrentCell = grid.Rows(0).Cells("ColumnValue")
+                                              grid.BeginEdit(True)
                                               grid.EditingControl.Focus() : grid.EditingControl.Text = "pear"
                                               AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
                                               AddInSession.PressButton(f, "ButtonOK")
                                           End Sub)
             s.Click("ButtonParameterDialog")
             Assert.Equal({"2 pear"}, AddInSession.Rows(lo))
+        End Using
+    End Sub
+
+    ''' <summary>Issue 26: a value typed into one parameter's Value cell stays in its row when another parameter's Value cell
+    ''' is clicked (on Mono the box validates then, before the grid ends its edit), and the procedure loads with it.</summary>
+    <Fact>
+    Public Sub ParameterDialog_TypedValueStaysWhenAnotherValueCellIsClicked()
+        CreateObjects("MySql")
+        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        Using s As New AddInSession()
+            Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "1"})
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
+                                              grid.CurrentCell = grid.Rows(0).Cells("ColumnValue")
+                                              grid.BeginEdit(True)
+                                              grid.EditingControl.Focus() : grid.EditingControl.Text = "2"
+                                              AddInSession.ClickCell(grid, "ColumnValue", 1)
+                                              Assert.Equal("2", grid.Rows(0).Cells("ColumnValue").Value)
+                                              grid.EditingControl.Text = "3"
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"2 pear", "3 apple"}, AddInSession.Rows(lo))
         End Using
     End Sub
 

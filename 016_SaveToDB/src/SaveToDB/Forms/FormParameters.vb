@@ -169,6 +169,10 @@ Public Class FormParameters
         ColumnWhere.Visible = ConnectionInfo.ObjectType.IsDbTableOrView
         ColumnEdit.Visible = ConnectionInfo.ObjectType.IsParametersSupported AndAlso hasNoQuery
 
+        ' The binding context is made before any edit: Mono makes it at the first edit of a combo cell and binds the
+        ' grid again, which ends that edit at once and puts the still empty box into the cell.
+        Me.BindingContext = New BindingContext()
+
         ' Each value is added to the column items before it is assigned to a cell, with the empty
         ' value first. The same rule is kept when values are typed or replaced.
         ColumnValue.Items.Add(String.Empty)
@@ -426,8 +430,8 @@ Public Class FormParameters
 
     Private Sub ValueComboBox_Validating(ByVal sender As Object, e As System.ComponentModel.CancelEventArgs)
         Dim cmb = DirectCast(sender, ComboBox)
-        ' Mono validates the control only after the grid has ended the edit, put the value into the cell and
-        ' cleared the control.
+        ' Mono validates the control after the grid has ended the edit, put the value into the cell and cleared the
+        ' control (Enter, OK), but on a click on another cell before, with the edit still open.
         If cmb Is Nothing OrElse Not TableParameters.IsCurrentCellInEditMode Then Return
 
         Dim field = Fields(TableParameters.CurrentCell.RowIndex)
@@ -444,6 +448,9 @@ Public Class FormParameters
             Exit Sub
         End If
 
+        ' The edit is ended first: Mono gives new column items to the open box, which then fails (no item selected)
+        ' or takes back its selected item.
+        TableParameters.EndEdit()
         ' The value must be in the column items before it is assigned to the cell.
         If Not ColumnValue.Items.Contains(value) Then
             ColumnValue.Items.Add(value)
