@@ -92,7 +92,7 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>Issue 26: a value typed into one parameter's Value cell stays in its row when another parameter's Value cell
+    ''' <summary>A value typed into one parameter's Value cell stays in its row when another parameter's Value cell
     ''' is clicked (on Mono the box validates then, before the grid ends its edit), and the procedure loads with it.</summary>
     <Fact>
     Public Sub ParameterDialog_TypedValueStaysWhenAnotherValueCellIsClicked()
