@@ -214,7 +214,7 @@ Friend NotInheritable Class AddInSession
     Friend Shared Sub TypeKeys(c As Control, text As String)
         c.Focus()
         For Each ch In text
-            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+            Send(c, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)
         Next
         PumpEvents()
     End Sub
@@ -225,9 +225,14 @@ Friend NotInheritable Class AddInSession
         Dim r = grid.GetCellDisplayRectangle(grid.Columns(column).Index, row, False)
         Dim xy = New IntPtr((r.Y + r.Height \ 2) << 16 Or (r.X + r.Width \ 2))
         For Each msg In {&H201, &H202}
-            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {Message.Create(grid.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), xy)})
+            Send(grid, msg, New IntPtr(If(msg = &H201, 1, 0)), xy)
         Next
         PumpEvents()
+    End Sub
+
+    ''' <summary>Hands a window message to a control, as Windows does.</summary>
+    Private Shared Sub Send(c As Control, msg As Integer, wParam As IntPtr, lParam As IntPtr)
+        GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {Message.Create(c.Handle, msg, wParam, lParam)})
     End Sub
 
     Friend Shared Sub PressButton(f As Form, name As String)
