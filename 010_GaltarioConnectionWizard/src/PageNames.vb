@@ -207,20 +207,18 @@ Public Class PageNames
                 Case Else
                     Throw New UnsupportedDbFeaturesException(ConnectionData.Connection.Provider.Server.ServerType)
             End Select
-            ' The model takes the only entry, so the binding and the selection below agree on it.
-            ConnectionData.ObjectInfo.ObjectSchema = CStr(ComboBoxTableSchema.Items(0))
         End If
-        ' A match at index 0 is not taken by these branches, but the Else selects index 0 anyway,
-        ' so the outcome is the same.
-        If Not String.IsNullOrEmpty(ConnectionData.ObjectInfo.ObjectSchema) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema) > 0 Then
+        If Not String.IsNullOrEmpty(ConnectionData.ObjectInfo.ObjectSchema) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema)
-        ElseIf Not String.IsNullOrEmpty(ConnectionData.Connection.Database) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database) > 0 Then
+        ElseIf Not String.IsNullOrEmpty(ConnectionData.Connection.Database) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database)
-        ElseIf Not String.IsNullOrEmpty(ConnectionData.Connection.UserName) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName) > 0 Then
+        ElseIf Not String.IsNullOrEmpty(ConnectionData.Connection.UserName) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName)
         Else
             ComboBoxTableSchema.SelectedIndex = 0
         End If
+        ' The model takes the selected entry, so the binding and the selection agree on it.
+        ConnectionData.ObjectInfo.ObjectSchema = CStr(ComboBoxTableSchema.SelectedItem)
 
         UpdateTableNames()
     End Sub

@@ -161,11 +161,14 @@ Public Class WizardTests
             Assert.All(w.Form.ConnectionData.ColumnInfoList, Sub(c) Assert.False(String.IsNullOrEmpty(c.DbDataType)))
             w.NextPage()
             Dim pn = w.Page(Of PageNames)()
-            w.Pick(pn.ComboBoxTableSchema, If(server = "MySql", "testdb", "public"))
+            ' The schema is left as offered: the connected database on MySQL, public on PostgreSQL.
+            Dim schema = If(server = "MySql", "testdb", "public")
+            Assert.Equal(schema, pn.ComboBoxTableSchema.Text)
             Assert.Equal("wzp_items", pn.ComboBoxTableName.Text)
             w.NextPage()
             Dim ps = w.Page(Of PageSql)()
             Dim sql = w.Form.ConnectionData.SQL
+            Assert.Contains(schema & ".wzp_items", sql.Replace("`", "").Replace("""", ""))
             Assert.Contains("CREATE TABLE", sql, StringComparison.OrdinalIgnoreCase)
             Assert.Contains("'pear''s'", sql)
             w.Click(ps.ButtonExecuteSQL)
