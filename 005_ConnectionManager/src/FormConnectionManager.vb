@@ -175,6 +175,7 @@ Public Class FormConnectionManager
         Me._ConnectionStrings = New DataTable("ConnectionStrings")
         Me._ConnectionStrings.Locale = Globalization.CultureInfo.InvariantCulture
         Me.TableConnections.AutoGenerateColumns = False
+        Me.ColumnEnable.CellTemplate = New CheckBoxCell()
 
         Me.ReadCommandLineArgs()
 
@@ -1163,5 +1164,22 @@ Public Class FormConnectionManager
 
 #End Region
 
+
+    ''' <summary>
+    ''' The Enabled column's cell. Copied to the clipboard it gives True or False, as Windows' check box
+    ''' cell does; Mono's gives empty text for a value that is not a string.
+    ''' </summary>
+    Private Class CheckBoxCell
+        Inherits DataGridViewCheckBoxCell
+
+        Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Int32, ByRef cellStyle As DataGridViewCellStyle, _
+            ByVal valueTypeConverter As System.ComponentModel.TypeConverter, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, _
+            ByVal context As DataGridViewDataErrorContexts) As Object
+
+            Dim formattedValue As Object = MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+            If (context And DataGridViewDataErrorContexts.ClipboardContent) <> 0 Then Return CStr(formattedValue)
+            Return formattedValue
+        End Function
+    End Class
 
 End Class
