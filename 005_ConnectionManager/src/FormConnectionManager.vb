@@ -992,10 +992,11 @@ Public Class FormConnectionManager
         Me.DoNotShowConnectionWizard = True
 
         For i As Int32 = 0 To clipboardData.Count - 1
-            ' The last grid row is the new-row placeholder. When several rows are pasted, a real
+            ' The grid row after the table's rows is the new-row placeholder (Mono's grid adds a blank
+            ' row after it when a new row is committed). When several rows are pasted, a real
             ' row is added before writing into it. A single pasted row is committed by
             ' EndCurrentEdit further down.
-            If topLeftCell.RowIndex + i = table.Rows.Count - 1 AndAlso clipboardData.Count > 1 Then
+            If topLeftCell.RowIndex + i = manager.Count AndAlso clipboardData.Count > 1 Then
                 manager.AddNew()
             End If
 
