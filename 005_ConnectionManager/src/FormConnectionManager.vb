@@ -927,7 +927,10 @@ Public Class FormConnectionManager
             Exit Sub
         End If
 
-        Me.TableConnections.SelectAll()
+        ' Windows' SelectAll selects the rows of this RowHeaderSelect grid, so a copy takes them whole; Mono's selects each cell.
+        For Each row As DataGridViewRow In Me.TableConnections.Rows
+            row.Selected = True
+        Next row
 
     End Sub
 
