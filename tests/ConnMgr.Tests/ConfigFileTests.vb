@@ -79,4 +79,25 @@ Public Class ConfigFileTests
         Assert.Equal({"connectionStrings|A|Npgsql|Host=a", "connectionStrings|B|Npgsql|Host=b", "connectionStrings|B1|Npgsql|Host=b"}, Ui.Entries(file))
     End Sub
 
+    <Fact>
+    Public Sub Paste_OfCopiedCellsWithTheEnabledColumn_AddsTheRowsWithTheirTicks()
+        Dim file = Ui.ConfigFile("cells-paste.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""C"" connectionString=""Host=c"" providerName=""Npgsql"" />", "<add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" />")
+        Using ui As New Ui(file)
+            ui.Grid.ClearSelection()
+            For r = 0 To 2 ' cells, not whole rows: Enabled to ConnectionString of A, C and B
+                For c = 0 To 3
+                    ui.Grid(c, r).Selected = True
+                Next
+            Next
+            ui.Click(ui.Form.MenuItemEditCopy)
+            ui.Grid.ClearSelection()
+            ui.Grid.Rows(ui.Grid.NewRowIndex).Selected = True
+            ui.Click(ui.Form.MenuItemEditPaste)
+            ui.Click(ui.Form.MenuItemFileSave)
+            Assert.Empty(ui.Messages)
+        End Using
+        Assert.Equal({"connectionStrings|A|Npgsql|Host=a", "connectionStrings|A1|Npgsql|Host=a", "connectionStrings|C|Npgsql|Host=c", "connectionStrings|C1|Npgsql|Host=c",
+            "disabledConnectionStrings|B|Npgsql|Host=b", "disabledConnectionStrings|B1|Npgsql|Host=b"}, Ui.Entries(file))
+    End Sub
+
 End Class
