@@ -175,6 +175,7 @@ Public Class FormConnectionManager
         Me._ConnectionStrings = New DataTable("ConnectionStrings")
         Me._ConnectionStrings.Locale = Globalization.CultureInfo.InvariantCulture
         Me.TableConnections.AutoGenerateColumns = False
+        Me.ColumnEnable.CellTemplate = New CheckBoxCell()
 
         Me.ReadCommandLineArgs()
 
@@ -926,7 +927,10 @@ Public Class FormConnectionManager
             Exit Sub
         End If
 
-        Me.TableConnections.SelectAll()
+        ' Windows' SelectAll selects the rows of this RowHeaderSelect grid, so a copy takes them whole; Mono's selects each cell.
+        For Each row As DataGridViewRow In Me.TableConnections.Rows
+            row.Selected = True
+        Next row
 
     End Sub
 
@@ -991,10 +995,11 @@ Public Class FormConnectionManager
         Me.DoNotShowConnectionWizard = True
 
         For i As Int32 = 0 To clipboardData.Count - 1
-            ' The last grid row is the new-row placeholder. When several rows are pasted, a real
+            ' The grid row after the table's rows is the new-row placeholder (Mono's grid adds a blank
+            ' row after it when a new row is committed). When several rows are pasted, a real
             ' row is added before writing into it. A single pasted row is committed by
             ' EndCurrentEdit further down.
-            If topLeftCell.RowIndex + i = table.Rows.Count - 1 AndAlso clipboardData.Count > 1 Then
+            If topLeftCell.RowIndex + i = manager.Count AndAlso clipboardData.Count > 1 Then
                 manager.AddNew()
             End If
 
@@ -1163,5 +1168,22 @@ Public Class FormConnectionManager
 
 #End Region
 
+
+    ''' <summary>
+    ''' The Enabled column's cell. Copied to the clipboard it gives True or False, as Windows' check box
+    ''' cell does; Mono's gives empty text for a value that is not a string.
+    ''' </summary>
+    Private Class CheckBoxCell
+        Inherits DataGridViewCheckBoxCell
+
+        Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Int32, ByRef cellStyle As DataGridViewCellStyle, _
+            ByVal valueTypeConverter As System.ComponentModel.TypeConverter, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, _
+            ByVal context As DataGridViewDataErrorContexts) As Object
+
+            Dim formattedValue As Object = MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+            If (context And DataGridViewDataErrorContexts.ClipboardContent) <> 0 Then Return CStr(formattedValue)
+            Return formattedValue
+        End Function
+    End Class
 
 End Class
