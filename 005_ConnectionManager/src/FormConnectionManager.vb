@@ -1170,8 +1170,9 @@ Public Class FormConnectionManager
 
 
     ''' <summary>
-    ''' The Enabled column's cell. Copied to the clipboard it gives True or False, as Windows' check box
-    ''' cell does; Mono's gives empty text for a value that is not a string.
+    ''' The Enabled column's cell. Copied to the clipboard it gives True or False, and a click on it
+    ''' is committed at once, as with Windows' check box cell; Mono's gives empty text for a value
+    ''' that is not a string, and its grid leaves the click uncommitted until the cell is left.
     ''' </summary>
     Private Class CheckBoxCell
         Inherits DataGridViewCheckBoxCell
@@ -1184,6 +1185,17 @@ Public Class FormConnectionManager
             If (context And DataGridViewDataErrorContexts.ClipboardContent) <> 0 Then Return CStr(formattedValue)
             Return formattedValue
         End Function
+
+        ' Mono's grid raises no CurrentCellDirtyStateChanged, so a click is committed here, as the form's
+        ' handler commits it on Windows.
+        Protected Overrides Sub OnContentClick(ByVal e As DataGridViewCellEventArgs)
+            MyBase.OnContentClick(e)
+            Me.DataGridView.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            Dim rowView As DataRowView = CType(Me.DataGridView.CurrentRow.DataBoundItem, DataRowView)
+            If rowView IsNot Nothing Then
+                rowView.Row.EndEdit()
+            End If
+        End Sub
     End Class
 
 End Class

@@ -81,10 +81,11 @@ Public Class ConfigFileTests
 
     <Fact>
     Public Sub Paste_OfCopiedCellsWithTheEnabledColumn_AddsTheRowsWithTheirTicks()
-        Dim file = Ui.ConfigFile("cells-paste.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""C"" connectionString=""Host=c"" providerName=""Npgsql"" />", "<add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" />")
+        Dim file = Ui.ConfigFile("cells-paste.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" /><add name=""C"" connectionString=""Host=c"" providerName=""Npgsql"" />", "")
         Using ui As New Ui(file)
+            ui.Edit(1, ui.Form.ColumnEnable, False) ' copied right after the click
             ui.Grid.ClearSelection()
-            For r = 0 To 2 ' cells, not whole rows: Enabled to ConnectionString of A, C and B
+            For r = 0 To 2 ' cells, not whole rows: Enabled to ConnectionString of A, B and C
                 For c = 0 To 3
                     ui.Grid(c, r).Selected = True
                 Next

@@ -75,9 +75,10 @@ Friend NotInheritable Class Ui
         Dim g = Grid()
         g.CurrentCell = g(column.Index, rowIndex)
         If TypeOf column Is DataGridViewCheckBoxColumn Then
-            g.BeginEdit(False)
-            DirectCast(g.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
-            g.NotifyCurrentCellDirty(True)
+            If CBool(g.CurrentCell.EditedFormattedValue) <> CBool(value) Then
+                ' The grid hands a click on the box to the cell.
+                GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(column.Index, rowIndex)})
+            End If
         Else
             g.BeginEdit(True)
             g.EditingControl.Text = CStr(value)
