@@ -393,6 +393,11 @@ Public Class FormParameters
                 AddHandler cmb.SelectedIndexChanged, AddressOf ValueComboBox_SelectedIndexChanged
                 AddHandler cmb.Validating, AddressOf ValueComboBox_Validating
                 AddHandler cmb.DropDown, AddressOf ValueComboBox_DropDown
+
+                ' The box takes the focus, so that it validates when it is left: Mono's grid keeps the focus, hands the
+                ' keys on to the box and shows the box only after this event.
+                cmb.Visible = True
+                cmb.Focus()
         End Select
 
     End Sub
@@ -430,29 +435,31 @@ Public Class FormParameters
 
     Private Sub ValueComboBox_Validating(ByVal sender As Object, e As System.ComponentModel.CancelEventArgs)
         Dim cmb = DirectCast(sender, ComboBox)
-        ' Mono validates the control after the grid has ended the edit, put the value into the cell and cleared the
-        ' control (Enter, OK), but on a click on another cell before, with the edit still open.
-        If cmb Is Nothing OrElse Not TableParameters.IsCurrentCellInEditMode Then Return
+        If cmb Is Nothing Then Return
 
         Dim field = Fields(TableParameters.CurrentCell.RowIndex)
 
-        Dim value = cmb.Text
+        ' Mono validates the box after the grid has ended the edit, put the value into the cell and cleared the box
+        ' (Enter, OK), but on a click on another cell before, with the edit still open.
+        Dim value = If(TableParameters.IsCurrentCellInEditMode, cmb.Text, CStr(TableParameters.CurrentCell.Value))
 
         ' use Validating event for comboboxes, when the list of values is suggested
         If Not cmb.Items.Contains(value) AndAlso Not ConnectionInfo.CheckCommandRibbonValue(field.Name, value) Then
             MsgBox(LocalizationManager.GetString("Enter a valid {0} value", field.DataType), MsgBoxStyle.Exclamation)
 
-            cmb.Select(0, cmb.Text.Length)
+            ' An ended edit leaves no text to select: the cell gets back the value it had.
+            If TableParameters.IsCurrentCellInEditMode Then cmb.Select(0, cmb.Text.Length) Else TableParameters.CurrentCell.Value = ConnectionInfo.CommandRibbonValue(field.Name)
             e.Cancel = True
 
             Exit Sub
         End If
 
-        ' The edit is ended first: Mono gives new column items to the open box, which then fails (no item selected)
-        ' or takes back its selected item.
+        ' The edit is ended first: Mono gives new column items to the box the grid holds, which then fails (no item
+        ' selected) or takes back its selected item. On Enter the box validates while the grid lets it go, with the value
+        ' already in the cell: the column items stay as they are then.
         TableParameters.EndEdit()
         ' The value must be in the column items before it is assigned to the cell.
-        If Not ColumnValue.Items.Contains(value) Then
+        If TableParameters.EditingControl Is Nothing AndAlso Not ColumnValue.Items.Contains(value) Then
             ColumnValue.Items.Add(value)
         End If
         TableParameters.CurrentCell.Value = value
