@@ -116,6 +116,56 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>A wrong value typed into a Value cell (the edit begun by a click, so the grid keeps the focus) and left
+    ''' with OK shows the dialog's message and stays out of the cell; the dialog stays open and loads with the next value.</summary>
+    <Fact>
+    Public Sub ParameterDialog_WrongTypedValueShowsTheMessage()
+        CreateObjects("MySql")
+        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        Using s As New AddInSession()
+            Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "2", "p_to", "2"})
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
+                                              AddInSession.ClickCell(grid, "ColumnValue", 1)
+                                              grid.EditingControl.Text = "abc"
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              Assert.Equal({"Enter a valid int value"}, s.Messages)
+                                              Assert.Equal({"2", "2"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("ColumnValue").Value))
+                                              AddInSession.ClickCell(grid, "ColumnValue", 1)
+                                              grid.EditingControl.Text = "3"
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"2 pear", "3 apple"}, AddInSession.Rows(lo))
+            Assert.Equal({"Enter a valid int value"}, s.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>A value typed into a Value cell (the edit begun by a click) and left by a click on a cell of another column
+    ''' is the one the cell's box shows again, and the procedure loads with it (0: a value no other test has given the
+    ''' parameter, so that it is not in the box's list of last values).</summary>
+    <Fact>
+    Public Sub ParameterDialog_TypedValueShowsAgainInTheBox()
+        CreateObjects("MySql")
+        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        Using s As New AddInSession()
+            Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "3", "p_to", "3"})
+            s.OnDialog(Of FormParameters)(Sub(f)
+                                              Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableParameters")
+                                              AddInSession.ClickCell(grid, "ColumnValue", 0)
+                                              grid.EditingControl.Text = "0"
+                                              AddInSession.ClickCell(grid, "ColumnParameter", 1)
+                                              AddInSession.ClickCell(grid, "ColumnValue", 0)
+                                              Assert.Equal("0", grid.EditingControl.Text)
+                                              AddInSession.Ctl(Of Button)(f, "ButtonOK").Select()
+                                              AddInSession.PressButton(f, "ButtonOK")
+                                          End Sub)
+            s.Click("ButtonParameterDialog")
+            Assert.Equal({"1 apple", "2 pear", "3 apple"}, AddInSession.Rows(lo))
+        End Using
+    End Sub
+
     ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
     ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
