@@ -92,12 +92,17 @@ Public Class ConnectTests
         End Using
     End Sub
 
+    ''' <summary>The MySQL test objects and a procedure with two int parameters over ja_orders.</summary>
+    Private Shared Sub CreateOrdersByIds()
+        CreateObjects("MySql")
+        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+    End Sub
+
     ''' <summary>A value typed into one parameter's Value cell stays in its row when another parameter's Value cell
     ''' is clicked (on Mono the box validates then, before the grid ends its edit), and the procedure loads with it.</summary>
     <Fact>
     Public Sub ParameterDialog_TypedValueStaysWhenAnotherValueCellIsClicked()
-        CreateObjects("MySql")
-        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        CreateOrdersByIds()
         Using s As New AddInSession()
             Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "1"})
             s.OnDialog(Of FormParameters)(Sub(f)
@@ -120,8 +125,7 @@ Public Class ConnectTests
     ''' with OK shows the dialog's message and stays out of the cell; the dialog stays open and loads with the next value.</summary>
     <Fact>
     Public Sub ParameterDialog_WrongTypedValueShowsTheMessage()
-        CreateObjects("MySql")
-        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        CreateOrdersByIds()
         Using s As New AddInSession()
             Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "2", "p_to", "2"})
             s.OnDialog(Of FormParameters)(Sub(f)
@@ -147,8 +151,7 @@ Public Class ConnectTests
     ''' parameter, so that it is not in the box's list of last values).</summary>
     <Fact>
     Public Sub ParameterDialog_TypedValueShowsAgainInTheBox()
-        CreateObjects("MySql")
-        Query("MySql", "DROP PROCEDURE IF EXISTS ja_orders_by_ids|CREATE PROCEDURE ja_orders_by_ids(IN p_from int, IN p_to int) SELECT id, name FROM ja_orders WHERE id BETWEEN p_from AND p_to")
+        CreateOrdersByIds()
         Using s As New AddInSession()
             Dim lo = s.Connect("MySql", "ja_orders_by_ids", values:={"p_from", "3", "p_to", "3"})
             s.OnDialog(Of FormParameters)(Sub(f)
