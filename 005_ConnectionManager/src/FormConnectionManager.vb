@@ -719,9 +719,10 @@ Public Class FormConnectionManager
     ''' <summary>
     ''' A checkbox click is committed at once, and its row edit ended, so Enabled changes without
     ''' leaving the cell. Once a provider or connection string edit is committed, a row that has
-    ''' both values but no name gets a generated one.
+    ''' both values but no name gets a generated one (also at CellEndEdit: Mono's grid raises no
+    ''' CurrentCellDirtyStateChanged).
     ''' </summary>
-    Private Sub TableConnections_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TableConnections.CurrentCellDirtyStateChanged
+    Private Sub TableConnections_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TableConnections.CurrentCellDirtyStateChanged, TableConnections.CellEndEdit
 
         Dim grid As DataGridView = CType(sender, DataGridView)
 

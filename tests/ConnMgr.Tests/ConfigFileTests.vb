@@ -52,6 +52,18 @@ Public Class ConfigFileTests
     End Sub
 
     <Fact>
+    Public Sub NewRow_TypedWithoutAName_AndSavedAtOnce_IsSavedAsNew()
+        Dim file = Ui.ConfigFile("unnamed-row.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" />", "")
+        Using ui As New Ui(file)
+            ui.Edit(ui.Grid.NewRowIndex, ui.Form.ColumnProviderName, "Npgsql")
+            ui.Edit(ui.Grid.NewRowIndex - 1, ui.Form.ColumnConnectionString, "Host=h9") ' the row is not left before the save
+            Assert.Equal("New", ui.Grid(ui.Form.ColumnName.Index, ui.Grid.NewRowIndex - 1).Value)
+            ui.Click(ui.Form.MenuItemFileSave)
+        End Using
+        Assert.Equal({"connectionStrings|A|Npgsql|Host=a", "disabledConnectionStrings|New|Npgsql|Host=h9"}, Ui.Entries(file))
+    End Sub
+
+    <Fact>
     Public Sub Cut_AfterTheNewRowsBoxIsTicked_LeavesNoNamelessRow()
         Dim file = Ui.ConfigFile("tick-cut.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" /><add name=""B"" connectionString=""Host=b"" providerName=""Npgsql"" />", "")
         Using ui As New Ui(file)
