@@ -26,6 +26,6 @@ Namespace SaveToDB
         Public Property EditProcedureType As String
 
         Public Property TranslatedName As String
-        Public Property TranlatedDesc As String
+        Public Property TranslatedDesc As String
     End Class
 End Namespace

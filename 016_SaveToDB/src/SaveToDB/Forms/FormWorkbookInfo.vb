@@ -176,7 +176,7 @@ Friend Class FormWorkbookInfo
                          .DeleteProcedure = If(DbSqlParser.IsSqlCode(objectInfo.DeleteProcedure), "<sql code>", objectInfo.DeleteProcedure), _
                          .EditProcedureType = objectInfo.EditProcedureType, _
                          .TranslatedName = objectInfo.TranslatedName, _
-                         .TranlatedDesc = objectInfo.TranslatedDescription _
+                         .TranslatedDesc = objectInfo.TranslatedDescription _
                  })
             Next
         Next
