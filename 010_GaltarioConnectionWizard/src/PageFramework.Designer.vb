@@ -99,7 +99,7 @@ Partial Class PageFramework
         'ColumnFrameworkObjectsType
         '
         Me.ColumnFrameworkObjectsType.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells
-        Me.ColumnFrameworkObjectsType.DataPropertyName = "TranslatedType"
+        Me.ColumnFrameworkObjectsType.DataPropertyName = "QueryType"
         Me.ColumnFrameworkObjectsType.HeaderText = "Type"
         Me.ColumnFrameworkObjectsType.MinimumWidth = 100
         Me.ColumnFrameworkObjectsType.Name = "ColumnFrameworkObjectsType"

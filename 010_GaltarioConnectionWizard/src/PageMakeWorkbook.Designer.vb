@@ -73,7 +73,7 @@ Partial Class PageMakeWorkbook
         'ColumnMakeWorkbookType
         '
         Me.ColumnMakeWorkbookType.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells
-        Me.ColumnMakeWorkbookType.DataPropertyName = "TranslatedType"
+        Me.ColumnMakeWorkbookType.DataPropertyName = "QueryType"
         Me.ColumnMakeWorkbookType.HeaderText = "Type"
         Me.ColumnMakeWorkbookType.MinimumWidth = 100
         Me.ColumnMakeWorkbookType.Name = "ColumnMakeWorkbookType"

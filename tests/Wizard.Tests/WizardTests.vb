@@ -318,6 +318,16 @@ Public Class WizardTests
     End Sub
 
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub ManageFramework_TypeColumnShowsTheObjectsTypes(server As String)
+        Using w As New Wizard(ConnectDialogMode.ManageFramework)
+            Connect(w, server)
+            w.NextPage()
+            Dim pf = w.Page(Of PageFramework)()
+            Assert.Equal({"TABLE", "TABLE", "TABLE", "TABLE"}, Names(pf.TableFrameworkObjects, pf.ColumnFrameworkObjectsType))
+        End Using
+    End Sub
+
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub WrongPassword_ShowsTheMessageAndStaysOnThePage(server As String)
         Using w As New Wizard(ConnectDialogMode.ConnectDB)
             Connect(w, server, "wrong")
