@@ -175,4 +175,24 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
+    ''' <summary>Manage Formats: the Last Column option of a table saved in the workbook is restored.</summary>
+    <Fact>
+    Public Sub ManageFormats_RestoresTheLastColumnOption()
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start("MySql", lo)
+            lo.ShowTableStyleLastColumn = True
+            For Each button In {"ButtonSaveFormatsInWorkbook", "ButtonRestoreFormatsFromWorkbook"}
+                s.OnDialog("FormTableFormats", Sub(f)
+                                                   AddInSession.Ctl(Of DataGridView)(f, "TableFormats").Rows(0).Cells(0).Value = True
+                                                   AddInSession.PressButton(f, button)
+                                                   AddInSession.PressButton(f, "ButtonOK")
+                                               End Sub)
+                s.Click("ButtonManageFormats")
+                If button.Contains("Save") Then lo.ShowTableStyleLastColumn = False
+            Next
+            Assert.Equal({"1 table formats have been successfully saved in the workbook", "1 table formats have been successfully restored from the workbook"}, s.Messages)
+            Assert.True(lo.ShowTableStyleLastColumn)
+        End Using
+    End Sub
+
 End Class

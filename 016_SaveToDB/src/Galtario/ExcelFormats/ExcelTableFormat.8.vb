@@ -134,7 +134,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
         AddSaveValue("", "TableStyle.Name", CType(lo.TableStyle, TableStyle).Name)
         AddSaveValue("", "ShowTableStyleColumnStripes", lo.ShowTableStyleColumnStripes)
         AddSaveValue("", "ShowTableStyleFirstColumn", lo.ShowTableStyleFirstColumn)
-        AddSaveValue("", "ShowShowTableStyleLastColumn", lo.ShowTableStyleLastColumn)
+        AddSaveValue("", "ShowTableStyleLastColumn", lo.ShowTableStyleLastColumn)
         AddSaveValue("", "ShowTableStyleRowStripes", lo.ShowTableStyleRowStripes)
     End Sub
 

@@ -83,7 +83,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
                             End Try
                         Case xl.XlPivotFieldCalculation.xlDifferenceFrom, xl.XlPivotFieldCalculation.xlPercentDifferenceFrom, xl.XlPivotFieldCalculation.xlPercentOf
                             Dim baseFld As Object = GetProperty(propName & "_BaseField.SourceName")
-                            Dim baseItem As Object = GetProperty(propName & "_BaseField.SourceName")
+                            Dim baseItem As Object = GetProperty(propName & "_BaseItem.SourceName")
                             Try
                                 If baseFld IsNot Nothing Then df.BaseField = baseFld
                                 If baseItem IsNot Nothing Then df.BaseItem = baseItem
