@@ -151,7 +151,7 @@ Partial Class PageDesign
         'ColumnDesignDbColumnName
         '
         Me.ColumnDesignDbColumnName.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.Fill
-        Me.ColumnDesignDbColumnName.DataPropertyName = "DbColumnName"
+        Me.ColumnDesignDbColumnName.DataPropertyName = "FieldName"
         Me.ColumnDesignDbColumnName.HeaderText = "DB Column Name"
         Me.ColumnDesignDbColumnName.MaxInputLength = 128
         Me.ColumnDesignDbColumnName.Name = "ColumnDesignDbColumnName"

@@ -78,6 +78,39 @@ Public Class PublishFrameworkTests
         Query(server, "DROP TABLE jc_items")
     End Sub
 
+    ''' <summary>The design page shows each column's database name; a name typed there (F2, the name, Enter) is the
+    ''' column's name in the database, and Delete is enabled for a named sheet column.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub PublishToDB_DesignPageShowsAndTakesTheDbColumnNames(server As String)
+        Query(server, "DROP TABLE IF EXISTS jc_named")
+        Using s As New AddInSession()
+            TypeTable(s, {"id", "name"}, {"1", "apple"}, {"2", "pear"})
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, server)
+                    Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableDesign")
+                    Assert.Equal({"", "id", "name"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("ColumnDesignDbColumnName").Value) & ""))
+                    AddInSession.ClickCell(grid, "ColumnDesignDbColumnName", 2)
+                    Assert.True(AddInSession.Ctl(Of Button)(f, "ButtonDesignDelete").Enabled)
+                    grid.BeginEdit(True)
+                    AddInSession.TypeKeys(grid.EditingControl, "fname")
+                    grid.EndEdit()
+                    AddInSession.PressButton(f, "ButtonNext")
+                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
+                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
+                    AddInSession.TypeInto(name, "jc_named")
+                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.StartsWith("Congratulations!", s.Messages.Single())
+        End Using
+        Assert.Equal({"1 apple", "2 pear"}, Rows(server, "SELECT id, fname FROM jc_named ORDER BY id"))
+        Query(server, "DROP TABLE jc_named")
+    End Sub
+
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub MergeToDB_MergesTypedRowsIntoATable(server As String)
         Query(server, "DROP TABLE IF EXISTS jc_merge|CREATE TABLE jc_merge (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_merge VALUES (1, 'old'), (5, 'kept')")
