@@ -111,6 +111,31 @@ Public Class PublishFrameworkTests
         Query(server, "DROP TABLE jc_named")
     End Sub
 
+    ''' <summary>Publish To DB again from a MariaDB table with double and decimal columns, schema and name as offered:
+    ''' the script says double and decimal(10,2), and the table is made again with its rows.</summary>
+    <Fact>
+    Public Sub PublishToDB_OfAConnectedTableWithDoubleAndDecimal_RecreatesIt()
+        Query("MySql", "DROP TABLE IF EXISTS jc_prices|CREATE TABLE jc_prices (id int PRIMARY KEY, price double, amount decimal(10,2))|INSERT INTO jc_prices VALUES (1, 2.5, 10.25), (2, 3.25, 7)")
+        Using s As New AddInSession()
+            s.Connect("MySql", "jc_prices")
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, "MySql")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    Dim sql = f.ConnectionData.SQL
+                    Assert.Contains("`price` double,", sql)
+                    Assert.Contains("`amount` decimal(10,2)", sql)
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.Contains("Congratulations!", s.Messages.Last())
+        End Using
+        Assert.Equal({"1 2.5 10.25", "2 3.25 7.00"}, Rows("MySql", "SELECT id, price, amount FROM jc_prices ORDER BY id"))
+        Query("MySql", "DROP TABLE jc_prices")
+    End Sub
+
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub MergeToDB_MergesTypedRowsIntoATable(server As String)
         Query(server, "DROP TABLE IF EXISTS jc_merge|CREATE TABLE jc_merge (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_merge VALUES (1, 'old'), (5, 'kept')")
