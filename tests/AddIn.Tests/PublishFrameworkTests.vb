@@ -78,6 +78,64 @@ Public Class PublishFrameworkTests
         Query(server, "DROP TABLE jc_items")
     End Sub
 
+    ''' <summary>The design page shows each column's database name; a name typed there (F2, the name, Enter) is the
+    ''' column's name in the database, and Delete is enabled for a named sheet column.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub PublishToDB_DesignPageShowsAndTakesTheDbColumnNames(server As String)
+        Query(server, "DROP TABLE IF EXISTS jc_named")
+        Using s As New AddInSession()
+            TypeTable(s, {"id", "name"}, {"1", "apple"}, {"2", "pear"})
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, server)
+                    Dim grid = AddInSession.Ctl(Of DataGridView)(f, "TableDesign")
+                    Assert.Equal({"", "id", "name"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("ColumnDesignDbColumnName").Value) & ""))
+                    AddInSession.ClickCell(grid, "ColumnDesignDbColumnName", 2)
+                    Assert.True(AddInSession.Ctl(Of Button)(f, "ButtonDesignDelete").Enabled)
+                    grid.BeginEdit(True)
+                    AddInSession.TypeKeys(grid.EditingControl, "fname")
+                    grid.EndEdit()
+                    AddInSession.PressButton(f, "ButtonNext")
+                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
+                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
+                    AddInSession.TypeInto(name, "jc_named")
+                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.StartsWith("Congratulations!", s.Messages.Single())
+        End Using
+        Assert.Equal({"1 apple", "2 pear"}, Rows(server, "SELECT id, fname FROM jc_named ORDER BY id"))
+        Query(server, "DROP TABLE jc_named")
+    End Sub
+
+    ''' <summary>Publish To DB again from a MariaDB table with double and decimal columns, schema and name as offered:
+    ''' the script says double and decimal(10,2), and the table is made again with its rows.</summary>
+    <Fact>
+    Public Sub PublishToDB_OfAConnectedTableWithDoubleAndDecimal_RecreatesIt()
+        Query("MySql", "DROP TABLE IF EXISTS jc_prices|CREATE TABLE jc_prices (id int PRIMARY KEY, price double, amount decimal(10,2))|INSERT INTO jc_prices VALUES (1, 2.5, 10.25), (2, 3.25, 7)")
+        Using s As New AddInSession()
+            s.Connect("MySql", "jc_prices")
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, "MySql")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    Dim sql = f.ConnectionData.SQL
+                    Assert.Contains("`price` double,", sql)
+                    Assert.Contains("`amount` decimal(10,2)", sql)
+                    ExecuteAndFinish(f)
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.Contains("Congratulations!", s.Messages.Last())
+        End Using
+        Assert.Equal({"1 2.5 10.25", "2 3.25 7.00"}, Rows("MySql", "SELECT id, price, amount FROM jc_prices ORDER BY id"))
+        Query("MySql", "DROP TABLE jc_prices")
+    End Sub
+
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub MergeToDB_MergesTypedRowsIntoATable(server As String)
         Query(server, "DROP TABLE IF EXISTS jc_merge|CREATE TABLE jc_merge (id int PRIMARY KEY, name varchar(20))|INSERT INTO jc_merge VALUES (1, 'old'), (5, 'kept')")
