@@ -189,6 +189,11 @@ Public Class FormSaveLoad
         End With
     End Sub
 
+    ' Mono's grid raises no CurrentCellDirtyStateChanged, so a click on an Apply box is committed here too.
+    Private Sub TableObjects_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles TableObjects.CellContentClick
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then TableObjects.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
     ''' <summary>
     ''' Rows change through info objects, not the grid, so these columns are repainted by hand.
     ''' </summary>

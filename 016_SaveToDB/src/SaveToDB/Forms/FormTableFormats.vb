@@ -138,6 +138,11 @@ Friend Class FormTableFormats
         End With
     End Sub
 
+    ' Mono's grid raises no CurrentCellDirtyStateChanged, so a click on an Apply box is committed here too.
+    Private Sub DataGridViewTableFormats_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles TableFormats.CellContentClick
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then TableFormats.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
     Private Sub DataGridViewTableFormats_CellValueChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles TableFormats.CellValueChanged
         If e.ColumnIndex = 0 Then
             UpdateTableFormatButtons()
