@@ -43,10 +43,11 @@ Public Class SaveLoadTests
         Return CType(lo.Range.Worksheet.Cells(row.Row, column), Excel.Range).Address(False, False)
     End Function
 
-    ''' <summary>FormSaveLoad: Start, wait for the tables to finish, Finish; gives the status of each listed table.</summary>
-    Private Shared Function RunSaveLoad(s As AddInSession, button As String) As String()
+    ''' <summary>FormSaveLoad: ticks (if given), Start, wait for the tables to finish, Finish; gives the status of each listed table.</summary>
+    Private Shared Function RunSaveLoad(s As AddInSession, button As String, Optional ticks As Action(Of FormSaveLoad) = Nothing) As String()
         Dim status As String() = Nothing
         s.OnDialog(Of FormSaveLoad)(Sub(f)
+                                        ticks?.Invoke(f)
                                         AddInSession.PressButton(f, "ButtonStart")
                                         Dim finish = AddInSession.Ctl(Of Button)(f, "ButtonFinish")
                                         Dim limit = Now.AddSeconds(60)
@@ -152,6 +153,27 @@ Public Class SaveLoadTests
             Assert.Contains("before reload", s.Messages(0))
             Assert.Equal("1 apricot 10", Db(server)(0))
             Assert.Equal(Db(server), Sorted(AddInSession.Rows(lo)))
+        End Using
+    End Sub
+
+    ''' <summary>Issue 37: in Load Workbook a click on an Apply box alone enables or disables Load as the ticks then stand;
+    ''' only the ticked table is loaded.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub LoadWorkbook_ClickOnApplyBox_UpdatesLoadAtOnce(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            s.App.ActiveWorkbook.Worksheets.Add()
+            s.Connect(server, Table)
+            Dim status = RunSaveLoad(s, "ButtonDbLoadWorkbook",
+                                     Sub(f)
+                                         Dim enabled As New List(Of Boolean)
+                                         For Each row In {0, 1, 1}
+                                             AddInSession.ClickCell(AddInSession.Ctl(Of DataGridView)(f, "TableObjects"), "ColumnApply", row)
+                                             enabled.Add(AddInSession.Ctl(Of Button)(f, "ButtonStart").Enabled)
+                                         Next
+                                         Assert.Equal({True, False, True}, enabled)
+                                     End Sub)
+            Assert.Equal({Nothing, "OK"}, status)
         End Using
     End Sub
 
