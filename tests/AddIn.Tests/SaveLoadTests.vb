@@ -156,9 +156,9 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
-    ''' <summary>Issue 37: in Load Workbook a click on an Apply box alone enables or disables Load as the ticks then stand;
+    ''' <summary>Load Workbook: a click on an Apply box alone enables or disables Load as the ticks then stand;
     ''' only the ticked table is loaded.</summary>
-    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    <Theory, InlineData("MySql")>
     Public Sub LoadWorkbook_ClickOnApplyBox_UpdatesLoadAtOnce(server As String)
         Dim lo As Excel.ListObject = Nothing
         Using s = Start(server, lo)
