@@ -31,6 +31,16 @@ Public Class PublishFrameworkTests
         AddInSession.PressButton(f, "ButtonFinish")
     End Sub
 
+    ''' <summary>The names page: the server's schema and a typed table name; then the SQL page.</summary>
+    Private Shared Sub NameExecuteAndFinish(f As Form, server As String, table As String)
+        AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
+        Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
+        AddInSession.TypeInto(name, table)
+        GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
+        AddInSession.PressButton(f, "ButtonNext")
+        ExecuteAndFinish(f)
+    End Sub
+
     ''' <summary>The user types a header and rows at B2 and makes them an Excel table (Insert, Table).</summary>
     Private Shared Function TypeTable(s As AddInSession, ParamArray rows As String()()) As Excel.ListObject
         For r = 0 To rows.Length - 1
@@ -57,12 +67,7 @@ Public Class PublishFrameworkTests
                     AddInSession.PressButton(f, "ButtonNext")
                     ConnectPages(f, server)
                     AddInSession.PressButton(f, "ButtonNext")
-                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
-                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
-                    AddInSession.TypeInto(name, "jc_items")
-                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
-                    AddInSession.PressButton(f, "ButtonNext")
-                    ExecuteAndFinish(f)
+                    NameExecuteAndFinish(f, server, "jc_items")
                 End Sub)
             s.Click("ButtonPublishToDB")
             Assert.StartsWith("Congratulations!", s.Messages.Single())
@@ -97,12 +102,7 @@ Public Class PublishFrameworkTests
                     AddInSession.TypeKeys(grid.EditingControl, "fname")
                     grid.EndEdit()
                     AddInSession.PressButton(f, "ButtonNext")
-                    AddInSession.Pick(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableSchema"), Schema(server))
-                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxTableName")
-                    AddInSession.TypeInto(name, "jc_named")
-                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
-                    AddInSession.PressButton(f, "ButtonNext")
-                    ExecuteAndFinish(f)
+                    NameExecuteAndFinish(f, server, "jc_named")
                 End Sub)
             s.Click("ButtonPublishToDB")
             Assert.StartsWith("Congratulations!", s.Messages.Single())
