@@ -197,12 +197,13 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
-    ''' <summary>Manage Formats: the Last Column option of a table saved in the workbook is restored.</summary>
+    ''' <summary>Manage Formats: the Last Column option and the style of a table saved in the workbook are restored.</summary>
     <Fact>
     Public Sub ManageFormats_RestoresTheLastColumnOption()
         Dim lo As Excel.ListObject = Nothing
         Using s = Start("MySql", lo)
             lo.ShowTableStyleLastColumn = True
+            lo.TableStyle = "TableStyleLight9"
             For Each button In {"ButtonSaveFormatsInWorkbook", "ButtonRestoreFormatsFromWorkbook"}
                 s.OnDialog("FormTableFormats", Sub(f)
                                                    AddInSession.Ctl(Of DataGridView)(f, "TableFormats").Rows(0).Cells(0).Value = True
@@ -210,10 +211,11 @@ Public Class SaveLoadTests
                                                    AddInSession.PressButton(f, "ButtonOK")
                                                End Sub)
                 s.Click("ButtonManageFormats")
-                If button.Contains("Save") Then lo.ShowTableStyleLastColumn = False
+                If button.Contains("Save") Then lo.ShowTableStyleLastColumn = False : lo.TableStyle = "TableStyleDark1"
             Next
             Assert.Equal({"1 table formats have been successfully saved in the workbook", "1 table formats have been successfully restored from the workbook"}, s.Messages)
             Assert.True(lo.ShowTableStyleLastColumn)
+            Assert.Equal("TableStyleLight9", lo.TableStyle.Name)
         End Using
     End Sub
 

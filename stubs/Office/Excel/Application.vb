@@ -79,6 +79,7 @@ Namespace Microsoft.Office.Interop.Excel
             If EnableEvents Then RaiseEvent WorkbookOpen(wb)
         End Sub
         Friend Sub OnWorkbookActivate(wb As Workbook)
+            ChangeCount += 1
             If EnableEvents Then RaiseEvent WorkbookActivate(wb)
             If EnableEvents AndAlso wb.Windows.Count > 0 Then RaiseEvent WindowActivate(wb, wb.Windows(1))
         End Sub

@@ -88,6 +88,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private _sort As Sort
         Private _showHeaders As Boolean = True
         Private _showTotals As Boolean
+        Private _style As String = "TableStyleMedium2"
 
         Friend Sub New(ws As Worksheet, a As Area, name As String)
             Sheet = ws : Area = a : _name = name
@@ -130,7 +131,15 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
         Public Property Comment As String = ""
-        Public Property TableStyle As Object = "TableStyleMedium2"
+        ''' <summary>Gives a TableStyle; takes a style's name or a TableStyle, as Excel does.</summary>
+        Public Property TableStyle As Object
+            Get
+                Return New TableStyle(_style)
+            End Get
+            Set(value As Object)
+                _style = If(TypeOf value Is TableStyle, DirectCast(value, TableStyle).Name, CStr(value))
+            End Set
+        End Property
         Public Property ShowTableStyleColumnStripes As Boolean
         Public Property ShowTableStyleFirstColumn As Boolean
         Public Property ShowTableStyleLastColumn As Boolean
