@@ -678,6 +678,7 @@ Namespace Microsoft.Office.Interop.Excel
                 Next
                 Sheet.Bags.RemoveAll(Function(b) a.Contains(b.Area))
             Next
+            FormatConditions.Delete()
             Return True
         End Function
 
@@ -1174,12 +1175,14 @@ Namespace Microsoft.Office.Interop.Excel
 
         Private Function Bag(Of T As New)(kind As String) As T
             Dim a = A0
-            Dim e = Sheet.Bags.Find(Function(b) b.Kind = kind AndAlso b.Area.Equals(a))
-            If e Is Nothing Then
-                Dim outer = Sheet.Bags.LastOrDefault(Function(b) b.Kind = kind AndAlso b.Area.Contains(a))
-                e = New BagEntry() With {.Kind = kind, .Area = a, .Bag = If(outer Is Nothing, New T(), PropertyBag.CloneOf(outer.Bag))}
-                Sheet.Bags.Add(e)
+            ' The newest object of an area holding this one speaks for it; the one handed out goes
+            ' last, so a later change through a larger area reaches the smaller ones inside it.
+            Dim e = Sheet.Bags.LastOrDefault(Function(b) b.Kind = kind AndAlso b.Area.Contains(a))
+            If e Is Nothing OrElse Not e.Area.Equals(a) Then
+                e = New BagEntry() With {.Kind = kind, .Area = a, .Bag = If(e Is Nothing, New T(), PropertyBag.CloneOf(e.Bag))}
             End If
+            Sheet.Bags.RemoveAll(Function(b) b.Kind = kind AndAlso b.Area.Equals(a))
+            Sheet.Bags.Add(e)
             Return DirectCast(e.Bag, T)
         End Function
 
