@@ -211,12 +211,13 @@ Public Class SaveLoadTests
                                                    AddInSession.PressButton(f, "ButtonOK")
                                                End Sub)
                 s.Click("ButtonManageFormats")
-                If button.Contains("Save") Then lo.ShowTableStyleLastColumn = False : lo.TableStyle = "TableStyleDark1" : lo.ListColumns(2).DataBodyRange.Cells(1, 1).Validation.Modify(Formula1:="0")
+                If button.Contains("Save") Then lo.ShowTableStyleLastColumn = False : lo.TableStyle = "TableStyleDark1" : lo.ListColumns(2).DataBodyRange.Cells(1, 1).Validation.Modify(Formula1:="0") : lo.ListColumns(2).DataBodyRange.Cells(1, 1).Validation.ErrorTitle = ""
             Next
             Assert.Equal({"1 table formats have been successfully saved in the workbook", "1 table formats have been successfully restored from the workbook"}, s.Messages)
             Assert.True(lo.ShowTableStyleLastColumn)
             Assert.Equal("TableStyleLight9", lo.TableStyle.Name)
             Assert.Equal("-2147483648", lo.ListColumns(2).DataBodyRange.Cells(1, 1).Validation.Formula1)
+            Assert.Equal("Datatype Control", lo.ListColumns(2).DataBodyRange.Cells(1, 1).Validation.ErrorTitle)
         End Using
     End Sub
 

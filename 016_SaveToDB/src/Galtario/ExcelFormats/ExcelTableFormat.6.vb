@@ -230,7 +230,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 			Else
 				columnData.Validation.Add(CType(validationType, XlDVType), GetProperty(columnName & "_Validation.AlertStyle"), validationOperator, firstFormula, Reflection.Missing.Value)
 			End If
-			LoadObjectProperties(columnData.Validation, ValidationProperties, columnName, "_Validation", Nothing)
+			LoadObjectProperties(columnData.Validation, ValidationProperties, columnName, "_Validation.", Nothing)
 		Catch ex As Runtime.InteropServices.COMException
 			' do nothing
 		End Try
