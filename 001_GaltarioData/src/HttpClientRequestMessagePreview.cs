@@ -94,7 +94,7 @@ namespace Galtario.Data
 		internal string GetQuery()
 		{
 			ASCIIEncoding encoder = new ASCIIEncoding();
-			byte[] bytes = new byte[checked((int)RequestStream.Length + 1)];
+			byte[] bytes = new byte[checked((int)RequestStream.Length)];
 			RequestStream.Seek(0, System.IO.SeekOrigin.Begin);
 			RequestStream.Read(bytes, 0, checked((int)RequestStream.Length));
 			RequestStream.Close();
