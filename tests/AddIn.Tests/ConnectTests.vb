@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports Galtario.ConnectionWizard
 Imports SaveToDB.Forms
 
-''' <summary>Issue 11, jobs 1 (Connect) and 4 (query list and parameters), from the ribbon of the add-in in the Excel stand-in.</summary>
+''' <summary>Connect (tables, views, procedures) and the query list with its parameters, from the ribbon of the add-in in the Excel stand-in.</summary>
 Public Class ConnectTests
 
     Private Shared Sub CreateObjects(server As String)
@@ -15,7 +15,7 @@ Public Class ConnectTests
         If server = "PostgreSQL" Then Query(server, "CREATE OR REPLACE FUNCTION ja_orders_by_name(p_name varchar) RETURNS TABLE (id int, name varchar) AS $$ SELECT id, name FROM ja_orders WHERE name = p_name $$ LANGUAGE sql")
     End Sub
 
-    ''' <summary>Job 1: a table, a view and a procedure with a parameter, each inserted at the cell given; the parameter
+    ''' <summary>A table, a view and a procedure with a parameter, each inserted at the cell given; the parameter
     ''' combo box on the ribbon shows the value and a new value reloads the rows.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub ConnectToDB_InsertsTableViewAndProcedureRows(server As String)
@@ -34,7 +34,7 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>Issue 14: on PostgreSQL the wizard signs in with the user name and password typed after "Use the following
+    ''' <summary>On PostgreSQL the wizard signs in with the user name and password typed after "Use the following
     ''' user name and password": a wrong password gets the driver's message, the right one the rows.</summary>
     <Fact>
     Public Sub ConnectToDB_PostgreSqlSignsInWithTheTypedUserNameAndPassword()
@@ -71,7 +71,7 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>Issue 14: a value typed into the parameter dialog's Value cell is the one the procedure loads with (on Mono a
+    ''' <summary>A value typed into the parameter dialog's Value cell is the one the procedure loads with (on Mono a
     ''' click on OK ends the grid's edit before the box validates).</summary>
     <Fact>
     Public Sub ParameterDialog_TypedValueReloadsTheRows()
@@ -169,7 +169,7 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>Job 4: the query list enabled in the wizard's configure mode switches the table's query and reloads from
+    ''' <summary>The query list enabled in the wizard's configure mode switches the table's query and reloads from
     ''' the database; a column placed on the ribbon by the parameter dialog filters the rows and lists its values.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub QueryListAndParameters_SwitchReloadAndFilterTheTable(server As String)
@@ -224,7 +224,7 @@ Public Class ConnectTests
         Query(server, "DROP TABLE IF EXISTS ja_new")
     End Sub
 
-    ''' <summary>Issue 22: a table the wizard inserts from Web Data (a JSON file on a local server) reloads with Load after the
+    ''' <summary>A table the wizard inserts from Web Data (a JSON file on a local server) reloads with Load after the
     ''' file changes.</summary>
     <Fact>
     Public Sub WebDataTable_ReloadsWithLoad()

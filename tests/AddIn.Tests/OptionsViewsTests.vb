@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Issue 11 jobs 8 (options, task panes, help and information, tools) and 9 (TableViews), through the ribbon.</summary>
+''' <summary>Options, task panes, help and information, tools and TableViews, through the ribbon.</summary>
 Public Class OptionsViewsTests
     Implements IDisposable
 
@@ -133,7 +133,7 @@ Public Class OptionsViewsTests
     End Sub
 #End Region
 
-#Region "Job 8: help and information"
+#Region "Help and information"
     ''' <summary>Mono hands a URL to the shell by looking for it as a program on PATH (its xdg-open fallback never runs):
     ''' a recording script there stands in for the browser, so the pages are seen and no site is reached.</summary>
     <Fact>
@@ -259,7 +259,7 @@ Public Class OptionsViewsTests
     End Sub
 #End Region
 
-#Region "Job 8: options"
+#Region "Options"
     ''' <summary>Options: the common tab's timeouts reach the database layer; the ribbon tab shows the TableViews group on the
     ''' View tab; Excel Options opens on its own tab, whose calendar option the double-click obeys. (Set back as they were.)</summary>
     <Fact>
@@ -360,7 +360,7 @@ Public Class OptionsViewsTests
     End Sub
 #End Region
 
-#Region "Job 8: a connected table"
+#Region "A connected table"
     ''' <summary>A table connected from MariaDB: Workbook Info lists it; with Show Task Panes the picture of the selected row
     ''' (served by the test on 127.0.0.1) shows in the image part beside the grid, and turning the option off closes it.</summary>
     <Fact>
@@ -427,7 +427,7 @@ Public Class OptionsViewsTests
     End Sub
 #End Region
 
-#Region "Job 9: TableViews"
+#Region "TableViews"
     ''' <summary>A view of a typed table is saved (FormSaveViewAs), Show All shows the hidden column and the filtered row, the
     ''' view picked again hides them; FormTableViews renames and deletes it.</summary>
     <Fact>

@@ -2,7 +2,7 @@ Imports Galtario.ConnectionWizard
 Imports SaveToDB.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Issue 11, job 1 (last part): ButtonConnectPivotToDB inserts a table's data as a pivot table.</summary>
+''' <summary>ButtonConnectPivotToDB inserts a table's data as a pivot table.</summary>
 Public Class PivotTests
 
     ''' <summary>The wizard's table is loaded into a pivot table at the cell given: its fields are the table's columns, with

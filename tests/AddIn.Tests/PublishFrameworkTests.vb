@@ -3,7 +3,7 @@ Imports Galtario.ConnectionWizard
 Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' Issue 11 jobs 5 and 6 from the ribbon: publish typed cells as a new table, merge them into a table, change the
+''' From the ribbon: publish typed cells as a new table, merge them into a table, change the
 ''' connection of the workbook's tables; the database framework (install, actions, context menu, double click,
 ''' translations, formats, configuration workbook). Database objects: jc_ (and the framework's xls, installed and removed
 ''' within one test).

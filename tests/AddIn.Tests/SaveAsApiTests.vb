@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' Issue 11, jobs 7 and 10: table and query data saved as files (DbSaveAs), table cursors, form fields, clean named
+''' Table and query data saved as files (DbSaveAs), table cursors, form fields, clean named
 ''' cells and pivot items; the VBA API (COMAddIns("SaveToDB").Object) and the option-code worksheet functions.
 ''' </summary>
 Public Class SaveAsApiTests

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports SaveToDB.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Issue 11, jobs 2 (Save), 3 (Load) and 11 (a harmless mistake), from the ribbon of the add-in in the Excel
+''' <summary>Save, Load and a harmless mistake, from the ribbon of the add-in in the Excel
 ''' stand-in, on a table jb_items&lt;process id&gt; (id key, name, qty) inserted at B3 (_RowNum B, id C, name D, qty E).</summary>
 Public Class SaveLoadTests
     Implements IDisposable
@@ -61,7 +61,7 @@ Public Class SaveLoadTests
         Return status
     End Function
 
-    ''' <summary>Job 2: a changed, a typed-in and a deleted row; the change filters show them; Save SQL shows the three
+    ''' <summary>A changed, a typed-in and a deleted row; the change filters show them; Save SQL shows the three
     ''' commands without running them; Save runs them and clears the change marks (Load asks nothing afterwards).</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub Save_WritesEditedAddedAndDeletedRows(server As String)
@@ -102,7 +102,7 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
-    ''' <summary>Job 2: Save by merge (SQL, then run), Save Sheet, and Save Workbook through FormSaveLoad.</summary>
+    ''' <summary>Save by merge (SQL, then run), Save Sheet, and Save Workbook through FormSaveLoad.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub SaveByMergeSheetAndWorkbook_WriteTheTable(server As String)
         Dim lo As Excel.ListObject = Nothing
@@ -131,7 +131,7 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
-    ''' <summary>Job 3: rows changed outside appear on Load, Load Table Full, Load Sheet and Load Workbook (FormSaveLoad);
+    ''' <summary>Rows changed outside appear on Load, Load Table Full, Load Sheet and Load Workbook (FormSaveLoad);
     ''' a table with unsaved changes is saved first when the user answers Yes.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub Load_ShowsRowsChangedOutside(server As String)
@@ -177,7 +177,7 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
-    ''' <summary>Job 11: an emptied key cell or text in a number column: the add-in shows the database's refusal and the
+    ''' <summary>An emptied key cell or text in a number column: the add-in shows the database's refusal and the
     ''' database keeps its rows (also the valid change saved in the same batch); the edit stays in the table.</summary>
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub Save_WithEmptiedKeyOrWrongType_ShowsMessageAndKeepsDatabase(server As String)
