@@ -95,31 +95,31 @@ Partial Friend NotInheritable Class ExcelTableFormat
 
 	Private Shared Sub SaveFormatConditions(ByVal lo As ListObject, ByVal headers As IList(Of String))
 		Dim app = lo.Application
-		Dim trangeDBR As Range = lo.DataBodyRange
-		If trangeDBR Is Nothing Then trangeDBR = lo.InsertRowRange
-		Dim lastConditionAppliesToColumnsCount As Integer = trangeDBR.Rows.Count
+		Dim bodyRange As Range = lo.DataBodyRange
+		If bodyRange Is Nothing Then bodyRange = lo.InsertRowRange
+		Dim lastConditionAppliesToColumnsCount As Integer = bodyRange.Rows.Count
 		Dim colsCount As New Dictionary(Of Integer, Integer)
 		Dim listSeparator As String
 
-		Dim fconds = trangeDBR.FormatConditions
+		Dim fconds = bodyRange.FormatConditions
 
 		'Start trying to trim "AppliesTo" range for strange "Unique Value Conditional Format" (without this trimming SaveToDB creates very slow (400 conditions for 40 second))
 		Dim appliesToRanges As New Dictionary(Of Integer, String)
 		For ci As Integer = 1 To fconds.Count
 			Dim fc = fconds.Item(ci)
-			Dim crange = CType(fc.AppliesTo, Range)
-			Dim acccount As Integer = crange.Columns.Count
+			Dim appliesToRange = CType(fc.AppliesTo, Range)
+			Dim appliesToColumns As Integer = appliesToRange.Columns.Count
 			' Priority is the key for both dictionaries, and Add throws if two conditions report
 			' the same priority.
-			appliesToRanges.Add(CInt(fc.Priority), crange.Address())
-			colsCount.Add(CInt(fc.Priority), acccount)
+			appliesToRanges.Add(CInt(fc.Priority), appliesToRange.Address())
+			colsCount.Add(CInt(fc.Priority), appliesToColumns)
 			' A multi-column condition spanning all body rows is cut to its first column, so the
 			' per-column pass finds it only once. Its original address is kept by priority and put
 			' back at the end.
-			If acccount > 1 And crange.Rows.Count >= lastConditionAppliesToColumnsCount Then
+			If appliesToColumns > 1 And appliesToRange.Rows.Count >= lastConditionAppliesToColumnsCount Then
 				app.EnableEvents = False
 				Try
-					fc.ModifyAppliesToRange(crange.Columns(1))
+					fc.ModifyAppliesToRange(appliesToRange.Columns(1))
 				Finally
 					app.EnableEvents = True
 				End Try
@@ -133,13 +133,13 @@ Partial Friend NotInheritable Class ExcelTableFormat
 		Dim commentColumn As Integer
 		Dim sd As Integer
 		Dim colRange As Range
-		Dim sdp As Integer
+		Dim fcColumnsCount As Integer
 		fconds = Nothing
-		commentColumn = trangeDBR.Column
+		commentColumn = bodyRange.Column
 		For c = 0 To headers.Count - 1
 			ln = headers(c)
 			fcIndex = 0
-			colRange = trangeDBR.Columns(c + 1)
+			colRange = bodyRange.Columns(c + 1)
 			Dim colFConds = colRange.FormatConditions
 			For sd = 1 To colFConds.Count
 				Try
@@ -153,13 +153,13 @@ Partial Friend NotInheritable Class ExcelTableFormat
 					If fcAppliesToRange.Column <> c + commentColumn Then Continue For
 					fcIndex += 1
 					formatPath = String.Format(Globalization.CultureInfo.InvariantCulture, "FormatConditions({0}).", fcIndex)
-					sdp = colsCount(CInt(fc.Priority))
+					fcColumnsCount = colsCount(CInt(fc.Priority))
 					' A width equal to the header count is saved as whole-table. Otherwise the
 					' width is stored only when above 1.
-					If sdp = headers.Count Then
+					If fcColumnsCount = headers.Count Then
 						AddSaveValue(ln, formatPath & "AppliesToTable", True)
-					ElseIf sdp > 1 Then
-						AddSaveValue(ln, formatPath & "ColumnsCount", sdp)
+					ElseIf fcColumnsCount > 1 Then
+						AddSaveValue(ln, formatPath & "ColumnsCount", fcColumnsCount)
 					End If
 					AddSaveValue(ln, formatPath & "AppliesTo.Address", appliesToRanges.Item(CInt(fc.Priority)))
 					SaveFormatCondition(fc, ln, formatPath)
@@ -172,7 +172,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 
 		listSeparator = CStr(app.International(XlApplicationInternational.xlColumnSeparator))
 		'Restoring the original AppliesTo ranges
-		Dim body = trangeDBR.FormatConditions
+		Dim body = bodyRange.FormatConditions
 		Dim addressValue As String
 		For sd = 1 To body.Count
 			Dim dy = body.Item(sd)
@@ -193,11 +193,11 @@ Partial Friend NotInheritable Class ExcelTableFormat
 	End Sub
 
 	Private Shared Sub LoadFormatConditions(ByVal lo As ListObject, ByVal srcAddressColumns As Dictionary(Of String, Integer), ByVal newAddressColumns As Dictionary(Of String, Integer))
-		Dim trangeDBR As Range = lo.DataBodyRange
-		If trangeDBR Is Nothing Then trangeDBR = lo.InsertRowRange
+		Dim bodyRange As Range = lo.DataBodyRange
+		If bodyRange Is Nothing Then bodyRange = lo.InsertRowRange
 		Dim app As Application = lo.Application
-		Dim screenUpdatingCache As Boolean
-		Dim lts As Worksheet = CType(lo.Parent, Worksheet)
+		Dim displayAlertsCache As Boolean
+		Dim loSheet As Worksheet = CType(lo.Parent, Worksheet)
 		Dim resultString = New System.Text.StringBuilder
 		Dim tempSheet As Worksheet
 		tempSheet = Nothing
@@ -234,7 +234,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 			Next sd
 		Next c
 
-		screenUpdatingCache = app.DisplayAlerts
+		displayAlertsCache = app.DisplayAlerts
 		If tempSheet IsNot Nothing Then
 			' Alerts are off so deleting the temporary sheet asks no confirmation.
 			app.DisplayAlerts = False
@@ -243,24 +243,24 @@ Partial Friend NotInheritable Class ExcelTableFormat
 				tempSheet.Delete()
 			Finally
 				app.EnableEvents = True
-				app.DisplayAlerts = screenUpdatingCache
+				app.DisplayAlerts = displayAlertsCache
 			End Try
 		End If
 
 		' Both lists are indexed by position in the body's condition collection, so they need
 		' exactly one entry per condition, in that order. An index past the end throws.
-		For c As Integer = 1 To trangeDBR.FormatConditions.Count
+		For c As Integer = 1 To bodyRange.FormatConditions.Count
 			'Turn unique value conditions to AppliesTo.Table
 			If appliesToRangeList(c - 1) Then
-				Dim fc = trangeDBR.FormatConditions.Item(c)
-				fc.ModifyAppliesToRange(trangeDBR)
+				Dim fc = bodyRange.FormatConditions.Item(c)
+				fc.ModifyAppliesToRange(bodyRange)
 			ElseIf columnsCount(c - 1) > 1 Then
 				'Restore multicolumn conditional format
-				Dim fc = trangeDBR.FormatConditions.Item(c)
+				Dim fc = bodyRange.FormatConditions.Item(c)
 				Dim rng = CType(fc.AppliesTo, Range)
 				' Spans all body rows from the condition's column across the saved width. Body
 				' rows 5 to 20, column 3 and width 2 give C5:D20.
-				fc.ModifyAppliesToRange(lts.Range(lts.Cells(trangeDBR.Row, rng.Column), lts.Cells(trangeDBR.Row + trangeDBR.Rows.Count - 1, rng.Column + columnsCount(c - 1) - 1)))
+				fc.ModifyAppliesToRange(loSheet.Range(loSheet.Cells(bodyRange.Row, rng.Column), loSheet.Cells(bodyRange.Row + bodyRange.Rows.Count - 1, rng.Column + columnsCount(c - 1) - 1)))
 			End If
 		Next c
 
@@ -275,7 +275,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 			End Try
 		Next c
 		' Problems are shown only when alerts were on at the start.
-		If screenUpdatingCache AndAlso resultString.Length > 0 Then MsgBox(resultString.ToString, MsgBoxStyle.Exclamation, "SaveToDB Loading Conditional Formats")
+		If displayAlertsCache AndAlso resultString.Length > 0 Then MsgBox(resultString.ToString, MsgBoxStyle.Exclamation, "SaveToDB Loading Conditional Formats")
 	End Sub
 
 	Private Shared Sub SaveFormatConditionDataBar(ByVal fcObj As Databar, ByVal columnName As String, ByVal propParent As String)
