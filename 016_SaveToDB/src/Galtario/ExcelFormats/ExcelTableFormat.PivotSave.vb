@@ -62,52 +62,52 @@ Partial Friend NotInheritable Class ExcelTableFormat
                 AddSaveValue(dfName, "GroupBy", gf.GroupBy)
             End If
         Next
-        For Each dim1 As Excel.PivotField In pt.PageFields
-            dfName = dim1.Caption
-            SaveObjectProperties(dim1, Properties.PivotFieldPageBase, dfName, "", True)
+        For Each field As Excel.PivotField In pt.PageFields
+            dfName = field.Caption
+            SaveObjectProperties(field, Properties.PivotFieldPageBase, dfName, "", True)
             If isOlap Then
-                Dim cubeField As Excel.CubeField = dim1.CubeField
+                Dim cubeField As Excel.CubeField = field.CubeField
                 SaveObjectProperties(cubeField, Properties.CubeFieldPage, dfName, "CubeField.", True)
             Else
-                SaveObjectProperties(dim1, Properties.PivotFieldPage, dfName, "", True)
+                SaveObjectProperties(field, Properties.PivotFieldPage, dfName, "", True)
             End If
-            SaveObjectProperties(dim1, Properties.PivotFieldDrag, dfName, "", True)
-            SavePivotFieldItems(dim1, dfName, isOlap)
+            SaveObjectProperties(field, Properties.PivotFieldDrag, dfName, "", True)
+            SavePivotFieldItems(field, dfName, isOlap)
         Next
-        For Each dim1 As Excel.PivotField In pt.RowFields
-            dfName = dim1.Caption
-            SaveObjectProperties(dim1, Properties.PivotFieldAxisBase, dfName, "", True)
+        For Each field As Excel.PivotField In pt.RowFields
+            dfName = field.Caption
+            SaveObjectProperties(field, Properties.PivotFieldAxisBase, dfName, "", True)
             If isOlap Then
-                Dim cubeField As Excel.CubeField = dim1.CubeField
+                Dim cubeField As Excel.CubeField = field.CubeField
                 SaveObjectProperties(cubeField, Properties.CubeFieldAxis, dfName, "CubeField.", True)
             Else
-                SaveObjectProperties(dim1, Properties.PivotFieldAxis, dfName, "", True)
+                SaveObjectProperties(field, Properties.PivotFieldAxis, dfName, "", True)
             End If
-            SaveObjectProperties(dim1, Properties.PivotFieldRow, dfName, "", True)
-            SaveObjectProperties(dim1, Properties.PivotFieldAuto, dfName, "", True)
-            SaveObjectProperties(dim1, Properties.PivotFieldDrag, dfName, "", True)
-            Dim rng As Excel.Range = DirectCast(dim1.DataRange.Cells(1, 1), Excel.Range)
+            SaveObjectProperties(field, Properties.PivotFieldRow, dfName, "", True)
+            SaveObjectProperties(field, Properties.PivotFieldAuto, dfName, "", True)
+            SaveObjectProperties(field, Properties.PivotFieldDrag, dfName, "", True)
+            Dim rng As Excel.Range = DirectCast(field.DataRange.Cells(1, 1), Excel.Range)
             SaveObjectProperties(rng, Properties.PivotFieldRowRange, dfName, "")
-            SavePivotFieldItems(dim1, dfName, isOlap)
+            SavePivotFieldItems(field, dfName, isOlap)
         Next
-        For Each dim1 As Excel.PivotField In pt.ColumnFields
+        For Each field As Excel.PivotField In pt.ColumnFields
             ' When there are several data fields, the data pseudo-field can be among the column
             ' fields. It is skipped here because data fields are saved in their own loop below. If
             ' dataFieldName is Nothing, no field is skipped.
-            If String.Equals(dim1.Name, dataFieldName, StringComparison.Ordinal) Then Continue For
-            dfName = dim1.Caption
-            SaveObjectProperties(dim1, Properties.PivotFieldAxisBase, dfName, "", True)
+            If String.Equals(field.Name, dataFieldName, StringComparison.Ordinal) Then Continue For
+            dfName = field.Caption
+            SaveObjectProperties(field, Properties.PivotFieldAxisBase, dfName, "", True)
             If isOlap Then
-                Dim cubeField As Excel.CubeField = dim1.CubeField
+                Dim cubeField As Excel.CubeField = field.CubeField
                 SaveObjectProperties(cubeField, Properties.CubeFieldAxis, dfName, "CubeField.", True)
             Else
-                SaveObjectProperties(dim1, Properties.PivotFieldAxis, dfName, "", True)
+                SaveObjectProperties(field, Properties.PivotFieldAxis, dfName, "", True)
             End If
-            SaveObjectProperties(dim1, Properties.PivotFieldAuto, dfName, "", True)
-            SaveObjectProperties(dim1, Properties.PivotFieldDrag, dfName, "", True)
-            Dim rng As Excel.Range = DirectCast(dim1.DataRange.Cells(1, 1), Excel.Range)
+            SaveObjectProperties(field, Properties.PivotFieldAuto, dfName, "", True)
+            SaveObjectProperties(field, Properties.PivotFieldDrag, dfName, "", True)
+            Dim rng As Excel.Range = DirectCast(field.DataRange.Cells(1, 1), Excel.Range)
             SaveObjectProperties(rng, Properties.PivotFieldColumnRange, dfName, "")
-            SavePivotFieldItems(dim1, dfName, isOlap)
+            SavePivotFieldItems(field, dfName, isOlap)
         Next
 
         hasMultipleDataFields = CBool(pt.DataFields.Count > 1)
@@ -133,12 +133,12 @@ Partial Friend NotInheritable Class ExcelTableFormat
             End If
             Dim formatConditions As Excel.FormatConditions
             Dim n As Integer
-            Dim fc1, fc0 As Integer
+            Dim fcLast, fcFirst As Integer
             Dim fcRange As Excel.Range
             Dim fcAppliesToString As String
-            Dim i1 As Integer
-            Dim fc2 As Object
-            Dim rng3 As Excel.Range
+            Dim fcIndex As Integer
+            Dim fc As Object
+            Dim fcIntersect As Excel.Range
             Dim fcKey As String
             rng = pDataField.DataRange
             ' Only conditional formats whose AppliesTo covers this field's whole data range are
@@ -148,17 +148,17 @@ Partial Friend NotInheritable Class ExcelTableFormat
             fcAppliesToString = rng.Address()
             n = 0
             formatConditions = rng.FormatConditions
-            fc0 = 1
-            fc1 = formatConditions.Count
-            For i1 = fc0 To fc1
-                fc2 = formatConditions.Item(i1)
-                fcRange = DirectCast(fc2.AppliesTo, Excel.Range)
-                rng3 = app.Intersect(rng, fcRange)
-                If rng3 Is Nothing Then Continue For
-                If fcAppliesToString <> rng3.Address() Then Continue For
+            fcFirst = 1
+            fcLast = formatConditions.Count
+            For fcIndex = fcFirst To fcLast
+                fc = formatConditions.Item(fcIndex)
+                fcRange = DirectCast(fc.AppliesTo, Excel.Range)
+                fcIntersect = app.Intersect(rng, fcRange)
+                If fcIntersect Is Nothing Then Continue For
+                If fcAppliesToString <> fcIntersect.Address() Then Continue For
                 n += 1
                 fcKey = String.Format(System.Globalization.CultureInfo.InvariantCulture, "FormatConditions({0}).", n)
-                SaveFormatCondition(fc2, dfName, fcKey)
+                SaveFormatCondition(fc, dfName, fcKey)
             Next
             formatConditions = Nothing
         Next
