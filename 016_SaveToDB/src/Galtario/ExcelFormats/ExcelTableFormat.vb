@@ -53,8 +53,8 @@ Namespace Galtario.ExcelFormats
             On Error GoTo L0
             Dim PropertyParts() As String
             Dim intParen As Integer
-            Dim varParency2 As Object
-            Dim intParency2 As Integer
+            Dim varArgument As Object
+            Dim intCloseParen As Integer
             Dim intPropLoop As Integer
 
             ' The path is split on every period, so an index argument must not contain one. Every
@@ -68,27 +68,27 @@ Namespace Galtario.ExcelFormats
                 intParen = InStr(1, PropertyParts(intPropLoop), "(")
 
                 If intParen > 0 Then
-                    intParency2 = InStr(1, PropertyParts(intPropLoop), ")")
+                    intCloseParen = InStr(1, PropertyParts(intPropLoop), ")")
 
-                    If intParency2 = 0 Then
+                    If intCloseParen = 0 Then
 
                         Exit For
 
                     End If
 
-                    varParency2 = Mid(PropertyParts(intPropLoop), intParen + 1, intParency2 - intParen - 1)
+                    varArgument = Mid(PropertyParts(intPropLoop), intParen + 1, intCloseParen - intParen - 1)
 
-                    If IsNumeric(varParency2) Then
+                    If IsNumeric(varArgument) Then
 
-                        varParency2 = CLng(varParency2)
+                        varArgument = CLng(varArgument)
 
                     Else
 
-                        varParency2 = Replace(varParency2, Chr(34), "")
+                        varArgument = Replace(varArgument, Chr(34), "")
 
                     End If
 
-                    obj = CallByName(obj, Mid(PropertyParts(intPropLoop), 1, intParen - 1), VbGet, varParency2)
+                    obj = CallByName(obj, Mid(PropertyParts(intPropLoop), 1, intParen - 1), VbGet, varArgument)
                 Else
 
                     obj = CallByName(obj, (PropertyParts(intPropLoop)), VbGet)
@@ -112,9 +112,9 @@ L0:
             On Error Resume Next
             Dim PropertyParts() As String
             Dim intParen As Integer
-            Dim varParency2 As Object
+            Dim varArgument As Object
             Dim varNewObject As Object
-            Dim varParetObj As Object
+            Dim varCurrentValue As Object
             Dim ParenPos2 As Integer
             Dim intPropLoop As Integer
 
@@ -134,14 +134,14 @@ L0:
 
                     End If
 
-                    varParency2 = Mid(PropertyParts(intPropLoop), _
+                    varArgument = Mid(PropertyParts(intPropLoop), _
                            intParen + 1, ParenPos2 - intParen - 1)
 
-                    If IsNumeric(varParency2) Then
+                    If IsNumeric(varArgument) Then
 
-                        varParency2 = CLng(varParency2)
+                        varArgument = CLng(varArgument)
 
-                    Else : varParency2 = Replace(varParency2, Chr(34), "")
+                    Else : varArgument = Replace(varArgument, Chr(34), "")
 
                     End If
 
@@ -149,7 +149,7 @@ L0:
 
                     varNewObject = CallByName(obj, Mid(PropertyParts(intPropLoop), 1, _
                                         intParen - 1), _
-                                        VbGet, varParency2)
+                                        VbGet, varArgument)
 
                     ' An indexed read that yields Nothing is retried without the argument. If that
                     ' also yields Nothing, the whole assignment is abandoned.
@@ -177,20 +177,20 @@ L0:
 
             If Not obj Is Nothing Then
 
-                varParetObj = CallByName(obj, PropertyParts( _
+                varCurrentValue = CallByName(obj, PropertyParts( _
                                         UBound(PropertyParts)), VbGet)
 
                 If Not value Is Nothing AndAlso IsDBNull(value) Then
                     value = Nothing
                 End If
-                If Not varParetObj Is Nothing AndAlso IsDBNull(varParetObj) Then
-                    varParetObj = Nothing
+                If Not varCurrentValue Is Nothing AndAlso IsDBNull(varCurrentValue) Then
+                    varCurrentValue = Nothing
                 End If
 
                 ' Writes only when the current value differs, so unchanged properties are never
                 ' assigned. DBNull on either side has already been turned into Nothing so the
                 ' late-bound comparison never sees DBNull.
-                If varParetObj <> value Then
+                If varCurrentValue <> value Then
                     CallByName(obj, PropertyParts(UBound(PropertyParts)), VbLet, value)
 
                 End If
