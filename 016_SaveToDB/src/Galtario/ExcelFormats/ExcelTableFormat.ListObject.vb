@@ -218,7 +218,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 
         Dim previousSourceAddresses As Dictionary(Of String, Integer) = Nothing
         Dim previousTargetAddresses As Dictionary(Of String, Integer) = Nothing
-        Const surfixLength As Integer = 2 'padWidth
+        Const prefixLength As Integer = 2 'padWidth
         Dim addresses As List(Of String)
         If Not isTableViewsFormat Then
             previousSourceAddresses = New Dictionary(Of String, Integer)
@@ -239,7 +239,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
             For i = 0 To addresses.Count - 1
                 ' Dropping the two-digit prefix leaves "$C2", the same form built when the columns
                 ' are read below. The value is the column's 1-based position when it was saved.
-                previousSourceAddresses(addresses(i).Substring(surfixLength)) = i + 1
+                previousSourceAddresses(addresses(i).Substring(prefixLength)) = i + 1
             Next
         End If
         app = lo.Application
