@@ -90,7 +90,7 @@ Public NotInheritable Class FormService
 
         table.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
-        Dim anyAutofilll As Boolean = False
+        Dim anyAutoFill As Boolean = False
         Dim maxWidth As Integer = 0
         Dim maxWidthColumn As Integer = 0
         For i As Integer = 0 To table.ColumnCount - 1
@@ -107,14 +107,14 @@ Public NotInheritable Class FormService
             ' keep their content width.
             If w >= 150 Then
                 table.Columns(i).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
-                anyAutofilll = True
+                anyAutoFill = True
             Else
                 table.Columns(i).AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
             End If
         Next
 
         ' No column wider than 150 pixels
-        If Not anyAutofilll Then
+        If Not anyAutoFill Then
             table.Columns(maxWidthColumn).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         End If
     End Sub
@@ -170,16 +170,16 @@ Public NotInheritable Class FormService
             form.Width = workArea.Width - 100
 
             ' If wider then set all wider than 150 to fill
-            Dim anyAutofilll As Boolean = False
+            Dim anyAutoFill As Boolean = False
             For i As Integer = 0 To table.ColumnCount - 1
                 ' The form is capped in width, so every column of 150 pixels or more shares
                 ' the space. If there is none, the widest column fills alone.
                 If table.Columns(i).GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, True) >= 150 Then
                     table.Columns(i).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
-                    anyAutofilll = True
+                    anyAutoFill = True
                 End If
             Next
-            If Not anyAutofilll Then
+            If Not anyAutoFill Then
                 table.Columns(maxWidthColumn).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             End If
         End If
