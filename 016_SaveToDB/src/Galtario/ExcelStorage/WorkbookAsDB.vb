@@ -401,7 +401,7 @@ Friend NotInheritable Class WorkbookAsDB
         Dim newSheet As Excel.Worksheet = wb.Sheets.Add(, wb.Sheets(wb.Sheets.Count), , )
         newSheet.Name = dataSheetName
         If insertID Then
-            Dim eventsiSOn As Boolean = ap.EnableEvents
+            Dim oldEnableEvents As Boolean = ap.EnableEvents
             ap.EnableEvents = False
             Try
                 newSheet.Range("A1").Value = "ID"
@@ -411,7 +411,7 @@ Friend NotInheritable Class WorkbookAsDB
                 ap.ActiveWindow.SplitRow = 1
                 ap.ActiveWindow.FreezePanes = True
             Finally
-                ap.EnableEvents = eventsiSOn
+                ap.EnableEvents = oldEnableEvents
             End Try
         End If
         ' The previous sheet is reactivated before hiding, so the very hidden sheet is not left
