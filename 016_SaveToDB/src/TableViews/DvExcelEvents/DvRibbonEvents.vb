@@ -249,19 +249,19 @@ Namespace TableViews.DvExcelEvents
 
         Friend Shared Sub ButtonAddWindow_Click(ByVal sender As Object, ByVal e As Galtario.ExcelRibbon.MyRibbonControlEventArgs)
 
-            Dim ws As Excel.Application
-            ws = MyRibbon.Application
+            Dim app As Excel.Application
+            app = MyRibbon.Application
 
             ' DirectCast throws if the sender is not a MyRibbonControl.
             Select Case DirectCast(sender, Galtario.ExcelRibbon.MyRibbonControl).ID
                 Case "ButtonAddWindowRight"
-                    DvApp.AddWindow(ws, WindowSide.Right)
+                    DvApp.AddWindow(app, WindowSide.Right)
                 Case "ButtonAddWindowLeft"
-                    DvApp.AddWindow(ws, WindowSide.Left)
+                    DvApp.AddWindow(app, WindowSide.Left)
                 Case "ButtonAddWindowTop"
-                    DvApp.AddWindow(ws, WindowSide.Top)
+                    DvApp.AddWindow(app, WindowSide.Top)
                 Case "ButtonAddWindowBottom"
-                    DvApp.AddWindow(ws, WindowSide.Bottom)
+                    DvApp.AddWindow(app, WindowSide.Bottom)
                 Case Else
                     ' An unknown ID leaves without adding a window or refreshing the ribbon.
                     Exit Sub
@@ -273,10 +273,10 @@ Namespace TableViews.DvExcelEvents
 
         Friend Shared Sub ButtonArrangeWindows_Click(ByVal sender As Object, ByVal e As Galtario.ExcelRibbon.MyRibbonControlEventArgs)
 
-            Dim ws As Excel.Application
-            ws = MyRibbon.Application
+            Dim app As Excel.Application
+            app = MyRibbon.Application
 
-            DvApp.ArrangeWindows(ws)
+            DvApp.ArrangeWindows(app)
 
             DvRibbonUpdate.UpdateRibbon()
 
