@@ -309,13 +309,13 @@ NotInheritable Class DvApp
         If Target.Rows.Count > 1 Then Exit Sub
         If Target.Columns.Count > 1 Then Exit Sub
         If Target.Cells.Count > 1 Then Exit Sub
-        Dim convertation As String
+        Dim numberFormat As String
         Dim dataCellValue As Object = Target.Value(Missing.Value)
-        convertation = CStr(Target.NumberFormat)
+        numberFormat = CStr(Target.NumberFormat)
         ' A number format containing both "d" and "m" is taken as a date format, even when the
         ' cell is empty.
-        If convertation.Contains("d") And _
-            convertation.Contains("m") Then
+        If numberFormat.Contains("d") And _
+            numberFormat.Contains("m") Then
             ShowCalendar(Target)
             ' Cancel stops Excel from entering cell edit mode after the double-click.
             Cancel = True

@@ -175,16 +175,16 @@ Public NotInheritable Class DvRibbonUpdate
         End With
 
         Dim ws As Excel.Worksheet = Nothing
-        Dim sheet1 As Object = MyRibbon.Application.ActiveSheet
+        Dim activeSheet As Object = MyRibbon.Application.ActiveSheet
 
         ' Chart sheets and other non-worksheets leave ws as Nothing, so the ribbon is disabled.
-        If sheet1 Is Nothing Then
+        If activeSheet Is Nothing Then
             ' Do nothing
-        ElseIf ExcelCore.ExcelFunctions.GetSheetType(sheet1) _
+        ElseIf ExcelCore.ExcelFunctions.GetSheetType(activeSheet) _
             <> Excel.XlSheetType.xlWorksheet Then
             ' Do nothing
         Else
-            ws = sheet1
+            ws = activeSheet
         End If
 
         UpdateRibbon(ws)
