@@ -83,15 +83,15 @@ Partial Friend NotInheritable Class ExcelTableFormat
 		If f IsNot Nothing Then LoadObjectPropertiesDefault(f, FontProperties, "Font.", defaultValues)
 		Dim i As Excel.Interior = CType(CallByName(cell, "Interior", CallType.Get), Excel.Interior)
 		If i IsNot Nothing Then LoadObjectPropertiesDefault(i, InteriorProperties, "Interior.", defaultValues)
-		Dim dummy As Object
+		Dim borderObj As Object
 		Dim border As Integer
 		For Each border In ColumnBorders
-			dummy = Nothing
-			dummy = cell.Borders.Item(CType(border, Excel.XlBordersIndex))
-			If dummy IsNot Nothing Then
+			borderObj = Nothing
+			borderObj = cell.Borders.Item(CType(border, Excel.XlBordersIndex))
+			If borderObj IsNot Nothing Then
 				' The "Border{n}." key uses the integer XlBordersIndex. It has to match the
 				' "{0}_Border{1}.{2}" key built in LoadColumnRangeProperties.
-				LoadObjectPropertiesDefault(dummy, ColumnBorderProperties, String.Format(CultureInfo.InvariantCulture, "Border{0}.", border), defaultValues)
+				LoadObjectPropertiesDefault(borderObj, ColumnBorderProperties, String.Format(CultureInfo.InvariantCulture, "Border{0}.", border), defaultValues)
 			End If
 		Next
 	End Sub
@@ -102,13 +102,13 @@ Partial Friend NotInheritable Class ExcelTableFormat
 		If f IsNot Nothing Then SaveObjectProperties(f, FontProperties, columnName, "Font.", defaultValues)
 		Dim i As Excel.Interior = CType(CallByName(firstCell, "Interior", CallType.Get), Excel.Interior)
 		If i IsNot Nothing Then SaveObjectProperties(i, InteriorProperties, columnName, "Interior.", defaultValues)
-		Dim dummy As Object
+		Dim borderObj As Object
 		Dim border As Integer
 		For Each border In ColumnBorders
-			dummy = Nothing
-			dummy = firstCell.Borders.Item(CType(border, Excel.XlBordersIndex))
-			If dummy IsNot Nothing Then
-				SaveObjectProperties(dummy, ColumnBorderProperties, columnName, String.Format(CultureInfo.InvariantCulture, "Border{0}.", border), defaultValues)
+			borderObj = Nothing
+			borderObj = firstCell.Borders.Item(CType(border, Excel.XlBordersIndex))
+			If borderObj IsNot Nothing Then
+				SaveObjectProperties(borderObj, ColumnBorderProperties, columnName, String.Format(CultureInfo.InvariantCulture, "Border{0}.", border), defaultValues)
 			End If
 		Next
 	End Sub
@@ -117,33 +117,33 @@ Partial Friend NotInheritable Class ExcelTableFormat
 		Dim obj As Object
 		Dim f As Excel.Font
 		Dim i As Excel.Interior
-		Dim dummy As Object
+		Dim savedValue As Object
 		Dim pname As String
-		Dim borderNumberDummy As Object
+		Dim borderObj As Object
 		Dim border As Integer
-		Dim borderPropertyDummy As String
+		Dim borderProperty As String
 		For Each pname In FormatProperties
-			dummy = GetProperty(columnName & "_" & pname)
+			savedValue = GetProperty(columnName & "_" & pname)
 			Select Case pname
 				Case "WrapText"
-					If dummy Is Nothing Then dummy = False
+					If savedValue Is Nothing Then savedValue = False
 					obj = CallByName(columnData, pname, CallType.Get)
 					' A mixed WrapText over the column is not a Boolean, so it is rewritten. A
 					' missing saved value counts as False, so WrapText is always applied.
-					If obj Is Nothing OrElse Not (TypeOf obj Is Boolean) OrElse Not obj = dummy Then columnData.WrapText = dummy
+					If obj Is Nothing OrElse Not (TypeOf obj Is Boolean) OrElse Not obj = savedValue Then columnData.WrapText = savedValue
 				Case Else
-					If dummy Is Nothing Then Continue For
+					If savedValue Is Nothing Then Continue For
 					obj = CallByName(firstCell, pname, CallType.Get)
-					If obj Is Nothing OrElse Not obj = dummy Then
+					If obj Is Nothing OrElse Not obj = savedValue Then
 						Select Case pname
 							Case "ColumnWidth"
-								firstCell.ColumnWidth = dummy
+								firstCell.ColumnWidth = savedValue
 							Case "NumberFormat"
-								columnData.NumberFormat = dummy
+								columnData.NumberFormat = savedValue
 							Case "HorizontalAlignment"
-								columnData.HorizontalAlignment = dummy
+								columnData.HorizontalAlignment = savedValue
 							Case "VerticalAlignment"
-								columnData.VerticalAlignment = dummy
+								columnData.VerticalAlignment = savedValue
 						End Select
 					End If
 			End Select
@@ -152,32 +152,32 @@ Partial Friend NotInheritable Class ExcelTableFormat
 		f = CType(CallByName(columnData, "Font", CallType.Get), Excel.Font)
 		If f IsNot Nothing Then
 			For Each pname In FontProperties
-				dummy = GetProperty(columnName & "_Font." & pname)
-				If dummy Is Nothing Then Continue For
+				savedValue = GetProperty(columnName & "_Font." & pname)
+				If savedValue Is Nothing Then Continue For
 				obj = CallByName(f, pname, CallType.Get)
-				If dummy <> obj Then CallByName(f, pname, CallType.Let, dummy)
+				If savedValue <> obj Then CallByName(f, pname, CallType.Let, savedValue)
 			Next
 		End If
 		i = CType(CallByName(columnData, "Interior", CallType.Get), Excel.Interior)
 		If i IsNot Nothing Then
 			For Each pname In InteriorProperties
-				dummy = GetProperty(columnName & "_Interior." & pname)
-				If dummy Is Nothing Then Continue For
+				savedValue = GetProperty(columnName & "_Interior." & pname)
+				If savedValue Is Nothing Then Continue For
 				obj = CallByName(i, pname, CallType.Get)
 				' A multi-cell range returns DBNull when its cells differ, and that case is
 				' treated as not matching the saved value.
-				If obj Is Nothing OrElse TypeOf obj Is DBNull OrElse dummy <> obj Then CallByName(i, pname, CallType.Let, dummy)
+				If obj Is Nothing OrElse TypeOf obj Is DBNull OrElse savedValue <> obj Then CallByName(i, pname, CallType.Let, savedValue)
 			Next
 		End If
 		For Each border In ColumnBorders
-			borderNumberDummy = Nothing
-			borderNumberDummy = columnData.Borders.Item(CType(border, Excel.XlBordersIndex))
-			If borderNumberDummy Is Nothing Then Continue For
-			For Each borderPropertyDummy In ColumnBorderProperties
-				dummy = GetProperty(String.Format(CultureInfo.InvariantCulture, "{0}_Border{1}.{2}", columnName, border, borderPropertyDummy))
-				If dummy Is Nothing Then Continue For
-				obj = CallByName(borderNumberDummy, borderPropertyDummy, CallType.Get)
-				If obj Is Nothing OrElse TypeOf obj Is DBNull OrElse dummy <> obj Then CallByName(borderNumberDummy, borderPropertyDummy, CallType.Let, dummy)
+			borderObj = Nothing
+			borderObj = columnData.Borders.Item(CType(border, Excel.XlBordersIndex))
+			If borderObj Is Nothing Then Continue For
+			For Each borderProperty In ColumnBorderProperties
+				savedValue = GetProperty(String.Format(CultureInfo.InvariantCulture, "{0}_Border{1}.{2}", columnName, border, borderProperty))
+				If savedValue Is Nothing Then Continue For
+				obj = CallByName(borderObj, borderProperty, CallType.Get)
+				If obj Is Nothing OrElse TypeOf obj Is DBNull OrElse savedValue <> obj Then CallByName(borderObj, borderProperty, CallType.Let, savedValue)
 			Next
 		Next
 	End Sub
