@@ -51,10 +51,10 @@ Partial Friend NotInheritable Class ExcelTableFormat
     Private Shared Sub LoadPivotResetLayout(ByVal pt As PivotTable, ByVal isOLAP As Boolean)
         ' The data field (Values) has its own entry in PivotFields and is skipped by name. The
         ' name is Nothing when the table has no data field.
-        Dim PCO As String = If(pt.DataPivotField Is Nothing, Nothing, pt.DataPivotField.Name)
+        Dim dataFieldName As String = If(pt.DataPivotField Is Nothing, Nothing, pt.DataPivotField.Name)
         If isOLAP Then
             For Each PF As PivotField In pt.PivotFields
-                If PF.Name = PCO Then
+                If PF.Name = dataFieldName Then
                     Continue For
                 End If
                 Dim CubeField As CubeField = PF.CubeField
@@ -86,7 +86,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
             Return
         End If
         For Each PF As PivotField In pt.VisibleFields
-            If PF.Name = PCO Then
+            If PF.Name = dataFieldName Then
                 Continue For
             End If
             ' Non-OLAP hidden and data fields keep their filters. Row, column and page fields are
@@ -110,27 +110,27 @@ Partial Friend NotInheritable Class ExcelTableFormat
 
     Private Shared Sub LoadPivotLayout(ByVal pt As PivotTable, ByVal isOLAP As Boolean)
 
-        Dim TSName As Object = GetProperty("_TableStyle2.Name")
-        If TSName IsNot Nothing Then
+        Dim tableStyleName As Object = GetProperty("_TableStyle2.Name")
+        If tableStyleName IsNot Nothing Then
             ' TableStyle2 can return either a style name or a TableStyle object, so both forms are
             ' compared by name. The style is only assigned when it differs.
-            If Not Equals(TSName,
+            If Not Equals(tableStyleName,
                       If(TypeOf pt.TableStyle2 Is String, pt.TableStyle2, pt.TableStyle2.Name)) Then
                 Try
                     ' If the saved style does not exist in this workbook, the COMException is
                     ' swallowed and the current style stays.
-                    pt.TableStyle2 = TSName
+                    pt.TableStyle2 = tableStyleName
                 Catch ex As _
                   System.Runtime.InteropServices.COMException
                 End Try
 
             End If
         End If
-        Dim LR As Object = GetProperty("_LayoutRowDefault")
-        If LR IsNot Nothing Then
+        Dim layoutRowDefault As Object = GetProperty("_LayoutRowDefault")
+        If layoutRowDefault IsNot Nothing Then
             Try
                 ' A layout value the table rejects is ignored.
-                pt.RowAxisLayout(CInt(LR))
+                pt.RowAxisLayout(CInt(layoutRowDefault))
             Catch ex As _
                 System.Runtime.InteropServices.COMException
             End Try
@@ -176,10 +176,10 @@ Partial Friend NotInheritable Class ExcelTableFormat
             End If
             gp(CStr(GroupPeriod)) = True
         Next
-        Dim PCO As String = _
+        Dim dataFieldName As String = _
           If(pt.DataPivotField Is Nothing, Nothing, pt.DataPivotField.Name)
         For Each PF As PivotField In pt.PivotFields
-            If PF.Name = PCO Then
+            If PF.Name = dataFieldName Then
                 Continue For
             End If
             Dim component As String = PF.SourceName
