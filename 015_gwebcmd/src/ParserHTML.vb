@@ -261,16 +261,16 @@ Public Class ParserHTML
         End If
         ' The scan is bounded by the next table, else the next cell end, else the end of the
         ' text.
-        Dim iOpt2 As Integer = text.IndexOf("<table", marker)
-        If iOpt2 < 0 Then
-            iOpt2 = text.IndexOf("</td", marker)
+        Dim scanEnd As Integer = text.IndexOf("<table", marker)
+        If scanEnd < 0 Then
+            scanEnd = text.IndexOf("</td", marker)
         End If
-        If iOpt2 < 0 Then
-            iOpt2 = text.Length - 1
+        If scanEnd < 0 Then
+            scanEnd = text.Length - 1
         End If
         marker = text.IndexOf("href=""/q/op?", marker)
 
-        Do While marker > 0 AndAlso marker < iOpt2
+        Do While marker > 0 AndAlso marker < scanEnd
             Dim iOpt As Integer = text.IndexOf("</a>", marker, StringComparison.Ordinal)
             Dim im As Integer = text.IndexOf("m=", marker, StringComparison.Ordinal)
             If im > 0 AndAlso im < iOpt Then
