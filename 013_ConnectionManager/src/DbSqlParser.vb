@@ -147,9 +147,9 @@ Public NotInheritable Class DbSqlParser
 		' while "dbo.t" is kept. Brackets, double quotes and backticks are then removed.
 		If String.IsNullOrEmpty(commandText) Then Return Nothing
 
-		Dim queryTYpe As QueryTypes = GetQueryType(commandText)
+		Dim queryType As QueryTypes = GetQueryType(commandText)
 
-		Select Case queryTYpe
+		Select Case queryType
 			Case QueryTypes.SelectComplex
 				' Too complex commands
 				Return Nothing
@@ -163,7 +163,7 @@ Public NotInheritable Class DbSqlParser
 
 		Dim command As String = commandText.Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").Trim()
 
-		Select Case queryTYpe
+		Select Case queryType
 			Case QueryTypes.NoSpaces
 				' For a single word, the text before a "/" is taken; otherwise the whole word
 				' goes on.
@@ -788,45 +788,45 @@ Public NotInheritable Class DbSqlParser
 			' Avoid optimization error with "For i = 0 to parts.Length - 1"
 
 			Dim part As String = parts(i)
-			Dim quot As Integer = part.IndexOf("'"c)
+			Dim quoteIndex As Integer = part.IndexOf("'"c)
 			' An operator only counts when it comes before the first quote.
-			If quot < 0 Then quot = part.Length - 1
-			Dim index2 As Integer = -1
+			If quoteIndex < 0 Then quoteIndex = part.Length - 1
+			Dim operatorIndex As Integer = -1
 			Dim length As Integer = 1
 			Dim comp As String = Nothing
 
 			' Search - { = | >= | > | <= | < }
-			Dim index3 As Integer = part.IndexOfAny(New Char() {">"c, "<"c, "="c})
-			If index3 > 0 AndAlso index3 < quot Then
-				index2 = index3
+			Dim comparisonIndex As Integer = part.IndexOfAny(New Char() {">"c, "<"c, "="c})
+			If comparisonIndex > 0 AndAlso comparisonIndex < quoteIndex Then
+				operatorIndex = comparisonIndex
 				length = 1
-				If part(index3) = "=" Then
+				If part(comparisonIndex) = "=" Then
 					comp = Nothing
-				ElseIf part(index3) = ">" AndAlso part(index3 + 1) = "="c Then
+				ElseIf part(comparisonIndex) = ">" AndAlso part(comparisonIndex + 1) = "="c Then
 					comp = ">="
 					length = 2
-				ElseIf part(index3) = "<" AndAlso part(index3 + 1) = "="c Then
+				ElseIf part(comparisonIndex) = "<" AndAlso part(comparisonIndex + 1) = "="c Then
 					comp = "<="
 					length = 2
 
-				ElseIf part(index3) = ">" Then
+				ElseIf part(comparisonIndex) = ">" Then
 					comp = ">"
-				ElseIf part(index3) = "<" Then
+				ElseIf part(comparisonIndex) = "<" Then
 					comp = "<"
 				End If
 			End If
 
 			' Search - { IS NULL | IS NOT NULL }
-			If index2 < 0 Then
-				index2 = part.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
+			If operatorIndex < 0 Then
+				operatorIndex = part.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
 				length = 4
 			End If
 
-			If index2 > 0 Then
-				Dim name As String = part.Substring(0, index2).Trim()
+			If operatorIndex > 0 Then
+				Dim name As String = part.Substring(0, operatorIndex).Trim()
 				' One outer pair of delimiters is stripped from the column name.
 				If name.StartsWith("[", StringComparison.Ordinal) OrElse name.StartsWith("""", StringComparison.Ordinal) OrElse name.StartsWith("`", StringComparison.Ordinal) Then name = name.Substring(1, name.Length - 2)
-				values.Add(name, comp & part.Substring(index2 + length).Trim())
+				values.Add(name, comp & part.Substring(operatorIndex + length).Trim())
 			End If
 
 			part = Nothing
@@ -847,17 +847,17 @@ Public NotInheritable Class DbSqlParser
 		For Each item As KeyValuePair(Of String, String) In values.ToArray()
 			If item.Value Is Nothing Then
 			Else
-				Dim index2 As Integer = item.Value.IndexOf(":=", StringComparison.Ordinal)
-				Dim index3 As Integer = item.Value.IndexOf("::", StringComparison.Ordinal)
+				Dim assignIndex As Integer = item.Value.IndexOf(":=", StringComparison.Ordinal)
+				Dim castIndex As Integer = item.Value.IndexOf("::", StringComparison.Ordinal)
 
-				If index2 >= 0 OrElse index3 >= 0 Then
-					If index3 > 0 AndAlso index2 > index3 + 1 Then
+				If assignIndex >= 0 OrElse castIndex >= 0 Then
+					If castIndex > 0 AndAlso assignIndex > castIndex + 1 Then
 					Else
-						Dim valueAsString As String = If(index3 > 0, item.Value.Substring(0, index3), item.Value)
-						If index2 > 0 Then
+						Dim valueAsString As String = If(castIndex > 0, item.Value.Substring(0, castIndex), item.Value)
+						If assignIndex > 0 Then
 							' Move value
 							values.Remove(item.Key)
-							values.Item(item.Value.Substring(0, index2)) = valueAsString.Substring(index2 + 2).TrimStart()
+							values.Item(item.Value.Substring(0, assignIndex)) = valueAsString.Substring(assignIndex + 2).TrimStart()
 						Else
 							values.Item(item.Key) = valueAsString
 						End If
@@ -1159,9 +1159,9 @@ Public NotInheritable Class DbSqlParser
 		' there is always one more piece than names.
 		Dim formatParts As New List(Of String)()
 		For Each partName As String In parameterNames
-			Dim index1 As Integer = formatRemaining.IndexOf(partName, StringComparison.Ordinal)
-			formatParts.Add(formatRemaining.Substring(0, index1 + multiMode))
-			formatRemaining = formatRemaining.Substring(index1 + partName.Length - multiMode)
+			Dim nameIndex As Integer = formatRemaining.IndexOf(partName, StringComparison.Ordinal)
+			formatParts.Add(formatRemaining.Substring(0, nameIndex + multiMode))
+			formatRemaining = formatRemaining.Substring(nameIndex + partName.Length - multiMode)
 		Next
 
 		formatParts.Add(formatRemaining)
@@ -1177,18 +1177,18 @@ Public NotInheritable Class DbSqlParser
 		UncodeCommandTextFragment(commandText, formatParts(0), parameterValue)
 
 		For i As Integer = 1 To formatParts.Count - 1
-			Dim w As Integer = commandRemaining.IndexOf(formatParts(i), StringComparison.Ordinal)
+			Dim pieceIndex As Integer = commandRemaining.IndexOf(formatParts(i), StringComparison.Ordinal)
 			' A missing piece stops extraction, and values found for earlier placeholders stay
 			' in the dictionary.
-			If w < 0 Then Return
+			If pieceIndex < 0 Then Return
 			name = parameterNames(i - 1).Substring(multiMode, parameterNames(i - 1).Length - 2 * multiMode).Replace("@", "").Replace(":", "").Replace("{", "").Replace("}", "")
 			If name.IndexOf("="c) > 0 Then name = name.Substring(0, name.IndexOf("="c))
 
-			UncodeCommandTextFragment(commandText, commandRemaining.Substring(0, w), parameterValue)
+			UncodeCommandTextFragment(commandText, commandRemaining.Substring(0, pieceIndex), parameterValue)
 			' Assignment overwrites, so a repeated placeholder keeps its last value.
 			values.Item(name) = parameterValue
 
-			commandRemaining = commandRemaining.Substring(w + formatParts(i).Length)
+			commandRemaining = commandRemaining.Substring(pieceIndex + formatParts(i).Length)
 			UncodeCommandTextFragment(commandText, formatParts(i), parameterValue)
 		Next
 	End Sub
