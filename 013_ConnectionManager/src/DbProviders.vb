@@ -436,10 +436,10 @@ Public NotInheritable Class DbProviders
         Dim providerClassType As DbProviderClassType
         Dim providerType As DbProviderType
         Dim serverType As DbServerType
-        Dim info2 As DbProvider = Nothing
+        Dim installedProvider As DbProvider = Nothing
         Dim dictionary As New Dictionary(Of DbProviderType, DbProvider)
         For Each info As KeyValuePair(Of String, String) In infoList
-            If Not _ProviderInfoList.TryGetValue(info.Key, info2) Then
+            If Not _ProviderInfoList.TryGetValue(info.Key, installedProvider) Then
                 providerName = Nothing
                 ' The installed provider name is passed as the connection string. providerName
                 ' is reset to Nothing on each pass because ParseConnectionString writes it
@@ -449,22 +449,22 @@ Public NotInheritable Class DbProviders
                 ' System.Data.OleDb and System.Data.Odbc names, which carry no Provider= or
                 ' Driver= term.
                 If serverType = DbServerType.Unknown Then Continue For
-                info2 = New DbProvider(providerName, providerID, providerClassType, providerType, serverType)
+                installedProvider = New DbProvider(providerName, providerID, providerClassType, providerType, serverType)
                 ' The indexer is used instead of Add, so two installed names that resolve to
                 ' the same providerID overwrite each other instead of throwing.
-                _ProviderInfoList(providerID) = info2
+                _ProviderInfoList(providerID) = installedProvider
             End If
-            dictionary(providerType) = info2
-            info2.Description = info.Value
-            info2.Installed = True
+            dictionary(providerType) = installedProvider
+            installedProvider.Description = info.Value
+            installedProvider.Installed = True
         Next
         ' The Microsoft Oracle OLE DB entry stays installed only when the Oracle OLE DB
         ' provider was also found. The ODBC pair below follows the same rule.
-        If Not dictionary.ContainsKey(DbProviderType.OracleOleDb) AndAlso dictionary.TryGetValue(DbProviderType.OracleOleDbMS, info2) Then
-            info2.Installed = False
+        If Not dictionary.ContainsKey(DbProviderType.OracleOleDb) AndAlso dictionary.TryGetValue(DbProviderType.OracleOleDbMS, installedProvider) Then
+            installedProvider.Installed = False
         End If
-        If Not dictionary.ContainsKey(DbProviderType.OracleOdbc) AndAlso dictionary.TryGetValue(DbProviderType.OracleOdbcMS, info2) Then
-            info2.Installed = False
+        If Not dictionary.ContainsKey(DbProviderType.OracleOdbc) AndAlso dictionary.TryGetValue(DbProviderType.OracleOdbcMS, installedProvider) Then
+            installedProvider.Installed = False
         End If
         For Each provider As DbProvider In _ProviderInfoList.Values
             ' Versioned OLE DB IDs are linked to their unversioned form and hidden from the
@@ -472,9 +472,9 @@ Public NotInheritable Class DbProviders
             ' when that key exists. Only a single-digit ".1" or ".2" suffix is stripped.
             If provider.ProviderClassType = DbProviderClassType.OleDb _
                     AndAlso (provider.ProviderID.EndsWith(".1", StringComparison.Ordinal) OrElse provider.ProviderID.EndsWith(".2", StringComparison.Ordinal)) Then
-                Dim id2 As String = provider.ProviderID.Substring(0, provider.ProviderID.Length - 2)
-                If _ProviderInfoList.ContainsKey(id2) Then
-                    provider.ProviderGenericID = id2
+                Dim genericID As String = provider.ProviderID.Substring(0, provider.ProviderID.Length - 2)
+                If _ProviderInfoList.ContainsKey(genericID) Then
+                    provider.ProviderGenericID = genericID
                     provider.ShowInConnectionWizard = False
                 End If
             End If
