@@ -78,9 +78,9 @@ Public Class DbDataTypes
       ' When the formatted name differs from the base name and is registered itself, its entry
       ' replaces the base entry.
       If Not String.Equals(dataType, dataTypeName, StringComparison.OrdinalIgnoreCase) Then
-        Dim dataTypeProperties2 As DbDataTypeProperties = Nothing
-        If _DataTypeDictionary.TryGetValue(dataTypeName, dataTypeProperties2) Then
-          dataTypeProperties = dataTypeProperties2
+        Dim formattedTypeProperties As DbDataTypeProperties = Nothing
+        If _DataTypeDictionary.TryGetValue(dataTypeName, formattedTypeProperties) Then
+          dataTypeProperties = formattedTypeProperties
         End If
       End If
       Dim fieldLength As Integer

@@ -25,17 +25,17 @@ Public Class FormChangePassword
             Return False
         End If
 
-        Dim connectionObjet As DbObjectConnection = New DbObjectConnection
+        Dim connection As DbObjectConnection = New DbObjectConnection
         ' ChangePassword accepts only a SqlClient connection string, so the copy is forced to the
         ' SQL Server provider.
-        connectionObjet.SetConnectionString(Me.ProviderName, Me.ConnectionString)
-        connectionObjet.Database = "master"
-        connectionObjet.Provider = DbProviders.SqlServerNetProvider
+        connection.SetConnectionString(Me.ProviderName, Me.ConnectionString)
+        connection.Database = "master"
+        connection.Provider = DbProviders.SqlServerNetProvider
 
         Try
             ' The connection string still holds the old password; a rejected change is shown and
             ' returns False, so the dialog stays open.
-            SqlConnection.ChangePassword(connectionObjet.DatabaseConnectionString, Me.Password)
+            SqlConnection.ChangePassword(connection.DatabaseConnectionString, Me.Password)
         Catch ex As Exception
             MsgBox(ex.Message)
             Return False
