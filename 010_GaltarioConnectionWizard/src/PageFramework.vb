@@ -38,20 +38,20 @@ Public Class PageFramework
             ComboBoxFrameworkLanguage.ValueMember = "TwoLetterISOLanguageName"
 
             ' find all the languages we have SaveToDB framework for and add them to the list
-            Dim enFound As Boolean = False
-            For Each l As CultureInfo In LocalizationManager.InstalledCultures()
+            Dim englishFound As Boolean = False
+            For Each culture As CultureInfo In LocalizationManager.InstalledCultures()
                 ' A language is listed only when a Framework 6 install script exists for it and
                 ' for this server type.
-                If Not String.IsNullOrEmpty(ManageFramework.LoadFrameworkInstallSQL(ConnectionData.Connection.Provider.Server, l.TwoLetterISOLanguageName)) Then
-                    LanguageList.Add(l)
+                If Not String.IsNullOrEmpty(ManageFramework.LoadFrameworkInstallSQL(ConnectionData.Connection.Provider.Server, culture.TwoLetterISOLanguageName)) Then
+                    LanguageList.Add(culture)
 
-                    If (String.Equals(l.TwoLetterISOLanguageName, "en", StringComparison.OrdinalIgnoreCase)) Then
-                        enFound = True
+                    If (String.Equals(culture.TwoLetterISOLanguageName, "en", StringComparison.OrdinalIgnoreCase)) Then
+                        englishFound = True
                     End If
                 End If
             Next
 
-            If Not enFound Then
+            If Not englishFound Then
                 ' English is always offered, and comes first when it had no install script, so the
                 ' language list is never empty.
                 LanguageList.Insert(0, New CultureInfo("en-Us"))

@@ -39,14 +39,14 @@ Public Class PageMakeWorkbook
             Me.ComboBoxFrameworkLanguage.DisplayMember = "DisplayName"
             Me.ComboBoxFrameworkLanguage.ValueMember = "TwoLetterISOLanguageName"
 
-            Dim containsUs As Boolean = False
+            Dim englishFound As Boolean = False
             For Each culture As CultureInfo In LocalizationManager.InstalledCultures()
                 Me.LanguageList.Add(culture)
                 If String.Equals(culture.TwoLetterISOLanguageName, "en", StringComparison.OrdinalIgnoreCase) Then
-                    containsUs = True
+                    englishFound = True
                 End If
             Next
-            If Not containsUs Then
+            If Not englishFound Then
                 ' English goes first only when no installed culture has the two-letter name "en",
                 ' so the list is never empty.
                 Me.LanguageList.Insert(0, New CultureInfo("en-Us"))
