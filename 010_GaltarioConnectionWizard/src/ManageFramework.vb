@@ -155,10 +155,10 @@ Public NotInheritable Class ManageFramework
     ''' into QueryType.
     ''' </summary>
     Friend Shared Sub UpdateObjectInfoFromDatabase(connection As DbObjectConnection, sheetList As IList(Of DbSheetConfig))
-        Dim ol As New List(Of DbObjectInfo)
+        Dim objectList As New List(Of DbObjectInfo)
         Cursor.Current = Cursors.WaitCursor
         Try
-            If Not DbLoader.LoadObjects(connection, "(Default)", ol, "") Then
+            If Not DbLoader.LoadObjects(connection, "(Default)", objectList, "") Then
                 ' The cursor is reset before the message box so the dialog does not appear under a
                 ' wait cursor. Loading then carries on with an empty object list, so no sheet gets
                 ' marked Found.
@@ -172,18 +172,18 @@ Public NotInheritable Class ManageFramework
         End Try
         ' Keys are case-insensitive, so "dbo.Sales" in a file matches "DBO.SALES" from the
         ' database. When several sheets share an object, only the last one added is stored.
-        Dim osl As New Dictionary(Of String, DbSheetConfig)(StringComparer.OrdinalIgnoreCase)
+        Dim sheetsByObject As New Dictionary(Of String, DbSheetConfig)(StringComparer.OrdinalIgnoreCase)
         For Each sheet In sheetList
             If Not String.IsNullOrEmpty(sheet.QueryObject) Then
-                osl(sheet.QueryObject) = sheet
+                sheetsByObject(sheet.QueryObject) = sheet
             End If
         Next
-        For Each obj In ol
+        For Each obj In objectList
             ' The key must be built exactly as the QueryObject getter builds it, or no database
             ' object will ever match.
             Dim key As String = DbSheetConfig.FormatQueryObject(obj.ObjectSchema, obj.ObjectName)
-            If osl.ContainsKey(key) Then
-                With osl(key)
+            If sheetsByObject.ContainsKey(key) Then
+                With sheetsByObject(key)
                     .QueryType = obj.ObjectType.TypeName
                     ' Found is only ever set to True here. A sheet that was already Found stays
                     ' Found even if its object is no longer listed.
@@ -195,7 +195,7 @@ Public NotInheritable Class ManageFramework
         ' result from the stored entry.
         For Each sheet In sheetList
             If Not sheet.Found Then
-                With osl(sheet.QueryObject)
+                With sheetsByObject(sheet.QueryObject)
                     sheet.QueryType = .QueryType
                     sheet.Found = .Found
                 End With
