@@ -93,12 +93,12 @@ Public Class DbPublishData
                             If dt IsNot Nothing AndAlso dt.Length <> 0 Then
                                 Dim found As Boolean = False
                                 If Not String.IsNullOrEmpty(.Item(i).DbDataType) Then
-                                    Dim bdt As String = .Item(i).BaseDbDataType
+                                    Dim baseDataType As String = .Item(i).BaseDbDataType
                                     For j As Integer = 0 To dt.Length - 1
                                         ' A prefix match on the base type keeps the chosen type
                                         ' when the new server offers it. For example, base
                                         ' "varchar" matches "varchar(255)".
-                                        If CStr(dt(j)).StartsWith(bdt, StringComparison.OrdinalIgnoreCase) Then
+                                        If CStr(dt(j)).StartsWith(baseDataType, StringComparison.OrdinalIgnoreCase) Then
                                             found = True
                                             Exit For
                                         End If

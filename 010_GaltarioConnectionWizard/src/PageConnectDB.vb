@@ -285,34 +285,34 @@ Partial Public Class PageConnectDB
         RemoveHandler ConnectionData.Connection.PropertyChanged, AddressOf Connection_PropertyChanged
         AddHandler ConnectionData.Connection.PropertyChanged, AddressOf Connection_PropertyChanged
 
-        Dim knownServers As DbServer = ConnectionData.Connection.Provider.Server
+        Dim server As DbServer = ConnectionData.Connection.Provider.Server
 
         ComboBoxServer.Enabled = ServerEnabled
         ComboBoxServer.DropDownStyle = CType(If(ComboBoxServer.Enabled, ComboBoxStyle.DropDown, ComboBoxStyle.Simple), ComboBoxStyle)
         RadioButtonWindowsAuth.Enabled = IntegratedSecurityEnabled
         RadioButtonNativeAuth.Enabled = NativeSecurityEnabled
 
-        PanelDatabaseLabels.Visible = knownServers.IsDatabaseSupported OrElse knownServers.IsFileNameSupported
-        RadioButtonFileName.Visible = knownServers.IsFileNameSupported
+        PanelDatabaseLabels.Visible = server.IsDatabaseSupported OrElse server.IsFileNameSupported
+        RadioButtonFileName.Visible = server.IsFileNameSupported
         ' The mode choice is offered only when both database and file are supported and a DSN does
         ' not fix the database. Otherwise the mode is set below and cannot be changed.
-        RadioButtonDatabase.Enabled = knownServers.IsDatabaseSupported AndAlso _
-                                      knownServers.IsFileNameSupported AndAlso _
+        RadioButtonDatabase.Enabled = server.IsDatabaseSupported AndAlso _
+                                      server.IsFileNameSupported AndAlso _
                                       (Not ConnectionData.Connection.Provider.IsDsn OrElse _
                                        String.IsNullOrEmpty(ConnectionData.Connection.Provider.DsnDatabase))
         RadioButtonFileName.Enabled = RadioButtonDatabase.Enabled
 
-        ComboBoxDatabase.Enabled = knownServers.IsDatabaseSupported
-        ComboBoxDatabase.Visible = knownServers.IsDatabaseSupported
-        TextBoxFileName.Visible = knownServers.IsFileNameSupported
-        ButtonBrowse.Visible = knownServers.IsFileNameSupported
+        ComboBoxDatabase.Enabled = server.IsDatabaseSupported
+        ComboBoxDatabase.Visible = server.IsDatabaseSupported
+        TextBoxFileName.Visible = server.IsFileNameSupported
+        ButtonBrowse.Visible = server.IsFileNameSupported
 
         'Update _IsDatabaseSelected for the server type
-        If knownServers.IsDatabaseSupported OrElse knownServers.IsFileNameSupported Then
-            If knownServers.IsDatabaseSupported AndAlso knownServers.IsFileNameSupported Then
+        If server.IsDatabaseSupported OrElse server.IsFileNameSupported Then
+            If server.IsDatabaseSupported AndAlso server.IsFileNameSupported Then
                 ' When both modes are supported, a non-empty FileName selects file mode.
                 _IsDatabaseSelected = String.IsNullOrEmpty(ConnectionData.Connection.FileName)
-            ElseIf knownServers.IsFileNameSupported Then
+            ElseIf server.IsFileNameSupported Then
                 _IsDatabaseSelected = False
             Else
                 _IsDatabaseSelected = True
@@ -320,13 +320,13 @@ Partial Public Class PageConnectDB
         End If
 
         ' Discoverable servers allow only names from the queried list.
-        If knownServers.IsDatabaseDiscoverable Then
+        If server.IsDatabaseDiscoverable Then
             ComboBoxDatabase.DropDownStyle = ComboBoxStyle.DropDownList
         Else
             ComboBoxDatabase.DropDownStyle = ComboBoxStyle.DropDown
         End If
 
-        ButtonCreateDatabase.Visible = (knownServers.ServerType = DbServerType.SqlServerCe)
+        ButtonCreateDatabase.Visible = (server.ServerType = DbServerType.SqlServerCe)
 
         UpdateBindedControls()
     End Sub

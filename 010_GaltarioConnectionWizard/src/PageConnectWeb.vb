@@ -315,12 +315,12 @@ Partial Public Class PageConnectWeb
         End If
 
         ' Remove the background worker from the list.
-        Dim w As BackgroundWorker = CType(sender, BackgroundWorker)
-        If w IsNot Nothing Then
+        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
+        If worker IsNot Nothing Then
             If Me.BackgroundWorkerList IsNot Nothing Then
-                Me.BackgroundWorkerList.Remove(w)
+                Me.BackgroundWorkerList.Remove(worker)
             End If
-            w.Dispose()
+            worker.Dispose()
         End If
 
         ' Hide the label when all discovering processes are completed.
@@ -448,8 +448,8 @@ Partial Public Class PageConnectWeb
         End If
 
         Try
-            Dim u As New Uri(url)
-            If u Is Nothing Then
+            Dim parsedUri As New Uri(url)
+            If parsedUri Is Nothing Then
                 Return False
             End If
             Return True
