@@ -288,7 +288,7 @@ Partial Public Class PageConnectDB
         Dim server As DbServer = ConnectionData.Connection.Provider.Server
 
         ComboBoxServer.Enabled = ServerEnabled
-        ComboBoxServer.DropDownStyle = CType(If(ComboBoxServer.Enabled, ComboBoxStyle.DropDown, ComboBoxStyle.Simple), ComboBoxStyle)
+        ComboBoxServer.DropDownStyle = If(ComboBoxServer.Enabled, ComboBoxStyle.DropDown, ComboBoxStyle.Simple)
         RadioButtonWindowsAuth.Enabled = IntegratedSecurityEnabled
         RadioButtonNativeAuth.Enabled = NativeSecurityEnabled
 

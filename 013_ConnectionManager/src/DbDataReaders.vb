@@ -129,7 +129,7 @@ Public NotInheritable Class DbDataReaders
                     Continue For
                 End If
                 val = reader.GetValue(i)
-                valType = CStr(val.GetType().ToString())
+                valType = val.GetType().ToString()
                 Select Case valType
                     Case "System.Byte[]"
                         valByte = DirectCast(val, Byte())

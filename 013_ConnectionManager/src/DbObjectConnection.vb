@@ -892,7 +892,7 @@ Public Class DbObjectConnection
     Public ReadOnly Property DatabaseKey As String
         Get
             ' SQL Server, Firebird
-            If Not String.IsNullOrEmpty(_Database) AndAlso _Provider.Server.IsDatabaseSupported Then Return CStr(If(_Database.IndexOf("."c) >= 0, Chr(34) & _Database & Chr(34), _Database))
+            If Not String.IsNullOrEmpty(_Database) AndAlso _Provider.Server.IsDatabaseSupported Then Return If(_Database.IndexOf("."c) >= 0, Chr(34) & _Database & Chr(34), _Database)
             ' SQLite, Access, FoxPro
             If Not String.IsNullOrEmpty(_FileName) AndAlso _Provider.Server.IsFileNameSupported Then
                 Dim dbName As String
@@ -901,7 +901,7 @@ Public Class DbObjectConnection
                 Catch ex As ArgumentException
                     dbName = _FileName
                 End Try
-                Return CStr(If(dbName.IndexOf("."c) >= 0, Chr(34) & dbName & Chr(34), dbName))
+                Return If(dbName.IndexOf("."c) >= 0, Chr(34) & dbName & Chr(34), dbName)
             End If
             ' no DatabaseKey
             Return String.Empty

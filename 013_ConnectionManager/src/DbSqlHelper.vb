@@ -737,8 +737,8 @@ Public NotInheritable Class DbSqlHelper
 
     ' Float allows exponents but no group separators. The comma pass therefore reads "1,5" as
     ' 1.5 and "1,234" as 1.234, unlike TryParseDouble.
-    If Double.TryParse(cmdValue, NumberStyles.Float, CType(New NumberFormatInfo With {.NumberDecimalSeparator = "."}, IFormatProvider), number) OrElse
-      Double.TryParse(cmdValue, NumberStyles.Float, CType(New NumberFormatInfo With {.NumberDecimalSeparator = ","}, IFormatProvider), number) Then
+    If Double.TryParse(cmdValue, NumberStyles.Float, New NumberFormatInfo With {.NumberDecimalSeparator = "."}, number) OrElse
+      Double.TryParse(cmdValue, NumberStyles.Float, New NumberFormatInfo With {.NumberDecimalSeparator = ","}, number) Then
       Return number
     End If
 
