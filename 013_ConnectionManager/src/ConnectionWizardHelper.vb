@@ -33,8 +33,7 @@ Friend Class ConnectionWizardHelper
     End Function
 
     Friend Function GetDatabaseList(connection As DbObjectConnection) As ICollection(Of String)
-        Dim lst = New List(Of String)()
-        Return lst
+        Return New List(Of String)()
     End Function
 
     Private Function IConnectionWizardHelper_GetDatabaseList(connection As DbObjectConnection) As ICollection(Of String) Implements IConnectionWizardHelper.GetDatabaseList
@@ -77,8 +76,7 @@ Friend Class ConnectionWizardHelper
     End Sub
 
     Friend Function GetObjectsToChangeConnection(connection As DbObjectConnection) As ICollection(Of IChangeConnectionInfo)
-        Dim lst = New List(Of IChangeConnectionInfo)()
-        Return lst
+        Return New List(Of IChangeConnectionInfo)()
     End Function
 
     Private Function IConnectionWizardHelper_GetObjectsToChangeConnection(connection As DbObjectConnection) As ICollection(Of IChangeConnectionInfo) Implements IConnectionWizardHelper.GetObjectsToChangeConnection

@@ -354,8 +354,7 @@ Public NotInheritable Class DbConnectionStrings
     Public Shared Function DatabaseConnectionString(ByVal provider As DbProvider, ByVal server As String, ByVal database As String, ByVal fileName As String, ByVal userName As String, ByVal _
        password As String, ByVal extended As String, ByVal specific As String, ByVal encrypt As Boolean, ByVal trust As Boolean) As String ' specific and extended - as connection string without provider
         If provider Is Nothing Then Return Nothing
-        Dim cs As String = MakeConnectionString(provider, server, database, fileName, userName, password, extended, specific, encrypt, trust)
-        Return cs
+        Return MakeConnectionString(provider, server, database, fileName, userName, password, extended, specific, encrypt, trust)
     End Function
 
     Public Shared Function ExcelConnectionString(ByVal provider As DbProvider, ByVal server As String, ByVal database As String, ByVal fileName As String, ByVal userName As String, ByVal _
