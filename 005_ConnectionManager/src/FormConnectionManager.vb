@@ -362,9 +362,9 @@ Public Class FormConnectionManager
             Case 0
                 Return Nothing
             Case 1
-                Return "UserDataProtectionConfigurationProvider"
+                Return ConnectionConfiguration.UserProtectionConfigurationProvider
             Case 2
-                Return "DataProtectionConfigurationProvider"
+                Return ConnectionConfiguration.DataProtectionConfigurationProvider
             Case 3
                 Return customProvider
             Case Else
@@ -377,9 +377,9 @@ Public Class FormConnectionManager
 
         If String.IsNullOrEmpty(providerName) Then
             Return 0
-        ElseIf String.Equals(providerName, "UserDataProtectionConfigurationProvider") Then
+        ElseIf String.Equals(providerName, ConnectionConfiguration.UserProtectionConfigurationProvider) Then
             Return 1
-        ElseIf String.Equals(providerName, "DataProtectionConfigurationProvider") Then
+        ElseIf String.Equals(providerName, ConnectionConfiguration.DataProtectionConfigurationProvider) Then
             Return 2
         Else ' Other providers
             Return 3
