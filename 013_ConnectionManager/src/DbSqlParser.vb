@@ -1200,10 +1200,10 @@ Public NotInheritable Class DbSqlParser
 	''' against "a   bX" yields "a   b" and leaves "X". Characters are not compared, so the
 	''' fragment must be the collapsed start of commandText.
 	''' </summary>
-	Private Shared Sub UncodeCommandTextFragment(ByRef commandText As String, fragmentN As String, ByRef fragment As String)
+	Private Shared Sub UncodeCommandTextFragment(ByRef commandText As String, collapsedFragment As String, ByRef fragment As String)
 		Dim pos As Integer = 0
 
-		For Each c As Char In fragmentN.ToCharArray()
+		For Each c As Char In collapsedFragment.ToCharArray()
 			If c = " "c Then
 				Do While pos < commandText.Length AndAlso commandText.Substring(pos, 1) = " "
 					pos = pos + 1
