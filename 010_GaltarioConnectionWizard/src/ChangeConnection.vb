@@ -202,13 +202,13 @@ Partial Public Class PageChange
         Next
 
         With ChangeObjectList
-            Dim n As Integer = 0
+            Dim appliedCount As Integer = 0
             For i As Integer = 0 To .Count - 1
                 With .Item(i)
                     ' Rows already on the current connection's database start ticked.
                     If .Database = ConnectionData.Connection.Database Then
                         .Apply = True
-                        n += 1
+                        appliedCount += 1
                     End If
                 End With
             Next
@@ -216,7 +216,7 @@ Partial Public Class PageChange
             ' The header box is ticked only when every row matches the current database. An empty
             ' list also counts as matching, since 0 = 0. Ticking it raises CheckedChanged, which
             ' writes True into every row.
-            If .Count = n Then
+            If .Count = appliedCount Then
                 CheckBoxSelectAll.Checked = True
             End If
         End With

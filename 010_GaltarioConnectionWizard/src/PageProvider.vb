@@ -119,31 +119,31 @@ Public Class PageProvider
 			If Not .Connection.Provider.IsDsn Then
 				Exit Sub
 			End If
-			Dim v As String
-			v = .Connection.Provider.DsnServer
-			If Not String.IsNullOrEmpty(v) Then
-				.Connection.Server = v
+			Dim dsnValue As String
+			dsnValue = .Connection.Provider.DsnServer
+			If Not String.IsNullOrEmpty(dsnValue) Then
+				.Connection.Server = dsnValue
 			End If
 			' With integrated security, user name and password are left untouched.
 			If .Connection.Provider.DsnIntegratedSecurity Then
 				.Connection.IntegratedSecurity = True
 			Else
-				v = .Connection.Provider.DsnUserName
+				dsnValue = .Connection.Provider.DsnUserName
 				' The password is cleared when the user changes, so the old user's password is not
 				' kept. A DSN password then replaces it.
-				If Not String.IsNullOrEmpty(v) AndAlso .Connection.UserName <> v Then
-					.Connection.UserName = v
+				If Not String.IsNullOrEmpty(dsnValue) AndAlso .Connection.UserName <> dsnValue Then
+					.Connection.UserName = dsnValue
 					.Connection.Password = Nothing
 				End If
 
-				v = .Connection.Provider.DsnPassword
-				If Not String.IsNullOrEmpty(v) Then
-					.Connection.Password = v
+				dsnValue = .Connection.Provider.DsnPassword
+				If Not String.IsNullOrEmpty(dsnValue) Then
+					.Connection.Password = dsnValue
 				End If
 			End If
-			v = .Connection.Provider.DsnDatabase
-			If Not String.IsNullOrEmpty(v) Then
-				.Connection.Database = v
+			dsnValue = .Connection.Provider.DsnDatabase
+			If Not String.IsNullOrEmpty(dsnValue) Then
+				.Connection.Database = dsnValue
 			End If
 		End With
 	End Sub
