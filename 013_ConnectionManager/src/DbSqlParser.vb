@@ -178,24 +178,24 @@ Public NotInheritable Class DbSqlParser
 
 				' Take into account strings with ' FROM '
 				Do While nextFromIndex > 0
-					Dim fromDate As String = command.Substring(0, fromIndex)
+					Dim textBeforeFrom As String = command.Substring(0, fromIndex)
 					Dim continueDo As Boolean = False
 
 					For Each delim As String In New String() {"`", "[", """"}
-						If fromDate.IndexOf(delim, StringComparison.Ordinal) < 0 Then
+						If textBeforeFrom.IndexOf(delim, StringComparison.Ordinal) < 0 Then
 							Continue For
 						Else
 							continueDo = True
 						End If
 
-						Dim newFromDate As String = fromDate.Replace(delim, "")
+						Dim textWithoutDelim As String = textBeforeFrom.Replace(delim, "")
 
 						If delim = "[" Then
-							delim = newFromDate.Replace("]", "")
+							delim = textWithoutDelim.Replace("]", "")
 						End If
 
 						' Test if brackets are odd (reject case).
-						If (fromDate.Length - newFromDate.Length) Mod 2 = 0 Then
+						If (textBeforeFrom.Length - textWithoutDelim.Length) Mod 2 = 0 Then
 							nextFromIndex = -1
 						Else
 							fromIndex = nextFromIndex
