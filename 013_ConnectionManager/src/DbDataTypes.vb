@@ -429,15 +429,15 @@ Public Class DbDataTypes
             End If
           End If
         Case DbExcelType.TimeType
-          Dim timeSpan As New DateTime()
-          If DbSqlHelper.TryParseDateTime(excelValue, timeSpan) Then
-            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, timeSpan.ToString(dataTypeProperties.ToStringFormat, CultureInfo.InvariantCulture))
+          Dim timeValue As New DateTime()
+          If DbSqlHelper.TryParseDateTime(excelValue, timeValue) Then
+            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, timeValue.ToString(dataTypeProperties.ToStringFormat, CultureInfo.InvariantCulture))
           End If
         Case DbExcelType.DateTimeOffsetType
-          Dim dateTimeOffset As New DateTime()
-          If DbSqlHelper.TryParseDateTime(excelValue, dateTimeOffset) Then
+          Dim offsetValue As New DateTime()
+          If DbSqlHelper.TryParseDateTime(excelValue, offsetValue) Then
             Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat,
-              dateTimeOffset.ToString(dataTypeProperties.ToStringFormat, CultureInfo.InvariantCulture))
+              offsetValue.ToString(dataTypeProperties.ToStringFormat, CultureInfo.InvariantCulture))
           End If
         Case DbExcelType.BooleanType
           Dim booleanValue = False

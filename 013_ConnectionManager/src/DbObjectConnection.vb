@@ -860,11 +860,11 @@ Public Class DbObjectConnection
 
     Public ReadOnly Property Extended As String
         Get
-            Dim ex As String = Nothing
+            Dim extendedValue As String = Nothing
             ' For example, CodePage "1252" gives "CodePage=1252". Without a code page the result
             ' is Nothing.
-            If Not String.IsNullOrEmpty(CodePage) Then ex = "CodePage=" & CodePage
-            Return ex
+            If Not String.IsNullOrEmpty(CodePage) Then extendedValue = "CodePage=" & CodePage
+            Return extendedValue
         End Get
     End Property
 
