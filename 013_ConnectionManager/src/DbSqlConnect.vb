@@ -125,7 +125,7 @@ Public NotInheritable Class DbSqlConnect
             Return DbLastExecuteStatus.LastStatus
         End If
 
-        Dim save As Integer = ConnectionTimeout
+        Dim savedTimeout As Integer = ConnectionTimeout
         If testTimeout <> -1 Then
             ConnectionTimeout = testTimeout
         End If
@@ -133,7 +133,7 @@ Public NotInheritable Class DbSqlConnect
         Try
             DbExecute(provider, dbConnectionString, query, CType(Nothing, DbDataReaderProcessor(Of Object)), Nothing, Nothing, Nothing, encrypt, trustServerCertificate)
         Finally
-            ConnectionTimeout = save
+            ConnectionTimeout = savedTimeout
         End Try
 
         Return DbLastExecuteStatus.LastStatus
