@@ -157,7 +157,7 @@ Public Class PageDesign
     ''' <summary>
     ''' Starts at 0, so the first call fills the lists unless the server type's value is 0.
     ''' </summary>
-    Private lastDesignTableServerType As DbServerType = 0
+    Private lastDesignTableServerType As DbServerType = DbServerType.NotInitialized
     Friend Sub UpdateDesignTableDbTypes()
         'Fill back data types
         If lastDesignTableServerType = ConnectionData.Connection.Provider.Server.ServerType Then Exit Sub

@@ -381,7 +381,7 @@ Public NotInheritable Class DbConnectionStrings
     Private Shared Function MakeConnectionString(ByVal provider As DbProvider, ByVal server As String, ByVal database As String, ByVal fileName As String, ByVal userName As String, ByVal _
         password As String, ByVal extended As String, ByVal specific As String, ByVal encrypt As Boolean, ByVal trust As Boolean) As String
         ' A class type of zero is handled like Unknown and yields Nothing.
-        If provider Is Nothing OrElse provider.ProviderClassType = 0 OrElse provider.ProviderClassType = DbProviderClassType.Unknown Then Return Nothing
+        If provider Is Nothing OrElse provider.ProviderClassType = DbProviderClassType.NotInitialized OrElse provider.ProviderClassType = DbProviderClassType.Unknown Then Return Nothing
         If provider.ProviderClassType = DbProviderClassType.Web Then
             ' The server is written twice, as Data Source and as Service Document Url.
             Return String.Format(CultureInfo.InvariantCulture, "{0};Data Source={1};Service Document Url={1}", provider.ProviderID, server)

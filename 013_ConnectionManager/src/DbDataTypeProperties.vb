@@ -34,7 +34,7 @@ Public Class DbDataTypeProperties
             ' SqlValueFormat exists to write values back; either failure makes it read-only.
             Return (
                 Not (ExcelType <> DbExcelType.NotSupported AndAlso
-                ExcelType <> 0 AndAlso
+                ExcelType <> DbExcelType.Unknown AndAlso
                 ExcelType <> DbExcelType.ImageType)
             ) OrElse String.IsNullOrEmpty(SqlValueFormat)
         End Get
