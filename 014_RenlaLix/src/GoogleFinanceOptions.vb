@@ -343,23 +343,23 @@ Public Class GoogleFinanceOptions
     optionKey = ",s:""" + optionCode
     optionLength = optionKey.Length
 
-    Dim lessIndex As Integer
-    Dim greaterIndex As Integer
+    Dim higherIndex As Integer
+    Dim lowerIndex As Integer
     Dim equalIndex As Integer
 
     Dim index As Integer = text.IndexOf(searchKey, StringComparison.Ordinal)
 
-    greaterIndex = -1
+    lowerIndex = -1
     equalIndex = -1
-    lessIndex = -1
+    higherIndex = -1
     While index >= 0
 
       Dim key As String
       key = text.Substring(index, optionLength)
       If key < optionKey Then
-        greaterIndex = index
+        lowerIndex = index
       ElseIf key > optionKey Then
-        lessIndex = index
+        higherIndex = index
         Exit While
       Else
         equalIndex = index
@@ -367,14 +367,14 @@ Public Class GoogleFinanceOptions
       index = text.IndexOf(searchKey, index + 1, StringComparison.Ordinal)
     End While
 
-    If greaterIndex >= 0 Then
+    If lowerIndex >= 0 Then
       ' The strike digit count is the code length minus the base length, e.g. 8.
-      values.Item("Strike-1") = GetOptionStrike(text.Substring(greaterIndex + searchKey.Length, optionCode.Length - optionCodeBase.Length))
+      values.Item("Strike-1") = GetOptionStrike(text.Substring(lowerIndex + searchKey.Length, optionCode.Length - optionCodeBase.Length))
       values.Item("Strike-0") = values.Item("Strike-1")
     End If
 
-    If lessIndex >= 0 Then
-      values.Item("Strike+1") = GetOptionStrike(text.Substring(lessIndex + searchKey.Length, optionCode.Length - optionCodeBase.Length))
+    If higherIndex >= 0 Then
+      values.Item("Strike+1") = GetOptionStrike(text.Substring(higherIndex + searchKey.Length, optionCode.Length - optionCodeBase.Length))
       values.Item("Strike+0") = values.Item("Strike+1")
     End If
 
