@@ -187,14 +187,14 @@ Public Class GoogleFinanceOptions
     End If
     Dim optionCode As String = Nothing
     Dim symb As String = Nothing
-    Dim date1 As New DateTime
+    Dim expiry As New DateTime
     Dim strike As Double = 0
     Dim optionType As String = Nothing
-    GetParameters(keys, optionCode, symb, date1, strike, optionType)
+    GetParameters(keys, optionCode, symb, expiry, strike, optionType)
     If String.IsNullOrEmpty(symb) Then
       Return Nothing
     End If
-    Return GetStockSymb(symb) & "-" & date1.ToString("yyMMdd", CultureInfo.InvariantCulture) & ".json"
+    Return GetStockSymb(symb) & "-" & expiry.ToString("yyMMdd", CultureInfo.InvariantCulture) & ".json"
   End Function
 
   Public Function GetDataUrl(ByVal keys As IList(Of String)) As String Implements IDataProvider.GetDataUrl
@@ -203,16 +203,16 @@ Public Class GoogleFinanceOptions
     End If
     Dim optionCode As String = Nothing
     Dim symb As String = Nothing
-    Dim date1 As New DateTime
+    Dim expiry As New DateTime
     Dim strike As Double = 0
     Dim optionType As String = Nothing
-    GetParameters(keys, optionCode, symb, date1, strike, optionType)
+    GetParameters(keys, optionCode, symb, expiry, strike, optionType)
     If String.IsNullOrEmpty(symb) Then
       Return Nothing
     Else
       ' Day, month and year are passed unpadded. The full option root is used here, not the
       ' stripped one.
-      Return String.Format(CultureInfo.InvariantCulture, "http://www.google.com/finance/option_chain?q={0}&expd={1}&expm={2}&expy={3}&authuser=0&output=json", symb, date1.Day, date1.Month, date1.Year)
+      Return String.Format(CultureInfo.InvariantCulture, "http://www.google.com/finance/option_chain?q={0}&expd={1}&expm={2}&expy={3}&authuser=0&output=json", symb, expiry.Day, expiry.Month, expiry.Year)
     End If
   End Function
 
@@ -233,20 +233,20 @@ Public Class GoogleFinanceOptions
     Try
       Dim optionCode As String = Nothing
       Dim symb As String = Nothing
-      Dim date1 As New DateTime
+      Dim expiry As New DateTime
       Dim strike As Double = 0
       Dim optionType As String = Nothing
-      GetParameters(keys, optionCode, symb, date1, strike, optionType)
+      GetParameters(keys, optionCode, symb, expiry, strike, optionType)
       If String.IsNullOrEmpty(symb) Then
         Return -1
       End If
       Dim text As String = File.ReadAllText(fileName)
-      Dim optionCodeText As String = GetYahooOptionCode(symb, date1, strike, optionType)
+      Dim optionCodeText As String = GetYahooOptionCode(symb, expiry, strike, optionType)
       values.Item("OptionCode") = optionCodeText
       values.Item("OptionSymbol") = symb
       values.Item("Symbol") = GetStockSymb(symb)
-      values.Item("Exp") = date1
-      values.Item("ExpDate") = date1
+      values.Item("Exp") = expiry
+      values.Item("ExpDate") = expiry
       values.Item("Strike") = strike
       values.Item("Type") = optionType
 
@@ -294,27 +294,27 @@ Public Class GoogleFinanceOptions
   ''' stored only when it is strictly lower or higher than this strike.
   ''' </summary>
   Friend Shared Sub FindNeighborStrikes(ByVal text As String, ByVal optionCode As String, ByVal optionIndex As Integer, ByVal values As IDictionary(Of String, Object))
-    Dim minusCode As Integer
-    Dim plusCode As Integer
+    Dim previousStrikeIndex As Integer
+    Dim nextStrikeIndex As Integer
     Dim strike As Double = CDbl(values.Item("strike"))
     values.Item("Strike-0") = strike
     values.Item("Strike+0") = strike
-    minusCode = text.Substring(0, optionIndex).LastIndexOf(",strike:", StringComparison.Ordinal)
-    If minusCode > 0 Then
+    previousStrikeIndex = text.Substring(0, optionIndex).LastIndexOf(",strike:", StringComparison.Ordinal)
+    If previousStrikeIndex > 0 Then
       ' Adding 9 skips the 8 characters of ",strike:" plus the opening quote.
-      Dim index As Integer = text.IndexOf(""""c, minusCode + 9)
+      Dim index As Integer = text.IndexOf(""""c, previousStrikeIndex + 9)
       Dim dblvalue As Double
-      Dim value As String = text.Substring(minusCode + 9, index - minusCode - 10)
+      Dim value As String = text.Substring(previousStrikeIndex + 9, index - previousStrikeIndex - 10)
       If Double.TryParse(value, dblvalue) AndAlso dblvalue < strike Then
         values.Item("Strike-1") = dblvalue
       End If
     End If
-    plusCode = text.IndexOf(",strike:", optionIndex, StringComparison.Ordinal)
-    plusCode = text.IndexOf(",strike:", plusCode + 1, StringComparison.Ordinal)
-    If plusCode > 0 Then
-      Dim index As Integer = text.IndexOf(""""c, plusCode + 9)
+    nextStrikeIndex = text.IndexOf(",strike:", optionIndex, StringComparison.Ordinal)
+    nextStrikeIndex = text.IndexOf(",strike:", nextStrikeIndex + 1, StringComparison.Ordinal)
+    If nextStrikeIndex > 0 Then
+      Dim index As Integer = text.IndexOf(""""c, nextStrikeIndex + 9)
       Dim dblvalue As Double
-      Dim value As String = text.Substring(plusCode + 9, index - plusCode - 10)
+      Dim value As String = text.Substring(nextStrikeIndex + 9, index - nextStrikeIndex - 10)
       If Double.TryParse(value, dblvalue) AndAlso dblvalue > strike Then
         values.Item("Strike+1") = dblvalue
       End If
@@ -475,9 +475,9 @@ Public Class GoogleFinanceOptions
       ' The previous price is Last minus Change, and the result is a fraction. For example, Last
       ' 2.2 and Change 0.2 give 0.2 / 2.0 = 0.1. A zero previous price leaves both percent keys
       ' unset.
-      Dim x As Double = CDbl(values.Item("Last")) - CDbl(values.Item("Change"))
-      If x <> 0 Then
-        values.Item("ChangeInPercent") = CDbl(values.Item("Change")) / x
+      Dim previousPrice As Double = CDbl(values.Item("Last")) - CDbl(values.Item("Change"))
+      If previousPrice <> 0 Then
+        values.Item("ChangeInPercent") = CDbl(values.Item("Change")) / previousPrice
         values.Item("PercentChange") = values.Item("ChangeInPercent")
       End If
     End If
