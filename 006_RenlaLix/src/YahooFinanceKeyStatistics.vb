@@ -168,36 +168,36 @@ Public Class YahooFinanceKeyStatistics
 		Dim hasTd As Boolean
 		Dim valid As Boolean
 		Dim rowCount As Integer
-		Dim colEndStart As Integer
-		Dim col As Integer
+		Dim cellTagStart As Integer
+		Dim tagStart As Integer
 
 		cells = New List(Of String)()
 		hasTd = False
 		valid = False
-		colEndStart = -1
+		cellTagStart = -1
 		rowCount = 0
 
-		col = text.IndexOf("<"c)
+		tagStart = text.IndexOf("<"c)
 		' Starting one before the first "<" makes the first gap empty, so nothing is appended
 		' on entry.
-		Dim i As Integer = col - 1
-		While col >= 0
+		Dim tagEnd As Integer = tagStart - 1
+		While tagStart >= 0
 			' handle accumulations in the cell
 			If hasTd Then
 				' Only text between tags inside an open cell is kept. Each piece is trimmed
 				' and joined without spaces, so "<td><b>P/E</b> ratio</td>" gives "P/Eratio".
-				If col > i + 1 Then sb.Append(Trim(text.Substring(i + 1, col - i - 1)))
+				If tagStart > tagEnd + 1 Then sb.Append(Trim(text.Substring(tagEnd + 1, tagStart - tagEnd - 1)))
 			End If
 
 			' handle the tag
-			Dim tag As String = text.Substring(col, 4)
+			Dim tag As String = text.Substring(tagStart, 4)
 			If tag = "<td " OrElse _
 			  tag = "<td>" OrElse _
 			  tag = "<th " OrElse _
 			  tag = "<th>" Then
 				' Remembered so the closing "</tr" can search the last cell's markup for
 				' colspan.
-				colEndStart = col
+				cellTagStart = tagStart
 				sb.Clear()
 				hasTd = True
 			ElseIf tag = "<tr " OrElse tag = "<tr>" Then
@@ -224,7 +224,7 @@ Public Class YahooFinanceKeyStatistics
 				ElseIf cells.Count = 1 Then
 					' A single-cell row after a table's first row leaves "valid" unchanged.
 					If rowCount <= 1 Then
-						If text.Substring(colEndStart, col - colEndStart).IndexOf("colspan=""2""") > 0 Then
+						If text.Substring(cellTagStart, tagStart - cellTagStart).IndexOf("colspan=""2""") > 0 Then
 							valid = True
 						Else
 							valid = False
@@ -241,8 +241,8 @@ Public Class YahooFinanceKeyStatistics
 			End If
 
 			' move to the next
-			i = text.IndexOf(">"c, col + 1)
-			col = text.IndexOf("<"c, i + 1)
+			tagEnd = text.IndexOf(">"c, tagStart + 1)
+			tagStart = text.IndexOf("<"c, tagEnd + 1)
 		End While
 	End Sub
 
@@ -287,30 +287,30 @@ Public Class YahooFinanceKeyStatistics
 	End Function
 
 	Private Function FormatValue(ByVal s As String) As Object
-		Dim t As Double
-		Dim u As Integer
-		Dim d As DateTime
+		Dim doubleValue As Double
+		Dim intValue As Integer
+		Dim dateValue As DateTime
 
 		' in general remove problematic text
 		s = Trim(s).Replace("&nbsp;", " ").Replace("&amp;", "&").Replace("  ", " ")
 
 		' look for something that parses
-		If Integer.TryParse(s, NumberStyles.AllowThousands, CultureInfo.InvariantCulture, u) Then
-			Return u
+		If Integer.TryParse(s, NumberStyles.AllowThousands, CultureInfo.InvariantCulture, intValue) Then
+			Return intValue
 		End If
-		If Double.TryParse(s, NumberStyles.Number, CultureInfo.InvariantCulture, t) Then
-			Return t
+		If Double.TryParse(s, NumberStyles.Number, CultureInfo.InvariantCulture, doubleValue) Then
+			Return doubleValue
 		End If
 		' Matches text like "Mar 5, 2014".
-		If DateTime.TryParseExact(s, "MMM d, yyyy", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, d) Then
-			Return d
+		If DateTime.TryParseExact(s, "MMM d, yyyy", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, dateValue) Then
+			Return dateValue
 		End If
 
 		' check for percent
 		If s.EndsWith("%", StringComparison.Ordinal) _
-		 AndAlso Double.TryParse(s.Substring(0, s.Length - 1), NumberStyles.Number, CultureInfo.InvariantCulture, t) Then
+		 AndAlso Double.TryParse(s.Substring(0, s.Length - 1), NumberStyles.Number, CultureInfo.InvariantCulture, doubleValue) Then
 			' "12.5%" becomes 0.125.
-			Return t / 100
+			Return doubleValue / 100
 		End If
 
 		' check for null
