@@ -31,14 +31,14 @@ Public Class YahooFinanceHistoricalData
     ''' Steps back to the nearest earlier weekday, e.g. Monday goes to Friday (-3) and Sunday
     ''' goes to Friday (-2). Holidays are not skipped.
     ''' </summary>
-    Friend Shared Function GetLastTradeDate(ByVal d As Date) As Date
-        Select Case d.DayOfWeek
+    Friend Shared Function GetLastTradeDate(ByVal fromDate As Date) As Date
+        Select Case fromDate.DayOfWeek
             Case DayOfWeek.Monday
-                Return d.AddDays(-3)
+                Return fromDate.AddDays(-3)
             Case DayOfWeek.Sunday
-                Return d.AddDays(-2)
+                Return fromDate.AddDays(-2)
             Case Else
-                Return d.AddDays(-1)
+                Return fromDate.AddDays(-1)
         End Select
 
     End Function
@@ -64,11 +64,11 @@ Public Class YahooFinanceHistoricalData
     ''' </summary>
     Friend Shared Function GetTradeDate(ByVal keys As IList(Of String)) As Date
         Dim days As Double = 0
-        Dim d As Date = Nothing
+        Dim tradeDate As Date = Nothing
 
         If keys.Count = 1 OrElse String.IsNullOrEmpty(keys(1)) OrElse keys(1) = "0" Then
-            d = GetLastTradeDate(Now)
-        ElseIf Date.TryParseExact(keys(1), "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, d) Then
+            tradeDate = GetLastTradeDate(Now)
+        ElseIf Date.TryParseExact(keys(1), "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, tradeDate) Then
         ElseIf Double.TryParse(keys(1), NumberStyles.Float, CultureInfo.InvariantCulture, days) Then
             ' Below 10000 the number is a count of trading days. Above that it is a
             ' spreadsheet date serial; keys(1) keeps the number here and selects GetAggregates
@@ -78,24 +78,24 @@ Public Class YahooFinanceHistoricalData
                 ' a full year, while 600 becomes 840 and reaches back 841 days.
                 days = days / 5 * 7
                 If days <= 365 Then
-                    d = Now.AddDays(-365)
+                    tradeDate = Now.AddDays(-365)
                 ElseIf days < 730 Then
-                    d = Now.AddDays(-366)
+                    tradeDate = Now.AddDays(-366)
                 Else
-                    d = Now.AddDays(-days - 1)
+                    tradeDate = Now.AddDays(-days - 1)
                 End If
             Else
-                d = Date.FromOADate(days)
-                keys(1) = d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+                tradeDate = Date.FromOADate(days)
+                keys(1) = tradeDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
             End If
         Else
             ' Text that is neither a date nor a number falls back to the last trade date
             ' before yesterday.
-            d = GetLastTradeDate(Now.AddDays(-1))
-            keys(1) = d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+            tradeDate = GetLastTradeDate(Now.AddDays(-1))
+            keys(1) = tradeDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         End If
 
-        Return d
+        Return tradeDate
     End Function
 
     Public Function GetDataKey(keys As IList(Of String)) As String Implements IDataProvider.GetDataKey
@@ -105,14 +105,14 @@ Public Class YahooFinanceHistoricalData
         ' quote file.
         If keys.Count > 1 AndAlso String.Equals(keys(1), "TradingDay") Then Return keys(0) & "-TradingDays.xml"
 
-        Dim d As Date = GetTradeDate(keys)
+        Dim tradeDate As Date = GetTradeDate(keys)
 
         ' The shared range only widens. Every symbol's file is then requested over the union
         ' of all dates asked for so far.
-        If EndDate < d AndAlso keys.Count > 1 Then EndDate = d
+        If EndDate < tradeDate AndAlso keys.Count > 1 Then EndDate = tradeDate
         ' Five days of margin keep the previous trading day in the reply, so the previous-day
         ' columns can be filled.
-        If StartDate > d.AddDays(-5) Then StartDate = d.AddDays(-5)
+        If StartDate > tradeDate.AddDays(-5) Then StartDate = tradeDate.AddDays(-5)
 
         Return keys(0) & ".xml"
     End Function
@@ -178,9 +178,9 @@ Public Class YahooFinanceHistoricalData
                     Next
                 End If
                 If prevValues.Count > 0 Then
-                    For Each d As String In PrevColumns.Keys
-                        If prevValues.ContainsKey(d) Then
-                            values(PrevColumns(d)) = prevValues(d)
+                    For Each column As String In PrevColumns.Keys
+                        If prevValues.ContainsKey(column) Then
+                            values(PrevColumns(column)) = prevValues(column)
                         End If
                     Next
 
@@ -225,15 +225,15 @@ Public Class YahooFinanceHistoricalData
         Const volumeStart As String = "<Volume>"
         Dim volumeIndex As Integer = text.IndexOf(volumeStart, StringComparison.Ordinal)
         If volumeIndex < 0 Then Return -10
-        Dim textLenPrev As Integer = text.Length - 1
-        Dim volumeIndexPrev As Integer = volumeStart.Length
+        Dim lastIndex As Integer = text.Length - 1
+        Dim volumeStartLength As Integer = volumeStart.Length
         Dim startIndex As Integer = volumeIndex
         Dim count As Integer = 0
         ' Long, so summing many Int32 volumes cannot overflow.
         Dim volume As Long = 0
-        While volumeIndex >= 0 AndAlso volumeIndex < textLenPrev
+        While volumeIndex >= 0 AndAlso volumeIndex < lastIndex
             startIndex = volumeIndex
-            volume += GetVolume(text, volumeIndex + volumeIndexPrev)
+            volume += GetVolume(text, volumeIndex + volumeStartLength)
             count += 1
             If count = days Then Exit While
             volumeIndex = text.IndexOf(volumeStart, volumeIndex + 1, StringComparison.Ordinal)
@@ -252,8 +252,8 @@ Public Class YahooFinanceHistoricalData
         values("Date") = datePrev
         values("Day") = count
         If count < days Then
-            Dim d As Date
-            If FirstDates.TryGetValue(keys(0), d) AndAlso datePrev < d Then Return 0
+            Dim firstDate As Date
+            If FirstDates.TryGetValue(keys(0), firstDate) AndAlso datePrev < firstDate Then Return 0
             Return -10
         End If
 
@@ -267,12 +267,12 @@ Public Class YahooFinanceHistoricalData
     ''' Reads the text from start up to the next '&lt;' as an Int32.
     ''' </summary>
     Friend Shared Function GetVolume(ByVal text As String, ByVal start As Integer) As Integer
-        Dim volumeIndexPrev As Integer = text.IndexOf("<", start)
+        Dim volumeEnd As Integer = text.IndexOf("<", start)
 
-        If volumeIndexPrev < 0 Then Return -1
+        If volumeEnd < 0 Then Return -1
 
         Dim volume As Integer = 0
-        If Not Integer.TryParse(text.Substring(start, volumeIndexPrev - start), NumberStyles.Integer, CultureInfo.InvariantCulture, volume) Then Return -1
+        If Not Integer.TryParse(text.Substring(start, volumeEnd - start), NumberStyles.Integer, CultureInfo.InvariantCulture, volume) Then Return -1
 
         Return volume
     End Function
@@ -282,16 +282,16 @@ Public Class YahooFinanceHistoricalData
         Const dateStart As String = "<Date>"
         Dim dateIndex As Integer = text.IndexOf(dateStart, StringComparison.Ordinal)
         If dateIndex < 0 Then Return -10
-        Dim textLenPrev As Integer = text.Length - 1
-        Dim dateStartLenPrev As Integer = dateStart.Length
+        Dim lastIndex As Integer = text.Length - 1
+        Dim dateStartLength As Integer = dateStart.Length
 
         Dim count As Integer = 0
-        While dateIndex >= 0 AndAlso dateIndex < textLenPrev
+        While dateIndex >= 0 AndAlso dateIndex < lastIndex
 
             count += 1
             ' Keys are "1", "2" and so on in file order. A date that does not parse is stored
             ' as Nothing.
-            values(count.ToString("D", CultureInfo.InvariantCulture)) = GetDateTime(text.Substring(dateIndex + dateStartLenPrev, 10))
+            values(count.ToString("D", CultureInfo.InvariantCulture)) = GetDateTime(text.Substring(dateIndex + dateStartLength, 10))
             dateIndex = text.IndexOf(dateStart, dateIndex + 1, StringComparison.Ordinal)
 
         End While
@@ -303,8 +303,8 @@ Public Class YahooFinanceHistoricalData
     End Function
 
     Private Shared Function GetDateTime(ByVal value As String)
-        Dim d As Date
-        If Date.TryParseExact(value, "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, d) Then Return d
+        Dim result As Date
+        If Date.TryParseExact(value, "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, result) Then Return result
         Return Nothing
     End Function
 
@@ -328,8 +328,8 @@ Public Class YahooFinanceHistoricalData
             ' yyyy-MM-dd strings sort the same as the dates they hold, so plain string
             ' comparisons order them.
             If keys(1) < startDateText Then
-                Dim d As Date
-                If FirstDates.TryGetValue(keys(0), d) AndAlso keys(1) > d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) Then
+                Dim firstDate As Date
+                If FirstDates.TryGetValue(keys(0), firstDate) AndAlso keys(1) > firstDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) Then
                     values("Date") = GetDateTime(keys(1))
                     Return 0
                 End If
@@ -427,7 +427,7 @@ Public Class YahooFinanceHistoricalData
     Private Shared Sub AddValue(ByVal values As IDictionary(Of String, Object), ByVal name As String, ByVal value As String)
 
         Dim type As String = Nothing
-        Dim value2 As Object = Nothing
+        Dim typedValue As Object = Nothing
         Try
             ' The lookup ignores case, but the value is stored under the name exactly as
             ' written in the XML.
@@ -435,31 +435,31 @@ Public Class YahooFinanceHistoricalData
                 If Not value Is Nothing Then
                     Select Case type
                         Case "String"
-                            value2 = value
+                            typedValue = value
                         Case "Integer"
-                            value2 = XmlConvert.ToInt32(value)
+                            typedValue = XmlConvert.ToInt32(value)
                         Case "Double"
-                            value2 = XmlConvert.ToDouble(value)
+                            typedValue = XmlConvert.ToDouble(value)
                         Case "Percent"
-                            value2 = XmlConvert.ToDouble(value.Replace("%", "")) / 100
+                            typedValue = XmlConvert.ToDouble(value.Replace("%", "")) / 100
                         Case "DateTime"
-                            value2 = XmlConvert.ToDateTime(value, "M/d/yyyy")
+                            typedValue = XmlConvert.ToDateTime(value, "M/d/yyyy")
                         Case "DateTimeSQL"
-                            value2 = XmlConvert.ToDateTime(value, "yyyy-MM-dd")
+                            typedValue = XmlConvert.ToDateTime(value, "yyyy-MM-dd")
                         Case "TimeSpan"
-                            value2 = Date.MinValue.Date.Add(XmlConvert.ToDateTime(value, "h:mmtt").TimeOfDay)
+                            typedValue = Date.MinValue.Date.Add(XmlConvert.ToDateTime(value, "h:mmtt").TimeOfDay)
                         Case Else
-                            value2 = value
+                            typedValue = value
                     End Select
                 Else
                     If type = "String" Then
-                        value2 = String.Empty
+                        typedValue = String.Empty
                     Else
-                        value2 = Nothing
+                        typedValue = Nothing
                     End If
                 End If
 
-                values(name) = value2
+                values(name) = typedValue
 
             End If
         Catch ex As NullReferenceException
