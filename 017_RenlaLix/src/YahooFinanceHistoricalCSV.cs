@@ -67,10 +67,10 @@ namespace RenlaLix
         internal static DateTime GetTradeDate(IList<string> keys)
         {
             // How many trading days covered by the live/historical data RTD?
-            double DatesD;
+            double days;
             DateTime DataDate = default(DateTime);
             {
-                DatesD = 0.0d;
+                days = 0.0d;
                 // Keys[1] is treated as absent when it is missing, empty or "0". Otherwise it is
                 // tried in order as a yyyy-MM-dd date, then a day count below 10000, then a serial
                 // date.
@@ -78,26 +78,26 @@ namespace RenlaLix
                 {
                     if (!DateTime.TryParseExact(keys[1], "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.NoCurrentDateDefault, out DataDate))
                     {
-                        if (double.TryParse(keys[1], NumberStyles.Float, CultureInfo.InvariantCulture, out DatesD))
+                        if (double.TryParse(keys[1], NumberStyles.Float, CultureInfo.InvariantCulture, out days))
                         {
-                            if (DatesD < 10000.0d)
+                            if (days < 10000.0d)
                             {
                                 // Trading days become calendar days at 5 to 7. For example 20
                                 // trading days gives 28 calendar days, which is under a year, so a
                                 // full year back is fetched anyway.
-                                DatesD = DatesD / 5.0d * 7.0d; // Convert number of calendar dates
-                                if (DatesD <= 365.0d)
+                                days = days / 5.0d * 7.0d; // Convert number of calendar dates
+                                if (days <= 365.0d)
                                 {
                                     // Both steps leave a net of exactly 365 days back.
                                     DataDate = DateAndTime.Now.AddDays(-365.0d - 1.0d).AddDays(1.0d);
                                 }
-                                else if (DatesD < 2.0d * 365.0d)
+                                else if (days < 2.0d * 365.0d)
                                 {
                                     DataDate = DateAndTime.Now.AddDays(-365.0d - 1.0d);
                                 }
                                 else
                                 {
-                                    DataDate = DateAndTime.Now.AddDays(-DatesD - 1.0d);
+                                    DataDate = DateAndTime.Now.AddDays(-days - 1.0d);
                                 }
                             }
                             else // Original RTD numerical date
@@ -105,7 +105,7 @@ namespace RenlaLix
                                 // Numbers of 10000 or more are read as OLE Automation dates. The
                                 // key is rewritten in place to yyyy-MM-dd, so later string
                                 // comparisons and line searches see the text form.
-                                DataDate = DateTime.FromOADate(DatesD);
+                                DataDate = DateTime.FromOADate(days);
                                 keys[1] = DataDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
                             }
                         }
@@ -189,9 +189,9 @@ namespace RenlaLix
                 return -1;
             }
             string DateString;
-            string[] FileLines;
-            string NewLine;
-            string OldLine;
+            string[] fields;
+            string dateLine;
+            string previousLine;
             string FirstDateString;
             string LastDateString;
             try
@@ -221,11 +221,11 @@ namespace RenlaLix
                     DateString = keys[1];
                 }
 
-                NewLine = null;
-                OldLine = null;
-                GetDataLines(csvtext, DateString, ref NewLine, ref OldLine);
+                dateLine = null;
+                previousLine = null;
+                GetDataLines(csvtext, DateString, ref dateLine, ref previousLine);
 
-                if (string.IsNullOrEmpty(NewLine))
+                if (string.IsNullOrEmpty(dateLine))
                 {
                     // Date not in file: check whether it lies before, within or after the data range
                     FirstDateString = GetFirstDateFromCSV(csvtext);
@@ -264,32 +264,32 @@ namespace RenlaLix
                     return -10;
                 }
 
-                FileLines = NewLine.Split(',');
+                fields = dateLine.Split(',');
                 // Rows need seven fields: Date, Open, High, Low, Close, Volume and Adj Close.
-                if (FileLines.Length < 7)
+                if (fields.Length < 7)
                     return -1;
-                values["Date"] = GetDateTime(FileLines[0]);
-                values["Open"] = GetDouble(FileLines[1]);
-                values["High"] = GetDouble(FileLines[2]);
-                values["Low"] = GetDouble(FileLines[3]);
-                values["Close"] = GetDouble(FileLines[4]);
-                values["Volume"] = GetDouble(FileLines[5]);
-                values["AdjClose"] = GetDouble(FileLines[6]);
+                values["Date"] = GetDateTime(fields[0]);
+                values["Open"] = GetDouble(fields[1]);
+                values["High"] = GetDouble(fields[2]);
+                values["Low"] = GetDouble(fields[3]);
+                values["Close"] = GetDouble(fields[4]);
+                values["Volume"] = GetDouble(fields[5]);
+                values["AdjClose"] = GetDouble(fields[6]);
 
-                // Rows are newest first, so OldLine is the previous trading day. The oldest row
+                // Rows are newest first, so previousLine is the previous trading day. The oldest row
                 // has none, and only the current values are filled for it.
-                if (string.IsNullOrEmpty(OldLine))
+                if (string.IsNullOrEmpty(previousLine))
                     return 0;
-                FileLines = OldLine.Split(',');
-                if (FileLines.Length < 7)
+                fields = previousLine.Split(',');
+                if (fields.Length < 7)
                     return 0;
-                values["PrevDate"] = GetDateTime(FileLines[0]);
-                values["PrevOpen"] = GetDouble(FileLines[1]);
-                values["PrevHigh"] = GetDouble(FileLines[2]);
-                values["PrevLow"] = GetDouble(FileLines[3]);
-                values["PrevClose"] = GetDouble(FileLines[4]);
-                values["PrevVolume"] = GetDouble(FileLines[5]);
-                values["PrevAdjClose"] = GetDouble(FileLines[6]);
+                values["PrevDate"] = GetDateTime(fields[0]);
+                values["PrevOpen"] = GetDouble(fields[1]);
+                values["PrevHigh"] = GetDouble(fields[2]);
+                values["PrevLow"] = GetDouble(fields[3]);
+                values["PrevClose"] = GetDouble(fields[4]);
+                values["PrevVolume"] = GetDouble(fields[5]);
+                values["PrevAdjClose"] = GetDouble(fields[6]);
 
                 // Calculate the changes
                 if (values["Close"] is double && values["PrevClose"] is double && Conversions.ToDouble(values["PrevClose"]) != 0.0d)
@@ -343,7 +343,7 @@ namespace RenlaLix
             if (!int.TryParse(keys[1], NumberStyles.Integer, CultureInfo.InvariantCulture, out MaxDayCount))
                 return -1;
 
-            DateTime dt1;
+            DateTime oldestDate;
             int CRpos;
             // Text.Length - 11 stops the loop once fewer than a newline plus a 10-character date
             // remain.
@@ -370,16 +370,16 @@ namespace RenlaLix
             if (DayCount == 0)
                 return -1;
 
-            dt1 = Conversions.ToDate(GetDateTime(text.Substring(RowPos + 1, 10)));
+            oldestDate = Conversions.ToDate(GetDateTime(text.Substring(RowPos + 1, 10)));
 
-            values["Date"] = dt1;
+            values["Date"] = oldestDate;
             values["Day"] = DayCount;
             // Fewer rows than asked for means the file ran out before MaxDayCount rows were
             // counted.
             if (DayCount < MaxDayCount) // Check for first trading day probable OR actual "My first day" requested
             {
                 DateTime FirstDate;
-                if (FirstDates.TryGetValue(keys[0], out FirstDate) && DateTime.Compare(dt1, FirstDate) < 0)
+                if (FirstDates.TryGetValue(keys[0], out FirstDate) && DateTime.Compare(oldestDate, FirstDate) < 0)
                     return 0; // End of earlier trade request so no value/no worries
                 return -10; // Something went wrong
             }
@@ -397,7 +397,7 @@ namespace RenlaLix
         {
             {
                 // Jump to 6th field
-                int NextCR;
+                int volumeEnd;
                 int nextcomma;
                 nextcomma = start;
                 int commacount = 0;
@@ -407,12 +407,12 @@ namespace RenlaLix
                     commacount += 1;
                 }
                 // Error possibilities are if the CSV file is weird, including very old content? or unusual exchange where volume not reported (currency rate, maybe) or nonsense?
-                NextCR = text.IndexOf(',', nextcomma + 1);
+                volumeEnd = text.IndexOf(',', nextcomma + 1);
                 // An empty volume field counts as 0.
-                if (NextCR == nextcomma + 1) // Quick fix
+                if (volumeEnd == nextcomma + 1) // Quick fix
                     return 0;
                 int vol;
-                if (!int.TryParse(text.Substring(nextcomma + 1, NextCR - nextcomma - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, out vol))
+                if (!int.TryParse(text.Substring(nextcomma + 1, volumeEnd - nextcomma - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, out vol))
                     return -1;
                 return vol;
             }
@@ -446,20 +446,20 @@ namespace RenlaLix
         /// </summary>
         internal static string GetFirstDateFromCSV(string text)
         {
-            int idx1;
-            int idx2;
-            idx1 = text.LastIndexOf('\n');
-            if (idx1 < 0)
+            int newlineIndex;
+            int commaIndex;
+            newlineIndex = text.LastIndexOf('\n');
+            if (newlineIndex < 0)
                 return null;
-            idx1 = text.LastIndexOf('\n', idx1 - 1);
-            if (idx1 < 0) // Yahoo CSV files must have two lines: headline and data
+            newlineIndex = text.LastIndexOf('\n', newlineIndex - 1);
+            if (newlineIndex < 0) // Yahoo CSV files must have two lines: headline and data
                 return null;
             // The search for a comma starts two characters past the newline, which skips an empty
             // date.
-            idx2 = text.IndexOf(',', idx1 + 2);
-            if (idx2 < 0)
+            commaIndex = text.IndexOf(',', newlineIndex + 2);
+            if (commaIndex < 0)
                 return null;
-            return text.Substring(idx1 + 1, idx2 - idx1 - 1);
+            return text.Substring(newlineIndex + 1, commaIndex - newlineIndex - 1);
         }
 
         /// <summary>
@@ -467,24 +467,24 @@ namespace RenlaLix
         /// </summary>
         internal static string GetLastDateFromCSV(string text)
         {
-            int idx1;
-            int idx2;
-            idx1 = text.IndexOf('\n');
-            if (idx1 < 0)
+            int newlineIndex;
+            int commaIndex;
+            newlineIndex = text.IndexOf('\n');
+            if (newlineIndex < 0)
                 return null;
-            idx2 = text.IndexOf(',', idx1 + 2);
-            if (idx2 < 0)
+            commaIndex = text.IndexOf(',', newlineIndex + 2);
+            if (commaIndex < 0)
                 return null;
-            return text.Substring(idx1 + 1, idx2 - idx1 - 1);
+            return text.Substring(newlineIndex + 1, commaIndex - newlineIndex - 1);
         }
 
-        internal static void GetDataLines(string text, string dateString, ref string line1, ref string line2)
+        internal static void GetDataLines(string text, string dateString, ref string dateLine, ref string previousLine)
         {
             // continuous search in-place for date and extract complete lines
             int StartIndex;
             int EndIndex;
-            line1 = null;
-            line2 = null;
+            dateLine = null;
+            previousLine = null;
             // The leading newline and trailing comma match whole date fields only. Without a
             // newline before it, the first line, the header, can never match.
             StartIndex = text.IndexOf("\n" + dateString + ",", StringComparison.Ordinal);
@@ -493,7 +493,7 @@ namespace RenlaLix
             EndIndex = text.IndexOf('\n', StartIndex + 1);
             if (EndIndex < 0)
                 EndIndex = text.Length + 1; // End of last line fudge
-            line1 = text.Substring(StartIndex + 1, EndIndex - StartIndex - 1);
+            dateLine = text.Substring(StartIndex + 1, EndIndex - StartIndex - 1);
             // No previous row follows when the match is the last line or only a trailing newline
             // remains.
             if (EndIndex + 1 >= text.Length)
@@ -502,7 +502,7 @@ namespace RenlaLix
             EndIndex = text.IndexOf('\n', StartIndex + 1);
             if (EndIndex < 0)
                 EndIndex = text.Length + 1;
-            line2 = text.Substring(StartIndex + 1, EndIndex - StartIndex - 1);
+            previousLine = text.Substring(StartIndex + 1, EndIndex - StartIndex - 1);
         }
 
         private static object GetDouble(string value)
