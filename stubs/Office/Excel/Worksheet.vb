@@ -301,41 +301,41 @@ Namespace Microsoft.Office.Interop.Excel
                                  If p1 >= at Then p1 += n
                                  If p2 >= at Then p2 += n
                              Else
-                                 Dim d1 = at, d2 = at - n - 1
-                                 If p1 >= d1 AndAlso p2 <= d2 Then gone = True : Return a
-                                 Dim cut = Function(p As Integer) If(p > d2, p + n, If(p >= d1, d1, p))
-                                 Dim np2 = If(p2 > d2, p2 + n, If(p2 >= d1, d1 - 1, p2))
-                                 p1 = cut(p1) : p2 = np2
+                                 Dim delFirst = at, delLast = at - n - 1
+                                 If p1 >= delFirst AndAlso p2 <= delLast Then gone = True : Return a
+                                 Dim cut = Function(p As Integer) If(p > delLast, p + n, If(p >= delFirst, delFirst, p))
+                                 Dim newP2 = If(p2 > delLast, p2 + n, If(p2 >= delFirst, delFirst - 1, p2))
+                                 p1 = cut(p1) : p2 = newP2
                              End If
                              Dim lim = If(byRows, MaxRow, MaxCol)
                              p1 = Math.Min(p1, lim) : p2 = Math.Min(p2, lim)
                              Return If(byRows, New Area(p1, a.C1, p2, a.C2), New Area(a.R1, p1, a.R2, p2))
                          End Function
-            Dim g As Boolean
+            Dim removed As Boolean
             For Each t In Tables.ToList()
-                Dim na = adjust(t.Area, g)
-                If g Then Tables.Remove(t) Else t.Area = na
+                Dim newArea = adjust(t.Area, removed)
+                If removed Then Tables.Remove(t) Else t.Area = newArea
             Next
             For Each nm In Book.NameList.ToList()
                 If nm.RefRange IsNot Nothing AndAlso nm.RefRange.Worksheet Is Me Then
                     Dim parts As New List(Of Area)
                     For Each a In nm.RefRange.Parts
-                        Dim na = adjust(a, g)
-                        If Not g Then parts.Add(na)
+                        Dim newArea = adjust(a, removed)
+                        If Not removed Then parts.Add(newArea)
                     Next
                     nm.RefRange = If(parts.Count = 0, Nothing, New Range(Me, parts))
                 End If
             Next
             For Each b In Bags.ToList()
-                Dim na = adjust(b.Area, g)
-                If g Then Bags.Remove(b) Else b.Area = na
+                Dim newArea = adjust(b.Area, removed)
+                If removed Then Bags.Remove(b) Else b.Area = newArea
             Next
-            Dim s = adjust(Sel.Parts(0), g)
-            Sel = If(g, New Range(Me, 1, 1, 1, 1), New Range(Me, {s}))
+            Dim s = adjust(Sel.Parts(0), removed)
+            Sel = If(removed, New Range(Me, 1, 1, 1, 1), New Range(Me, {s}))
             ActCell = Sel.Cell(Sel.Parts(0).R1, Sel.Parts(0).C1)
             If SheetFilter IsNot Nothing Then
-                Dim na = adjust(SheetFilter.Area, g)
-                If g Then SheetFilter = Nothing Else SheetFilter.Area = na
+                Dim newArea = adjust(SheetFilter.Area, removed)
+                If removed Then SheetFilter = Nothing Else SheetFilter.Area = newArea
             End If
         End Sub
 
