@@ -384,10 +384,10 @@ Namespace Microsoft.Office.Interop.Excel
             For Each o In {"<>", ">=", "<=", "=", ">", "<"}
                 If s.StartsWith(o) AndAlso TypeOf criteria Is String Then op = o : s = s.Substring(o.Length) : Exit For
             Next
-            Dim d1, d2 As Double
+            Dim valueNumber, criterionNumber As Double
             Dim cmp As Integer
-            If Double.TryParse(CStr(If(v, "")), d1) AndAlso Double.TryParse(s, d2) Then
-                cmp = d1.CompareTo(d2)
+            If Double.TryParse(CStr(If(v, "")), valueNumber) AndAlso Double.TryParse(s, criterionNumber) Then
+                cmp = valueNumber.CompareTo(criterionNumber)
             ElseIf op = "=" AndAlso (s.Contains("*") OrElse s.Contains("?")) Then
                 Return CStr(If(v, "")) Like s
             Else

@@ -475,15 +475,15 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Address(Optional RowAbsolute As Object = Nothing, Optional ColumnAbsolute As Object = Nothing, Optional ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1, Optional External As Object = Nothing, Optional RelativeTo As Object = Nothing) As String
             Get
-                Dim ra = Not Given(RowAbsolute) OrElse CBool(RowAbsolute)
-                Dim ca = Not Given(ColumnAbsolute) OrElse CBool(ColumnAbsolute)
+                Dim rowAbs = Not Given(RowAbsolute) OrElse CBool(RowAbsolute)
+                Dim colAbs = Not Given(ColumnAbsolute) OrElse CBool(ColumnAbsolute)
                 Dim s As String
                 If ReferenceStyle = XlReferenceStyle.xlR1C1 Then
                     Dim rel = TryCast(RelativeTo, Range)
-                    Dim br = If(rel Is Nothing, 1, rel.Row), bc = If(rel Is Nothing, 1, rel.Column)
-                    s = String.Join(",", Parts.Select(Function(a) AreaR1C1(a, ra, ca, br, bc)))
+                    Dim baseR = If(rel Is Nothing, 1, rel.Row), baseC = If(rel Is Nothing, 1, rel.Column)
+                    s = String.Join(",", Parts.Select(Function(a) AreaR1C1(a, rowAbs, colAbs, baseR, baseC)))
                 Else
-                    s = String.Join(",", Parts.Select(Function(a) AreaAddress(a, ra, ca)))
+                    s = String.Join(",", Parts.Select(Function(a) AreaAddress(a, rowAbs, colAbs)))
                 End If
                 If Given(External) AndAlso CBool(External) Then
                     Dim prefix = "[" & Sheet.Book.Name & "]" & Sheet.Name
@@ -746,7 +746,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Private Sub PasteInto(dest As Range, valuesOnly As Boolean)
-            Dim d0 = dest.Parts(0)
+            Dim destArea = dest.Parts(0)
             Dim rows As List(Of Integer) = Nothing, cols As List(Of Integer) = Nothing
             CopiedCells(rows, cols)
             Dim snapshot As New List(Of Tuple(Of Integer, Integer, CellData))
@@ -757,23 +757,23 @@ Namespace Microsoft.Office.Interop.Excel
                 Next
             Next
             For Each t In snapshot
-                Dim tr = d0.R1 + t.Item1, tc = d0.C1 + t.Item2
+                Dim tr = destArea.R1 + t.Item1, tc = destArea.C1 + t.Item2
                 If tr > Worksheet.MaxRow OrElse tc > Worksheet.MaxCol Then Continue For
                 If t.Item3 Is Nothing Then
                     dest.Sheet.Store.Remove(Worksheet.Key(tr, tc))
                 ElseIf valuesOnly Then
                     Dim cd = dest.Sheet.CellFor(tr, tc)
                     cd.Value = t.Item3.Value : cd.Formula = Nothing
-                    Dim nf As Object = Nothing
-                    If t.Item3.Fmt IsNot Nothing AndAlso t.Item3.Fmt.TryGetValue("NumberFormat", nf) Then
+                    Dim numFormat As Object = Nothing
+                    If t.Item3.Fmt IsNot Nothing AndAlso t.Item3.Fmt.TryGetValue("NumberFormat", numFormat) Then
                         If cd.Fmt Is Nothing Then cd.Fmt = New Dictionary(Of String, Object)
-                        cd.Fmt("NumberFormat") = nf
+                        cd.Fmt("NumberFormat") = numFormat
                     End If
                 Else
                     dest.Sheet.Store(Worksheet.Key(tr, tc)) = t.Item3
                 End If
             Next
-            dest.Sheet.Changed(New Range(dest.Sheet, d0.R1, d0.C1, Math.Min(Worksheet.MaxRow, d0.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, d0.C1 + cols.Count - 1)))
+            dest.Sheet.Changed(New Range(dest.Sheet, destArea.R1, destArea.C1, Math.Min(Worksheet.MaxRow, destArea.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, destArea.C1 + cols.Count - 1)))
         End Sub
 
         Public Function PasteSpecial(Optional Paste As XlPasteType = XlPasteType.xlPasteAll, Optional Operation As XlPasteSpecialOperation = XlPasteSpecialOperation.xlPasteSpecialOperationNone, Optional SkipBlanks As Object = Nothing, Optional Transpose As Object = Nothing) As Object
@@ -781,10 +781,10 @@ Namespace Microsoft.Office.Interop.Excel
             If src Is Nothing Then Throw Fail("PasteSpecial method of Range class failed")
             src.PasteInto(Me, Paste = XlPasteType.xlPasteValues OrElse Paste = XlPasteType.xlPasteValuesAndNumberFormats)
             ' As Excel does, the pasted block becomes the selection of the active sheet.
-            Dim d0 = Parts(0), rows As List(Of Integer) = Nothing, cols As List(Of Integer) = Nothing
+            Dim destArea = Parts(0), rows As List(Of Integer) = Nothing, cols As List(Of Integer) = Nothing
             src.CopiedCells(rows, cols)
             If Sheet.Book.ActiveSh Is Sheet AndAlso Sheet.Application.ActiveWb Is Sheet.Book Then
-                Dim pasted As New Range(Sheet, d0.R1, d0.C1, Math.Min(Worksheet.MaxRow, d0.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, d0.C1 + cols.Count - 1))
+                Dim pasted As New Range(Sheet, destArea.R1, destArea.C1, Math.Min(Worksheet.MaxRow, destArea.R1 + rows.Count - 1), Math.Min(Worksheet.MaxCol, destArea.C1 + cols.Count - 1))
                 pasted.Select()
             End If
             Return True
@@ -831,7 +831,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function Replace(What As Object, Replacement As Object, Optional LookAt As Object = Nothing, Optional SearchOrder As Object = Nothing, Optional MatchCase As Object = Nothing, Optional MatchByte As Object = Nothing, Optional SearchFormat As Object = Nothing, Optional ReplaceFormat As Object = Nothing) As Boolean
             Dim whole = Given(LookAt) AndAlso CInt(LookAt) = XlLookAt.xlWhole
-            Dim cs = Given(MatchCase) AndAlso CBool(MatchCase)
+            Dim caseSensitive = Given(MatchCase) AndAlso CBool(MatchCase)
             Dim w = CStr(What), rep = CStr(If(Replacement, ""))
             For Each a In Parts
                 For Each k In Sheet.UsedKeys(a)
@@ -840,9 +840,9 @@ Namespace Microsoft.Office.Interop.Excel
                     Worksheet.RC(k, r, c)
                     Dim t = CStr(FormulaOf(r, c))
                     If whole Then
-                        If String.Equals(t, w, If(cs, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) Then Sheet.SetCellValue(r, c, rep)
-                    ElseIf t.IndexOf(w, If(cs, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) >= 0 Then
-                        Sheet.SetCellValue(r, c, Regex.Replace(t, Regex.Escape(w), rep.Replace("$", "$$"), If(cs, RegexOptions.None, RegexOptions.IgnoreCase)))
+                        If String.Equals(t, w, If(caseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) Then Sheet.SetCellValue(r, c, rep)
+                    ElseIf t.IndexOf(w, If(caseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) >= 0 Then
+                        Sheet.SetCellValue(r, c, Regex.Replace(t, Regex.Escape(w), rep.Replace("$", "$$"), If(caseSensitive, RegexOptions.None, RegexOptions.IgnoreCase)))
                     End If
                 Next
             Next
