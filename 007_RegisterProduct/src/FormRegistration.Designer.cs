@@ -2790,7 +2790,7 @@ namespace RegisterProduct
         {
             if (TabControl1.SelectedTab != null)
             {
-                TabControl1.Region = new System.Drawing.Region(new RectangleF(Convert.ToSingle(TabControl1.SelectedTab.Left), Convert.ToSingle(TabControl1.SelectedTab.Top), Convert.ToSingle(TabControl1.SelectedTab.Width), Convert.ToSingle(TabControl1.SelectedTab.Height)));
+                TabControl1.Region = new System.Drawing.Region(new RectangleF(TabControl1.SelectedTab.Left, TabControl1.SelectedTab.Top, TabControl1.SelectedTab.Width, TabControl1.SelectedTab.Height));
             }
         }
 
@@ -4627,7 +4627,7 @@ namespace RegisterProduct
         
         private sealed class NativeMethods
         {
-            internal const uint BCM_SETSHIELD = (uint)0x1604;
+            internal const uint BCM_SETSHIELD = 0x1604;
             [System.Runtime.InteropServices.DllImport("user32", EntryPoint = "SendMessage", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
             public static extern IntPtr SendMessage(IntPtr hWnd, uint Msg, IntPtr wParam, IntPtr lParam);
 
