@@ -110,9 +110,9 @@ Friend NotInheritable Class RibbonHost
         For Each i In e.Elements().Where(Function(x) x.Name.LocalName = "item")
             l.Add(Tuple.Create(LocalId(i), If(Attr(i, "label"), LocalId(i))))
         Next
-        Dim gc = Attr(e, "getItemCount")
-        If gc IsNot Nothing Then
-            Dim n = CInt(If(Invoke(gc, c), 0))
+        Dim getItemCount = Attr(e, "getItemCount")
+        If getItemCount IsNot Nothing Then
+            Dim n = CInt(If(Invoke(getItemCount, c), 0))
             For i = 0 To n - 1
                 Dim lbl = If(Attr(e, "getItemLabel") IsNot Nothing, If(CStr(Invoke(Attr(e, "getItemLabel"), c, i)), ""), "")
                 Dim id = If(Attr(e, "getItemID") IsNot Nothing, CStr(Invoke(Attr(e, "getItemID"), c, i)), i.ToString())
@@ -254,9 +254,9 @@ Friend NotInheritable Class RibbonHost
                                        If isCombo Then
                                            cb.Text = CStr(Value(e, c, "getText", "text", ""))
                                        Else
-                                           Dim gi = Attr(e, "getSelectedItemIndex")
-                                           Dim gid = Attr(e, "getSelectedItemID")
-                                           Dim idx = If(gi IsNot Nothing, CInt(If(Invoke(gi, c), -1)), If(gid IsNot Nothing, ids.IndexOf(CStr(Invoke(gid, c))), -1))
+                                           Dim getSelectedItemIndex = Attr(e, "getSelectedItemIndex")
+                                           Dim getSelectedItemID = Attr(e, "getSelectedItemID")
+                                           Dim idx = If(getSelectedItemIndex IsNot Nothing, CInt(If(Invoke(getSelectedItemIndex, c), -1)), If(getSelectedItemID IsNot Nothing, ids.IndexOf(CStr(Invoke(getSelectedItemID, c))), -1))
                                            If idx >= 0 AndAlso idx < cb.Items.Count Then cb.SelectedIndex = idx
                                        End If
                                    Finally
