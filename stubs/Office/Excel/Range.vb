@@ -91,10 +91,10 @@ Namespace Microsoft.Office.Interop.Excel
 
         Private Function SplitTop(text As String, sep As Char) As List(Of String)
             Dim l As New List(Of String)
-            Dim q = False, start = 0
+            Dim quoted = False, start = 0
             For i = 0 To text.Length - 1
-                If text(i) = "'"c Then q = Not q
-                If text(i) = sep AndAlso Not q Then l.Add(text.Substring(start, i - start)) : start = i + 1
+                If text(i) = "'"c Then quoted = Not quoted
+                If text(i) = sep AndAlso Not quoted Then l.Add(text.Substring(start, i - start)) : start = i + 1
             Next
             l.Add(text.Substring(start))
             Return l
@@ -117,24 +117,24 @@ Namespace Microsoft.Office.Interop.Excel
         Private Function ParseOne(sheet As Worksheet, text As String, allowNames As Boolean) As Range
             Dim ws = sheet
             Dim ref = text
-            Dim bang = -1, q = False
+            Dim bang = -1, quoted = False
             For i = 0 To text.Length - 1
-                If text(i) = "'"c Then q = Not q
-                If text(i) = "!"c AndAlso Not q Then bang = i
+                If text(i) = "'"c Then quoted = Not quoted
+                If text(i) = "!"c AndAlso Not quoted Then bang = i
             Next
             Dim wb = sheet.Book
             If bang >= 0 Then
-                Dim sp = text.Substring(0, bang)
+                Dim sheetPart = text.Substring(0, bang)
                 ref = text.Substring(bang + 1)
-                If sp.StartsWith("'") AndAlso sp.EndsWith("'") Then sp = sp.Substring(1, sp.Length - 2).Replace("''", "'")
-                If sp.StartsWith("[") Then
-                    Dim e = sp.IndexOf("]"c)
-                    Dim bookName = sp.Substring(1, e - 1)
+                If sheetPart.StartsWith("'") AndAlso sheetPart.EndsWith("'") Then sheetPart = sheetPart.Substring(1, sheetPart.Length - 2).Replace("''", "'")
+                If sheetPart.StartsWith("[") Then
+                    Dim e = sheetPart.IndexOf("]"c)
+                    Dim bookName = sheetPart.Substring(1, e - 1)
                     wb = sheet.Application.Workbooks.List.Find(Function(w) String.Equals(w.Name, bookName, StringComparison.OrdinalIgnoreCase))
                     If wb Is Nothing Then Throw Fail()
-                    sp = sp.Substring(e + 1)
+                    sheetPart = sheetPart.Substring(e + 1)
                 End If
-                ws = TryCast(wb.SheetList.Find(Function(s) String.Equals(DirectCast(s, SheetBase).Name, sp, StringComparison.OrdinalIgnoreCase)), Worksheet)
+                ws = TryCast(wb.SheetList.Find(Function(s) String.Equals(DirectCast(s, SheetBase).Name, sheetPart, StringComparison.OrdinalIgnoreCase)), Worksheet)
                 If ws Is Nothing Then Throw Fail()
             End If
             Dim ends = ref.Split(":"c)
@@ -810,8 +810,8 @@ Namespace Microsoft.Office.Interop.Excel
             hits = hits.Distinct().OrderBy(pos).ToList()
             If SearchDirection = XlSearchDirection.xlPrevious Then hits.Reverse()
             Dim start As Long = -1
-            Dim afterR = TryCast(After, Range)
-            If afterR IsNot Nothing Then start = pos(Worksheet.Key(afterR.Row, afterR.Column))
+            Dim afterCell = TryCast(After, Range)
+            If afterCell IsNot Nothing Then start = pos(Worksheet.Key(afterCell.Row, afterCell.Column))
             Dim ordered = If(start < 0, hits, hits.Where(Function(k) If(SearchDirection = XlSearchDirection.xlPrevious, pos(k) < start, pos(k) > start)).Concat(hits.Where(Function(k) If(SearchDirection = XlSearchDirection.xlPrevious, pos(k) >= start, pos(k) <= start))).ToList())
             For Each k In ordered
                 Dim d = Sheet.Store(k)
