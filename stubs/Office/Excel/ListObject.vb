@@ -527,9 +527,9 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Friend Sub SetFilter(field As Integer, c1 As Object, op As XlAutoFilterOperator, c2 As Object)
+        Friend Sub SetFilter(field As Integer, criteria1 As Object, op As XlAutoFilterOperator, criteria2 As Object)
             If field < 1 OrElse field > Area.Cols Then Throw Fail("AutoFilter method of Range class failed")
-            If Not Given(c1) Then FilterList.Remove(field) Else FilterList(field) = New Filter() With {.[On] = True, .Criteria1 = c1, .[Operator] = op, .Criteria2 = If(Given(c2), c2, Nothing)}
+            If Not Given(criteria1) Then FilterList.Remove(field) Else FilterList(field) = New Filter() With {.[On] = True, .Criteria1 = criteria1, .[Operator] = op, .Criteria2 = If(Given(criteria2), criteria2, Nothing)}
             ApplyFilter()
         End Sub
 

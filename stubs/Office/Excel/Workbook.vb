@@ -462,10 +462,10 @@ Namespace Microsoft.Office.Interop.Excel
         Public Function Arrange(Optional ArrangeStyle As XlArrangeStyle = XlArrangeStyle.xlArrangeStyleTiled, Optional ActiveWorkbook As Object = Nothing, Optional SyncHorizontal As Object = Nothing, Optional SyncVertical As Object = Nothing) As Object
             Dim l = _list().Where(Function(w) w.Visible).ToList()
             If l.Count = 0 Then Return True
-            Dim w0 = _app.UsableWidth / l.Count
+            Dim windowWidth = _app.UsableWidth / l.Count
             For i = 0 To l.Count - 1
                 l(i).WindowState = XlWindowState.xlNormal
-                l(i).Left = i * w0 : l(i).Top = 0 : l(i).Width = w0 : l(i).Height = _app.UsableHeight
+                l(i).Left = i * windowWidth : l(i).Top = 0 : l(i).Width = windowWidth : l(i).Height = _app.UsableHeight
             Next
             Return True
         End Function
