@@ -104,7 +104,7 @@ Partial Friend Class HttpClientRequestMessagePreview
     Friend Function GetQuery() As String
 
         ' ASCII decoding turns every byte above 127 into '?'.
-        Dim encod As New ASCIIEncoding()
+        Dim ascii As New ASCIIEncoding()
 
         ' The length is cast to Integer, so a payload over Integer.MaxValue bytes overflows.
         Dim buffer As Byte() = New Byte(CInt(RequestStream.Length) - 1) {}
@@ -115,8 +115,7 @@ Partial Friend Class HttpClientRequestMessagePreview
         ' Closing the stream makes GetQuery usable once. Later calls, or writes through GetStream,
         ' fail on the closed stream.
         RequestStream.Close()
-        Dim result = encod.GetString(buffer)
-        Return result
+        Return ascii.GetString(buffer)
     End Function
 
     ''' <summary>
