@@ -703,26 +703,26 @@ Public Class DbDataLoader
     Private Sub ExecuteDataReaderHandlers(ByVal reader As DbDataReader, ByRef context As Object)
         Dim handlerList As IList = CType(context, IList)
         While reader.Read()
-            Dim pvh As IDbHandlerInfo = Factory.CreateHandlerInfo
+            Dim handlerInfo As IDbHandlerInfo = Factory.CreateHandlerInfo
             With reader
                 ' Columns 0 to 12: object schema, object name, column, event, handler schema,
                 ' handler name, handler type, target sheet, three translations, menu order and
                 ' edit parameters.
-                pvh.ObjectSchema = .GetConfigString(0)
-                pvh.ObjectName = .GetConfigString(1)
-                pvh.ColumnName = .GetConfigString(2)
-                pvh.EventName = .GetConfigString(3)
-                pvh.HandlerType.TypeName = .GetConfigString(6)
-                pvh.HandlerSchema = .GetConfigString(4)
-                pvh.HandlerName = .GetConfigString(5)
-                pvh.TargetSheet = .GetConfigString(7)
-                pvh.TranslatedHandlerName = .GetConfigString(8)
-                pvh.TranslatedHandlerDescription = .GetConfigString(9)
-                pvh.TranslatedHandlerComment = .GetConfigString(10)
-                pvh.MenuOrder = .GetConfigString(11)
-                pvh.EditParameters = .GetConfigString(12)
+                handlerInfo.ObjectSchema = .GetConfigString(0)
+                handlerInfo.ObjectName = .GetConfigString(1)
+                handlerInfo.ColumnName = .GetConfigString(2)
+                handlerInfo.EventName = .GetConfigString(3)
+                handlerInfo.HandlerType.TypeName = .GetConfigString(6)
+                handlerInfo.HandlerSchema = .GetConfigString(4)
+                handlerInfo.HandlerName = .GetConfigString(5)
+                handlerInfo.TargetSheet = .GetConfigString(7)
+                handlerInfo.TranslatedHandlerName = .GetConfigString(8)
+                handlerInfo.TranslatedHandlerDescription = .GetConfigString(9)
+                handlerInfo.TranslatedHandlerComment = .GetConfigString(10)
+                handlerInfo.MenuOrder = .GetConfigString(11)
+                handlerInfo.EditParameters = .GetConfigString(12)
             End With
-            handlerList.Add(pvh)
+            handlerList.Add(handlerInfo)
         End While
     End Sub
 
