@@ -108,8 +108,8 @@ Public Class ODataLoader
 
         Try
             Dim response As HttpClientResponseMessage = message.GetResponse
-            Using mreader As New ODataMessageReader(response)
-                Dim model As Microsoft.OData.Edm.IEdmModel = mreader.ReadMetadataDocument()
+            Using messageReader As New ODataMessageReader(response)
+                Dim model As Microsoft.OData.Edm.IEdmModel = messageReader.ReadMetadataDocument()
                 ' Only successfully read models are cached; failures are not, so the next call
                 ' repeats the request.
                 Models(baseUri) = model

@@ -321,15 +321,15 @@ Namespace Galtario.Data
 					Try
 
 
-						Dim oreader As ODataReader
+						Dim resourceSetReader As ODataReader
 						Select Case payloadType
 							Case ODataPayloadKind.ResourceSet
 								If entityType IsNot Nothing Then
-									oreader = messageReader.CreateODataResourceSetReader(entitySet, entityType)
+									resourceSetReader = messageReader.CreateODataResourceSetReader(entitySet, entityType)
 								Else
-									oreader = messageReader.CreateODataResourceSetReader()
+									resourceSetReader = messageReader.CreateODataResourceSetReader()
 								End If
-								Call ReadEntryOrFeed(baseUri, oreader, columnMappings, arr, nextPageLink)
+								Call ReadEntryOrFeed(baseUri, resourceSetReader, columnMappings, arr, nextPageLink)
 							Case ODataPayloadKind.Resource
 								Dim entryReader As ODataReader = messageReader.CreateODataResourceReader()
 								Call ReadEntryOrFeed(baseUri, entryReader, columnMappings, arr, nextPageLink)
@@ -656,7 +656,7 @@ Namespace Galtario.Data
 					While odataBatchReader.Read()
 						Select Case (odataBatchReader.State)
 							Case ODataBatchReaderState.Operation
-								Dim operationResponseMessage As ODataBatchOperationResponseMessage = CType(odataBatchReader.CreateOperationResponseMessage(), ODataBatchOperationResponseMessage)
+								Dim operationResponseMessage As ODataBatchOperationResponseMessage = odataBatchReader.CreateOperationResponseMessage()
 								codes.Add(operationResponseMessage.StatusCode)
 								Exit Select
 						End Select
