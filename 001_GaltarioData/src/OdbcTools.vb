@@ -54,12 +54,12 @@ Namespace Galtario.Data
     ''' </summary>
     Friend Shared Function DsnIntegratedSecurity(ByVal dsnName As String) As Boolean
       Dim keyNames = New String() {"Trusted_Connection", "Integrated Security"}
-      Dim ts As String
+      Dim setting As String
       For Each key In keyNames
-        ts = DsnRegistryProperty(dsnName, key)
-        If Not String.IsNullOrEmpty(ts) Then
+        setting = DsnRegistryProperty(dsnName, key)
+        If Not String.IsNullOrEmpty(setting) Then
           Select Case True
-            Case String.Equals(ts, "YES", StringComparison.OrdinalIgnoreCase), String.Equals(ts, "True", StringComparison.OrdinalIgnoreCase), String.Equals(ts, "T", StringComparison.OrdinalIgnoreCase)
+            Case String.Equals(setting, "YES", StringComparison.OrdinalIgnoreCase), String.Equals(setting, "True", StringComparison.OrdinalIgnoreCase), String.Equals(setting, "T", StringComparison.OrdinalIgnoreCase)
               Return True
             Case Else
               Return False
@@ -76,10 +76,10 @@ Namespace Galtario.Data
 
     Friend Shared Function DsnPassword(ByVal dsnName As String) As String
       Dim keyNames = New String() {"PWD", "Password"}
-      Dim passWd As String
+      Dim password As String
       For Each key In keyNames
-        passWd = DsnRegistryProperty(dsnName, key)
-        If Not String.IsNullOrEmpty(passWd) Then Return passWd
+        password = DsnRegistryProperty(dsnName, key)
+        If Not String.IsNullOrEmpty(password) Then Return password
       Next
       ' Registry names are tried before the PWD entry in db2cli.ini.
       Return DsnDB2Property(dsnName, "PWD")
@@ -96,10 +96,10 @@ Namespace Galtario.Data
 
       ' The INI file is read only after every registry name fails, so registry values take
       ' precedence.
-      Dim db2Initfile = DB2IniFile()
-      If String.IsNullOrEmpty(db2Initfile) Then Return Nothing
+      Dim iniFile = DB2IniFile()
+      If String.IsNullOrEmpty(iniFile) Then Return Nothing
       For Each [property] In propertyNames
-        propertyVal = IniReadString(db2Initfile, dsnName, [property], Nothing)
+        propertyVal = IniReadString(iniFile, dsnName, [property], Nothing)
         If Not String.IsNullOrEmpty(propertyVal) Then Return propertyVal
       Next
 
@@ -117,9 +117,9 @@ Namespace Galtario.Data
 
     Friend Shared Function DsnDB2Property(ByVal dsnName As String, ByVal propertyName As String) As String
       If dsnName.StartsWith("DSN=", StringComparison.OrdinalIgnoreCase) Then dsnName = dsnName.Substring(4)
-      Dim db2Initfile = DB2IniFile()
-      If String.IsNullOrEmpty(db2Initfile) Then Return Nothing
-      Return IniReadString(db2Initfile, dsnName, propertyName, Nothing)
+      Dim iniFile = DB2IniFile()
+      If String.IsNullOrEmpty(iniFile) Then Return Nothing
+      Return IniReadString(iniFile, dsnName, propertyName, Nothing)
     End Function
 
     Friend Shared Function DB2IniFile() As String
