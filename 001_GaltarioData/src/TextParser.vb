@@ -231,7 +231,7 @@ Public NotInheritable Class TextParser
         ' there may be many parameters in the tail
         ' if there is no spaces around the equal sign
         ' "name=value, name=value, name=value .."
-        Dim parms() As String = commandText.Split(New Char() {","c})
+        Dim pieces() As String = commandText.Split(New Char() {","c})
 
         ' the byte array field value may be quoted and contain the spaces
         Dim stringValue As Boolean = False
@@ -242,24 +242,24 @@ Public NotInheritable Class TextParser
         ' A piece with an odd number of double quotes opens a quoted value that the comma split
         ' broke apart. The following pieces are appended to that same entry until the quotes
         ' balance.
-        For Each parameterName As String In parms
+        For Each piece As String In pieces
             ' This character would normally never by an issue with OLE Db
             ' unless the actual value contains a double quote
             ' we do not handle ' in the same way 'abc", 'abc', "abc'
             ' it is either " or nothing
-            Dim subcount As Integer = GetCharCount(parameterName, """"c)
+            Dim subcount As Integer = GetCharCount(piece, """"c)
             subtotal += subcount
 
             If (stringValue) Then
-                parameters(parameters.Count - 1) &= parameterName
+                parameters(parameters.Count - 1) &= piece
                 ' artificial one line code
-                If (parameterName.TrimEnd().EndsWith("""", StringComparison.Ordinal) AndAlso subtotal / 2 = subtotal \ 2) Then
+                If (piece.TrimEnd().EndsWith("""", StringComparison.Ordinal) AndAlso subtotal / 2 = subtotal \ 2) Then
                     subtotal = 0
                     stringValue = False
                 End If
 
             Else
-                parameters.Add(parameterName)
+                parameters.Add(piece)
                 ' A piece with no quotes or an even number of them is complete on its own.
                 If (subcount = 0 OrElse subcount / 2 = subcount \ 2) Then
                     Continue For
