@@ -58,8 +58,8 @@ Public NotInheritable Class HttpParser
         Else
             ' The names list is only needed by the call and is then discarded; values receives the
             ' pairs found in the actual URL.
-            Dim paras As New List(Of String)
-            ExtractHttpParameters(url, paras, values)
+            Dim parameterNames As New List(Of String)
+            ExtractHttpParameters(url, parameterNames, values)
         End If
     End Sub
 
