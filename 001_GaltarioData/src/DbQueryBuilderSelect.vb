@@ -74,32 +74,32 @@ Namespace Galtario.Data
                     ElseIf String.Equals(value.ToString(), "NOT NULL", StringComparison.OrdinalIgnoreCase) Then
                         sbWhere.Append(" IS NOT NULL")
                     Else
-                        Dim comparation As String = " = "
+                        Dim comparison As String = " = "
                         ' A leading operator is read only from text longer than one character on
                         ' an integer-typed field. All other values compare with " = ".
                         If TypeOf value Is String AndAlso CStr(value).Length > 1 AndAlso _field.DataTypeProperties.ExcelType = DbExcelType.IntegerType Then
-                            'This value could be a comparation
+                            'This value could be a comparison
                             Dim valueStr As String = CStr(value)
                             ' Two-character operators are tested first; otherwise ">=5" would
                             ' match ">" and leave "=5" as the value.
                             If valueStr(0) = ">"c AndAlso valueStr(1) = "="c Then
-                                comparation = " >= "
+                                comparison = " >= "
                                 ' Example: ">= 10" gives " >= " and the value "10".
                                 value = (valueStr & " ").Substring(2).Trim()
                             ElseIf valueStr(0) = "<"c AndAlso valueStr(1) = "="c Then
-                                comparation = " <= "
+                                comparison = " <= "
                                 value = (valueStr & " ").Substring(2).Trim()
                             ElseIf CStr(valueStr(0)) = ">" Then
                                 ' Example: ">7" gives " > " and the value "7".
-                                comparation = " > "
+                                comparison = " > "
                                 value = valueStr.Substring(1).Trim()
                             ElseIf CStr(valueStr(0)) = "<" Then
-                                comparation = " < "
+                                comparison = " < "
                                 value = valueStr.Substring(1).Trim()
                             End If
                         End If
 
-                        sbWhere.Append(comparation)
+                        sbWhere.Append(comparison)
                         ' The remaining text still goes through ExcelValueToSqlValue, so an
                         ' operator alone, such as ">=", leaves an empty string to convert.
                         sbWhere.Append(server.DataTypes.ExcelValueToSqlValue(value, _field.DataTypeProperties, _field.IsNullable))
