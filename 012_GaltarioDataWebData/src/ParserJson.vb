@@ -227,18 +227,18 @@ Friend NotInheritable Class ParserJson : Implements IParser
         Dim currentLevel As Int32 = -1
         ' The stacks hold 101 entries; deeper nesting of objects or arrays throws
         ' IndexOutOfRangeException.
-        Dim properties(100) As String, propertiesCount As Int32
+        Dim properties(100) As String, arrayLevel As Int32
         Dim containsData(100) As Int32
         Dim arrayCount(100) As Int32
         Dim objects(100) As ColumnData, lastRowCount As Int32
-        Dim columnIndex As Int32, isRowStart As Boolean, outputRow As Int32
+        Dim columnIndex As Int32, nextLinkPending As Boolean, outputRow As Int32
 
         ' Index 0 means there is no enclosing array. -2 never matches currentLevel, so the
         ' outermost object is not counted as a row.
         containsData(0) = -2
         columnIndex = 0
         outputRow = startRow
-        isRowStart = False
+        nextLinkPending = False
         nextLinks.Clear()
 
         Dim jsonReader As JsonTextReader
@@ -254,14 +254,14 @@ Friend NotInheritable Class ParserJson : Implements IParser
                     Case JsonToken.StartObject
                         ' Only objects that are direct elements of the innermost array count
                         ' as rows.
-                        If containsData(propertiesCount) = currentLevel Then
-                            lastRowCount = arrayCount(propertiesCount) + 1
-                            arrayCount(propertiesCount) = lastRowCount
-                            objects(propertiesCount).RowCount = lastRowCount
+                        If containsData(arrayLevel) = currentLevel Then
+                            lastRowCount = arrayCount(arrayLevel) + 1
+                            arrayCount(arrayLevel) = lastRowCount
+                            objects(arrayLevel).RowCount = lastRowCount
 
                             ' outputRow moves before the write, so the first row written is
                             ' startRow + 1.
-                            If objects(propertiesCount).ColumnName = rootColumn AndAlso arr IsNot Nothing Then
+                            If objects(arrayLevel).ColumnName = rootColumn AndAlso arr IsNot Nothing Then
                                 outputRow += 1
                                 arr(0, outputRow) = outputRow
                             End If
@@ -272,17 +272,17 @@ Friend NotInheritable Class ParserJson : Implements IParser
                         currentLevel -= 1
 
                     Case JsonToken.StartArray
-                        propertiesCount += 1
-                        arrayCount(propertiesCount) = 0
-                        containsData(propertiesCount) = currentLevel
+                        arrayLevel += 1
+                        arrayCount(arrayLevel) = 0
+                        containsData(arrayLevel) = currentLevel
                         ' column is the property that opened this array, so its RowCount
                         ' becomes the element count.
-                        objects(propertiesCount) = column
+                        objects(arrayLevel) = column
                         lastRowCount = 0
 
                     Case JsonToken.EndArray
-                        propertiesCount -= 1
-                        lastRowCount = arrayCount(propertiesCount)
+                        arrayLevel -= 1
+                        lastRowCount = arrayCount(arrayLevel)
 
                     Case JsonToken.PropertyName
                         Dim columnName As String, propertyName As String
@@ -304,7 +304,7 @@ Friend NotInheritable Class ParserJson : Implements IParser
                                 .ColumnName = columnName,
                                 .PropertyName = propertyName,
                                 .ObjectLevel = currentLevel,
-                                .ArrayLevel = propertiesCount
+                                .ArrayLevel = arrayLevel
                             }
 
                             metadata.Add(columnName, column)
@@ -332,14 +332,14 @@ Friend NotInheritable Class ParserJson : Implements IParser
                             ' A "next" value in a rel property arms this flag, and the
                             ' following href string is taken as the next link. rel must
                             ' therefore come before href.
-                            If isRowStart AndAlso column.ColumnName.EndsWith(".href", StringComparison.Ordinal) Then
-                                isRowStart = False
+                            If nextLinkPending AndAlso column.ColumnName.EndsWith(".href", StringComparison.Ordinal) Then
+                                nextLinkPending = False
                                 nextLinks.Add(CType(jsonReader.Value, String))
                             End If
 
                             If String.Equals(CType(jsonReader.Value, String), "next", StringComparison.OrdinalIgnoreCase) Then
                                 If column.ColumnName.EndsWith(".rel", StringComparison.Ordinal) Then
-                                    isRowStart = True
+                                    nextLinkPending = True
                                 End If
                             End If
                         End If
