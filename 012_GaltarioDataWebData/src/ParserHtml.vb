@@ -639,7 +639,7 @@ Public Class ParserHtml : Implements IParser
     While parserData.Read
       Dim value As String
       Dim index As Integer
-      Dim text2 As String
+      Dim cellText As String
       Select Case parserData.CurrentTag
         Case TagType.TableStart
           With table
@@ -718,10 +718,10 @@ Public Class ParserHtml : Implements IParser
                 End If
               End If
 
-              text2 = parserData.TextValue
+              cellText = parserData.TextValue
 
               ' Writes past the grid height are dropped rather than raised.
-              If Not String.IsNullOrEmpty(text2) AndAlso parserData.OutputRowIndex < arr.GetLength(1) Then
+              If Not String.IsNullOrEmpty(cellText) AndAlso parserData.OutputRowIndex < arr.GetLength(1) Then
                 arr(index, parserData.OutputRowIndex) = parserData.TextValue.Trim
               End If
 

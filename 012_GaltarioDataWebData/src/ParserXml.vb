@@ -113,12 +113,12 @@ Friend Class ParserXml
 
         ' Fixed field widths keep the header and rows aligned; a negative width left-aligns
         ' the field.
-        Const RCfmt As String = "{0,-2} {1,-2} {2,3} {3,3} {4,2} {5,-35} {6}"
-        WebDataDebug.DebugStringBuilder.AppendFormat(CultureInfo.InvariantCulture, RCfmt, "OL", "AL", "RC", "VC", "#", "ColumnName", "LastValue")
+        Const format As String = "{0,-2} {1,-2} {2,3} {3,3} {4,2} {5,-35} {6}"
+        WebDataDebug.DebugStringBuilder.AppendFormat(CultureInfo.InvariantCulture, format, "OL", "AL", "RC", "VC", "#", "ColumnName", "LastValue")
         WebDataDebug.DebugStringBuilder.AppendLine()
         For Each cData As ColumnData In metadata.Values
             With cData
-                WebDataDebug.DebugStringBuilder.AppendFormat(CultureInfo.InvariantCulture, RCfmt, .ObjectLevel, .ArrayLevel, .RowCount, .ValueCount, .OutputColumnIndex, .ColumnName, .LastValue)
+                WebDataDebug.DebugStringBuilder.AppendFormat(CultureInfo.InvariantCulture, format, .ObjectLevel, .ArrayLevel, .RowCount, .ValueCount, .OutputColumnIndex, .ColumnName, .LastValue)
             End With
             WebDataDebug.DebugStringBuilder.AppendLine()
         Next
