@@ -32,13 +32,13 @@ Friend NotInheritable Class WebDataConverter
         Dim dateValue As Date
         ' Number allows signs, a decimal point and group separators, but no exponent, so "1e5"
         ' is not treated as numeric.
-        Dim si As NumberStyles = NumberStyles.Number
+        Dim numberStyle As NumberStyles = NumberStyles.Number
         Dim columnNumIsDate As Boolean
         Dim columnNumIsDouble As Boolean
         ' This culture object is shared by all columns. Once the comma branch switches it to
         ' comma decimals, later columns are parsed the same way.
         Dim cultInfo As New CultureInfo("en-US")
-        Dim unknowValues As New HashSet(Of String) From {
+        Dim unknownValues As New HashSet(Of String) From {
             "--",
             "N/A"
                 }
@@ -71,7 +71,7 @@ Friend NotInheritable Class WebDataConverter
                 If sValue.StartsWith("0", System.StringComparison.Ordinal) AndAlso Not sValue.StartsWith("0.", System.StringComparison.Ordinal) Then
                     dType = DataType.StringType
                 ElseIf sValue.IndexOf(","c) > 0 AndAlso
-                   Double.TryParse(sValue, si, cultInfo, dValue) Then
+                   Double.TryParse(sValue, numberStyle, cultInfo, dValue) Then
                     dType = DataType.DoubleType
                     ' A single comma that is not three places from the end is read as a
                     ' decimal comma, for example "12,5". "1,234" keeps the comma as a
@@ -90,7 +90,7 @@ Friend NotInheritable Class WebDataConverter
 
                 ' "--" and "N/A" are ignored during detection and become Nothing during
                 ' conversion.
-                If unknowValues.Contains(sValue) = False Then
+                If unknownValues.Contains(sValue) = False Then
                     'Skip some know unknown values like --
                     If columnNumIsDouble Then
                         columnNumIsDouble = Double.TryParse(sValue, Globalization.NumberStyles.Number, CultureInfo.InvariantCulture, dValue)
@@ -131,10 +131,10 @@ Friend NotInheritable Class WebDataConverter
                         rValue = dataArray(colNum, rowNum)
                         If rValue Is Nothing Then Continue For
                         Dim sValue As String = CStr(rValue)
-                        If unknowValues.Contains(sValue) Then
+                        If unknownValues.Contains(sValue) Then
                             dataArray(colNum, rowNum) = Nothing
                         ElseIf sValue.IndexOf(","c) > 0 Then
-                            If Double.TryParse(sValue, si, cultInfo, dValue) Then
+                            If Double.TryParse(sValue, numberStyle, cultInfo, dValue) Then
                                 dataArray(colNum, rowNum) = dValue
                             End If
                         ElseIf Double.TryParse(sValue, Globalization.NumberStyles.Number, CultureInfo.InvariantCulture, dValue) Then
@@ -146,7 +146,7 @@ Friend NotInheritable Class WebDataConverter
                         rValue = dataArray(colNum, rowNum)
                         If rValue Is Nothing Then Continue For
                         Dim sValue As String = CStr(rValue)
-                        If unknowValues.Contains(sValue) Then
+                        If unknownValues.Contains(sValue) Then
                             dataArray(colNum, rowNum) = Nothing
                         ElseIf DateTime.TryParseExact(sValue, rDateFormat, cultInfo, DateTimeStyles.NoCurrentDateDefault, dateValue) Then
                             dataArray(colNum, rowNum) = dateValue

@@ -59,8 +59,8 @@ Public NotInheritable Class WebDataLoad
                 End If
             End Try
 
-            Using resp As New StreamReader(response.GetResponseStream)
-                responseText = resp.ReadToEnd
+            Using reader As New StreamReader(response.GetResponseStream)
+                responseText = reader.ReadToEnd
             End Using
             statusCode = response.StatusCode
         Finally
