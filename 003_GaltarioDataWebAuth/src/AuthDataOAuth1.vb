@@ -377,8 +377,7 @@ Friend Class AuthDataOAuth1
         End Try
 
         Using responseStream = New StreamReader(response.GetResponseStream())
-            Dim content = responseStream.ReadToEnd()
-            Return content
+            Return responseStream.ReadToEnd()
         End Using
     End Function
 
