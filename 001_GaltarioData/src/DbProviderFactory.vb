@@ -308,7 +308,7 @@ Public NotInheritable Class DbProviderFactory
         Dim providerItems = DbProviderList.GetProviders()
         Dim webdataprovider As Boolean = False
         Dim mySqlProvider As Boolean = False
-        Dim sqlTypeProvider As Boolean = False
+        Dim sqlServerCeProvider As Boolean = False
         Dim item As KeyValuePair(Of String, String)
         ' Records whether the installed list already names the three providers that are appended
         ' below when absent.
@@ -318,8 +318,8 @@ Public NotInheritable Class DbProviderFactory
                 webdataprovider = True
             ElseIf Not mySqlProvider AndAlso item.Key.StartsWith(MySqlProviderName, StringComparison.OrdinalIgnoreCase) Then
                 mySqlProvider = True
-            ElseIf Not sqlTypeProvider AndAlso item.Key.StartsWith(SqlServerCeProviderName, StringComparison.OrdinalIgnoreCase) Then
-                sqlTypeProvider = True
+            ElseIf Not sqlServerCeProvider AndAlso item.Key.StartsWith(SqlServerCeProviderName, StringComparison.OrdinalIgnoreCase) Then
+                sqlServerCeProvider = True
             End If
         Next
         Dim extraInfo As KeyValuePair(Of String, String)
@@ -327,7 +327,7 @@ Public NotInheritable Class DbProviderFactory
             extraInfo = New KeyValuePair(Of String, String)(MySqlProviderName, "MySQL Data Provider")
             providerItems.Add(extraInfo)
         End If
-        If Not sqlTypeProvider Then
+        If Not sqlServerCeProvider Then
             extraInfo = New KeyValuePair(Of String, String)(SqlServerCeProviderName, "Microsoft SQL Server Compact Data Provider 4.0")
             providerItems.Add(extraInfo)
         End If
@@ -341,7 +341,7 @@ Public NotInheritable Class DbProviderFactory
         Dim serverType As DbServerType
         Dim provider As String = Nothing
         Dim p As DbProvider = Nothing
-        Dim d = New Dictionary(Of DbProviderType, DbProvider)
+        Dim providersByType = New Dictionary(Of DbProviderType, DbProvider)
         For Each item In providerItems
             ' A key already in the dictionary is reused and only gets its description and
             ' Installed flag updated.
@@ -356,16 +356,16 @@ Public NotInheritable Class DbProviderFactory
                 ' provider key.
                 _ProviderInfoList(provider) = p
             End If
-            d(providerType) = p
+            providersByType(providerType) = p
             p.Description = item.Value
             p.Installed = True
         Next
         ' When Oracle's own OLE DB provider is not listed, the MS Oracle OLE DB entry is marked
         ' not installed. The ODBC check below does the same.
-        If Not d.ContainsKey(DbProviderType.OracleOleDb) AndAlso d.TryGetValue(DbProviderType.OracleOleDbMS, p) Then
+        If Not providersByType.ContainsKey(DbProviderType.OracleOleDb) AndAlso providersByType.TryGetValue(DbProviderType.OracleOleDbMS, p) Then
             p.Installed = False
         End If
-        If Not d.ContainsKey(DbProviderType.OracleOdbc) AndAlso d.TryGetValue(DbProviderType.OracleOdbcMS, p) Then
+        If Not providersByType.ContainsKey(DbProviderType.OracleOdbc) AndAlso providersByType.TryGetValue(DbProviderType.OracleOdbcMS, p) Then
             p.Installed = False
         End If
         provider = Nothing
