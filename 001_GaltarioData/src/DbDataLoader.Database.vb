@@ -59,8 +59,8 @@ Public Class DbDataLoader
 
         ' If the command is to get data from web
         If commandText.StartsWith("http", StringComparison.OrdinalIgnoreCase) Then
-            Dim sqlReader As DataLoader = New HttpLoader
-            Return sqlReader.LoadDataToArray(commandText, dataArray)
+            Dim loader As DataLoader = New HttpLoader
+            Return loader.LoadDataToArray(commandText, dataArray)
         End If
 
         Dim context As Object = Nothing
@@ -86,8 +86,8 @@ Public Class DbDataLoader
 
         ' If the command is to get data from web
         If commandText.StartsWith("http", StringComparison.OrdinalIgnoreCase) Then
-            Dim sqlReader As DataLoader = New HttpLoader
-            Return sqlReader.LoadDataToDataTable(commandText, dt)
+            Dim loader As DataLoader = New HttpLoader
+            Return loader.LoadDataToDataTable(commandText, dt)
         End If
 
         ' The table is filled in place by the reader callback.
