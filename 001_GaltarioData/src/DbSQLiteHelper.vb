@@ -22,7 +22,7 @@ Public NotInheritable Class DbSQLiteHelper
   ''' </summary>
   Public Shared Function CreateDatabase(providerName As String, fileName As String,
     ByRef message As String) As Boolean
-    Dim _connection As Type = Nothing
+    Dim connectionType As Type = Nothing
     Dim _factory As System.Data.Common.DbProviderFactory = Nothing
     Try
       ' An unregistered provider name fails here and ends in the ArgumentException or
@@ -30,16 +30,16 @@ Public NotInheritable Class DbSQLiteHelper
       _factory = DbProviderFactories.GetFactory(providerName)
       'https://stackoverflow.com/questions/2765872/how-to-create-an-sqlite-database-programatically-in-c
       'https://www.devart.com/dotconnect/oracle/docs/SQLite.html
-      _connection = _factory.CreateConnection().GetType()
+      connectionType = _factory.CreateConnection().GetType()
       ' The provider assembly may not contain this type. This is reported as a failure instead of
       ' a null reference on the next line.
-      If _connection Is Nothing Then
+      If connectionType Is Nothing Then
         message = "Type System.Data.SQLite.SQLiteConnection not found"
         Return False
       End If
       ' Invoke wraps errors from CreateFile in TargetInvocationException, which none of the
       ' handlers below catch.
-      _connection.GetMethod("CreateFile", BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, {fileName})
+      connectionType.GetMethod("CreateFile", BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, {fileName})
     Catch ex As DbException
       message = ex.Message
       Return False
