@@ -10,16 +10,16 @@ Namespace Galtario.Data
         ''' <inheritdoc />
         Public Overrides Function GenerateCreateTableSql(schema As String, name As String, isNewSchema As Boolean, isNewTable As Boolean, fields As IEnumerable(Of IDbCreateTableFieldInfo), seed As Integer) As String
             If fields Is Nothing Then Throw New ArgumentNullException("fields")
-            Dim SqlOne As New Text.StringBuilder
+            Dim script As New Text.StringBuilder
             Dim SqlPrimaryKey As New Text.StringBuilder
             If Not isNewTable Then
-                SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "DROP TABLE [{0}];", name))
-                SqlOne.AppendLine()
+                script.AppendLine(String.Format(CultureInfo.InvariantCulture, "DROP TABLE [{0}];", name))
+                script.AppendLine()
                 ' This uses the same "-- print" prefix as ScriptPrintCommand.
-                SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been dropped;", name))
-                SqlOne.AppendLine()
+                script.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been dropped;", name))
+                script.AppendLine()
             End If
-            SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "CREATE TABLE [{0}](", name))
+            script.AppendLine(String.Format(CultureInfo.InvariantCulture, "CREATE TABLE [{0}](", name))
             For Each Field As IDbCreateTableFieldInfo In fields
                 ' Fields with a null or empty name are skipped entirely and never reach the key
                 ' list.
@@ -29,13 +29,13 @@ Namespace Galtario.Data
                         ' primary key gets the IDENTITY clause. It still joins the primary key
                         ' list below. The seed applies to each identity field, and the increment
                         ' is always 1.
-                        SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY({2},1) NOT NULL,", Field.FieldName, Field.DataType, seed))
+                        script.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY({2},1) NOT NULL,", Field.FieldName, Field.DataType, seed))
                     ElseIf Field.IsRowGuidCol Then
-                        SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", Field.FieldName, Field.DataType))
+                        script.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", Field.FieldName, Field.DataType))
                     ElseIf Field.IsPrimaryKey Then
-                        SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", Field.FieldName, Field.DataType))
+                        script.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", Field.FieldName, Field.DataType))
                     Else
-                        SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", Field.FieldName, Field.DataType))
+                        script.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", Field.FieldName, Field.DataType))
                     End If
                     If Field.IsPrimaryKey Then
                         ' The separator goes before every key column except the first. The list
@@ -48,14 +48,14 @@ Namespace Galtario.Data
             Next
             ' Every column line ends with a comma because this constraint clause always follows
             ' the last column.
-            SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
-            SqlOne.AppendLine(" (")
-            SqlOne.AppendLine(SqlPrimaryKey.ToString)
-            SqlOne.AppendLine(" )")
-            SqlOne.AppendLine(");")
-            SqlOne.AppendLine()
-            SqlOne.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been created;", name))
-            Return SqlOne.ToString
+            script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
+            script.AppendLine(" (")
+            script.AppendLine(SqlPrimaryKey.ToString)
+            script.AppendLine(" )")
+            script.AppendLine(");")
+            script.AppendLine()
+            script.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been created;", name))
+            Return script.ToString
         End Function
 
 #End Region
