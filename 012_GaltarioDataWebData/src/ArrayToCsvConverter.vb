@@ -120,10 +120,10 @@ Public Class ArrayToCsvConverter
                 Dim val = dataArray(i, j)
                 If val Is Nothing Then
                 Else
-                    Dim tstr As String = val.GetType.ToString
-                    If tstr = "System.String" Then
+                    Dim typeName As String = val.GetType.ToString
+                    If typeName = "System.String" Then
                         val = Chr(34) & CStr(val).Trim.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34)
-                    ElseIf tstr = "System.DateTime" AndAlso Not String.IsNullOrEmpty(DateTimeFormat) Then
+                    ElseIf typeName = "System.DateTime" AndAlso Not String.IsNullOrEmpty(DateTimeFormat) Then
                         Try
                             Dim valDate As Date = val
                             val = valDate.ToString(DateTimeFormat)
