@@ -376,8 +376,8 @@ Friend Class AuthDataOAuth1
             End If
         End Try
 
-        Using responseStream = New StreamReader(response.GetResponseStream())
-            Return responseStream.ReadToEnd()
+        Using reader = New StreamReader(response.GetResponseStream())
+            Return reader.ReadToEnd()
         End Using
     End Function
 
