@@ -322,16 +322,16 @@ Namespace SaveToDB
             Dim numCols As Integer, numRows As Integer
             Dim dataStartIdx As Integer
 
-            Dim arr0 As Object(,) = Transpose(arr, columns, formulaColumns, formatLoaded, isSameObject)
-            ' With dataStartIdx 0, the existing header is reused and arr0 holds data only, written
+            Dim transposedValues As Object(,) = Transpose(arr, columns, formulaColumns, formatLoaded, isSameObject)
+            ' With dataStartIdx 0, the existing header is reused and transposedValues holds data only, written
             ' from the row below the header. Example: table at row 5 with 10 data rows fills rows
-            ' 6-15. With 1, arr0 row 0 is the header, written at row 5, so 10 rows fill rows 5-14.
+            ' 6-15. With 1, transposedValues row 0 is the header, written at row 5, so 10 rows fill rows 5-14.
             dataStartIdx = If(isSameObject AndAlso formatLoaded, 0, 1)
 
             dataTableName = FindDataTableName(globalRange)
 
-            numCols = arr0.GetLength(1)
-            numRows = arr0.GetLength(0)
+            numCols = transposedValues.GetLength(1)
+            numRows = transposedValues.GetLength(0)
 
             eventsStatus = app.EnableEvents
             If (lo IsNot Nothing) Then
@@ -370,7 +370,7 @@ Namespace SaveToDB
             Try
                 'add the data in the range
                 intersectRange = app.Range(ws.Cells(globalRange.Row + 1 - dataStartIdx, globalRange.Column), ws.Cells(globalRange.Row + numRows - dataStartIdx, globalRange.Column + numCols - 1))
-                intersectRange.Value = arr0
+                intersectRange.Value = transposedValues
                 If lo Is Nothing Then
                     'add the listobject
                     lo = ws.ListObjects.Add(XlListObjectSourceType.xlSrcRange, intersectRange, , XlYesNoGuess.xlYes)
@@ -383,8 +383,8 @@ Namespace SaveToDB
                         colIdx += 1
                         ' Excel may alter header text when the table is added. A differing header
                         ' is set again with a leading apostrophe so it stays text.
-                        If lc.Name <> CStr(arr0(0, colIdx)) AndAlso Not CStr(arr0(0, colIdx)).StartsWith("'", StringComparison.Ordinal) Then
-                            lc.Name = "'" & CStr(arr0(0, colIdx))
+                        If lc.Name <> CStr(transposedValues(0, colIdx)) AndAlso Not CStr(transposedValues(0, colIdx)).StartsWith("'", StringComparison.Ordinal) Then
+                            lc.Name = "'" & CStr(transposedValues(0, colIdx))
                         End If
                     Next
                 End If
@@ -502,11 +502,11 @@ Namespace SaveToDB
 
             ' Output is transposed to rows by kept columns. Row 0 is the header only when
             ' dataStartIdx is 1. Kept columns with no data, such as formula columns, stay empty.
-            Dim arrr(countCol - 1 + dataStartIdx, orderedColsFound.Count - 1) As Object
+            Dim transposedValues(countCol - 1 + dataStartIdx, orderedColsFound.Count - 1) As Object
             Dim dicFoundColPos As New Dictionary(Of String, Integer)
             Dim newColumnCount As Integer = orderedColsFound.Count - 1
             For colIdx As Integer = 0 To newColumnCount
-                If dataStartIdx = 1 Then arrr(0, colIdx) = orderedColsFound(colIdx)
+                If dataStartIdx = 1 Then transposedValues(0, colIdx) = orderedColsFound(colIdx)
                 dicFoundColPos.Item(orderedColsFound(colIdx)) = colIdx
 
             Next
@@ -520,13 +520,13 @@ Namespace SaveToDB
                     For colIdx As Integer = 1 To countCol
                         Dim value As Object = GetCellValue(arr(rowIdx, colIdx))
                         If value IsNot Nothing Then
-                            arrr(colIdx - 1 + dataStartIdx, pos) = value
+                            transposedValues(colIdx - 1 + dataStartIdx, pos) = value
                         End If
                     Next
                 End If
             Next
 
-            Return arrr
+            Return transposedValues
         End Function
 
         Friend Shared Function GetCellValue(value As Object) As Object
@@ -578,7 +578,7 @@ Namespace SaveToDB
             Dim app As Application = lo.Application
             Dim rng As Range = lo.Range
             Dim depRange As Range = Nothing
-            Dim rng0 As Range
+            Dim commentedRange As Range
             Dim intersectRange As Range
 
             app.EnableEvents = False
@@ -610,18 +610,18 @@ Namespace SaveToDB
                 End If
             Next
             If dependentsRange Is Nothing Then Return Nothing
-            rng0 = Nothing
+            commentedRange = Nothing
             For Each cell As Range In dependentsRange
                 If app.Intersect(cell, rng) Is Nothing Then
-                    If rng0 Is Nothing Then
-                        rng0 = cell
+                    If commentedRange Is Nothing Then
+                        commentedRange = cell
                     Else
-                        rng0 = app.Union(rng0, cell)
+                        commentedRange = app.Union(commentedRange, cell)
                     End If
                     cell.Value = "'" & CStr(cell.Formula)
                 End If
             Next
-            Return rng0
+            Return commentedRange
         End Function
 
         Friend Shared Sub UncommentFormulas(commentedRange As Range)
