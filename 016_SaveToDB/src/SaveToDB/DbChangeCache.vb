@@ -679,17 +679,17 @@ Friend NotInheritable Class DbChangeCache
         Dim fieldNameColumns As New Dictionary(Of String, Integer)(StringComparer.CurrentCultureIgnoreCase)
         Dim rowData(,) As Object = headerRange.GetRangeValueArray()
         Dim trHeader As String = Nothing
-        Dim headerTranlations As IDictionary(Of String, String)
+        Dim headerTranslations As IDictionary(Of String, String)
         If sd Is Nothing Then
-            headerTranlations = New Dictionary(Of String, String)
+            headerTranslations = New Dictionary(Of String, String)
         Else
-            headerTranlations = sd.HeaderTranslations
+            headerTranslations = sd.HeaderTranslations
         End If
 
         For col As Integer = 1 To rowData.GetUpperBound(1)
             Dim fieldName As String = CStr(rowData(1, col))
             fieldNameColumns(fieldName) = col
-            If headerTranlations.TryGetValue(fieldName, trHeader) AndAlso Not String.IsNullOrEmpty(trHeader) AndAlso fieldName <> trHeader Then
+            If headerTranslations.TryGetValue(fieldName, trHeader) AndAlso Not String.IsNullOrEmpty(trHeader) AndAlso fieldName <> trHeader Then
                 fieldNameColumns(trHeader) = col
             End If
         Next col

@@ -4,7 +4,7 @@ Imports Microsoft.Office.Interop.Excel
 Namespace SaveToDB
 Friend NotInheritable Class DbClearRowNumber
 
-    Private Shared LastClearRowNumberRangeAdress As String = Nothing
+    Private Shared LastClearRowNumberRangeAddress As String = Nothing
 
     Private Sub New()
         ' no public constructor
@@ -34,8 +34,8 @@ Friend NotInheritable Class DbClearRowNumber
 
         ' A second call for the same range right after a renumber is ignored once and the marker
         ' is cleared, so the next change to that range is handled again.
-        If r.Address = LastClearRowNumberRangeAdress Then
-            LastClearRowNumberRangeAdress = Nothing
+        If r.Address = LastClearRowNumberRangeAddress Then
+            LastClearRowNumberRangeAddress = Nothing
             Exit Sub
         End If
 
@@ -78,7 +78,7 @@ Friend NotInheritable Class DbClearRowNumber
         If IsEnableEvents Then app.EnableEvents = IsEnableEvents
         If IsScreenUpdating Then app.ScreenUpdatingLogged("ClearRowNumber", IsScreenUpdating)
 
-        LastClearRowNumberRangeAdress = r.Address
+        LastClearRowNumberRangeAddress = r.Address
 
     End Sub
 

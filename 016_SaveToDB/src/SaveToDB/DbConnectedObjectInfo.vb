@@ -1002,8 +1002,8 @@ Namespace SaveToDB
                If _Fields.Count = 0 AndAlso Not AddInGlobal.AddInEnabled(Workbook) Then
                   ExtractFieldsFromCommandText()
                End If
-               For Each filed As DbFieldInfo In _Fields
-                  filed.ConnectionInfo = Me
+               For Each field As DbFieldInfo In _Fields
+                  field.ConnectionInfo = Me
                Next
                If ObjectType.IsDbTableOrView Then
                   ' The cached _CommandText is checked so that reading Fields does not trigger a
@@ -1028,9 +1028,9 @@ Namespace SaveToDB
          Dim selectedFieldNames As New List(Of String)
          DbSqlParser.ParseSelectFields(_CommandText, selectedFieldNames)
          If selectedFieldNames.Count = 0 Then
-            Dim parametes As New Dictionary(Of String, String)
-            DbSqlParser.ExtractQueryValues(_CommandText, parametes)
-            selectedFieldNames.AddRange(parametes.Keys)
+            Dim parameters As New Dictionary(Of String, String)
+            DbSqlParser.ExtractQueryValues(_CommandText, parameters)
+            selectedFieldNames.AddRange(parameters.Keys)
          End If
          Dim field As DbFieldInfo
          For Each name As String In selectedFieldNames
@@ -1067,8 +1067,8 @@ Namespace SaveToDB
                If _Parameters.Count = 0 AndAlso Not AddInGlobal.AddInEnabled(Workbook) Then
                   ExtractParametersFromCommandText()
                End If
-               For Each filedInfo As DbParameterInfo In _Parameters
-                  filedInfo.ConnectionInfo = Me
+               For Each parameterInfo As DbParameterInfo In _Parameters
+                  parameterInfo.ConnectionInfo = Me
                Next
             End If
             Return _Parameters

@@ -106,13 +106,13 @@ Namespace SaveToDB
                 Dim usedRange As Excel.Range = xlSh.UsedRange
                 ' Each cursor gets the next row below the used range. Example: a used range of
                 ' A1:A3 gives row 4.
-                Dim firstEmpyRoW As Int32 = CInt(IIf(usedRange Is Nothing, 1, usedRange.Row + usedRange.Rows.Count))
+                Dim firstEmptyRow As Int32 = CInt(IIf(usedRange Is Nothing, 1, usedRange.Row + usedRange.Rows.Count))
 
                 ' The "CursorRow_" prefix is what RemoveTableCursor and RemoveTableCursorByName
                 ' search for.
                 Dim namedCellName As String = String.Concat("CursorRow_", lo.Name)
                 Dim namedCellFormula As String = String.Concat("=", DataSheetName, "!$A$",
-                                                               firstEmpyRoW.ToString("D", CultureInfo.InvariantCulture))
+                                                               firstEmptyRow.ToString("D", CultureInfo.InvariantCulture))
 
                 ' Add the hidden row named cell.
                 ' This name is also used to format the cursor row.

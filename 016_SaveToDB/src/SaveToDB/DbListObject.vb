@@ -55,10 +55,10 @@ Partial Friend Class DbListObject
 
     Friend Shared Property DebugEvents As BooleanSwitch = New BooleanSwitch("DebugDbListObject", "Debug DbListObject")
     Friend Function DebugName() As String
-        Dim washeet As Excel.Worksheet = Me.Worksheet
+        Dim sheet As Excel.Worksheet = Me.Worksheet
         ' Needs a live worksheet. Reading the parent of a deleted table fails.
         Return String.Format(CultureInfo.InvariantCulture, "DbListObject({0}, {1}, {2})",
-            CType(washeet.Parent, Excel.Workbook).Name, washeet.Name, Me.Name)
+            CType(sheet.Parent, Excel.Workbook).Name, sheet.Name, Me.Name)
     End Function
 
     Friend Sub New(ByVal lo As Excel.ListObject, ByVal dbWorkbook As DbWorkbook)
@@ -88,12 +88,12 @@ Partial Friend Class DbListObject
     End Sub
 
     Private Sub CopyFromExcelListObject(ByVal lo As Excel.ListObject)
-        Dim washeet As Excel.Worksheet = CType(lo.Parent, Excel.Worksheet)
+        Dim sheet As Excel.Worksheet = CType(lo.Parent, Excel.Worksheet)
         Me.TableType = ExcelTableType.Table
         Me._ListObject = lo
-        Me._Workbook = CType(washeet.Parent, Excel.Workbook)
+        Me._Workbook = CType(sheet.Parent, Excel.Workbook)
         Me._LastListObjectName = lo.Name
-        Me._LastSheetName = washeet.Name
+        Me._LastSheetName = sheet.Name
         Me._LastAddress = lo.Range.Address(
             False, False, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing)
         Me.HasDatabaseQueryTableCurrent = Me.HasDatabaseQueryTable
@@ -106,13 +106,13 @@ Partial Friend Class DbListObject
     End Sub
 
     Private Sub CopyFromExcelPivotTable(ByVal pt As Excel.PivotTable)
-        Dim washeet As Excel.Worksheet = CType(pt.Parent, Excel.Worksheet)
+        Dim sheet As Excel.Worksheet = CType(pt.Parent, Excel.Worksheet)
         Me.TableType = ExcelTableType.PivotTable
         Me._PivotTable = pt
-        Me._Workbook = CType(washeet.Parent, Excel.Workbook)
+        Me._Workbook = CType(sheet.Parent, Excel.Workbook)
         Dim Range As Excel.Range = pt.TableRange1
         Me._LastListObjectName = pt.Name
-        Me._LastSheetName = washeet.Name
+        Me._LastSheetName = sheet.Name
         Me._LastAddress = Range.Address(
             False, False, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing)
         ' HasDatabaseQueryTable reads _PivotTable, so this must follow the assignment above.

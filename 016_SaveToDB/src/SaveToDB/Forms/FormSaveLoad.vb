@@ -260,9 +260,9 @@ Public Class FormSaveLoad
     End Sub
 
     Private Sub UpdateCancelStatus()
-        Dim sCacnceled As String = LocalizationManager.GetString("Canceled")
+        Dim sCanceled As String = LocalizationManager.GetString("Canceled")
         For Each dbListObjectInfo As DbListObjectInfo In TaskObjects
-            dbListObjectInfo.Status = sCacnceled
+            dbListObjectInfo.Status = sCanceled
         Next
         UpdateTableObjects()
     End Sub
