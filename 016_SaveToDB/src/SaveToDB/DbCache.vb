@@ -153,12 +153,12 @@ Namespace SaveToDB
                     server = CStr(v(i, 2))
                     database = CStr(v(i, 3))
                     command = CStr(v(i, 4))
-                    Dim thash As String = String.Format(CultureInfo.InvariantCulture, "{0} {1} {2}", sheet, server, database)
+                    Dim rowHash As String = String.Format(CultureInfo.InvariantCulture, "{0} {1} {2}", sheet, server, database)
 
                     ' The connection is looked up only when sheet, server or database differ from
                     ' the previous row.
-                    If hash <> thash Then
-                        hash = thash
+                    If hash <> rowHash Then
+                        hash = rowHash
                         db = Nothing
                         If AddInGlobal.WorksheetExists(wb, sheet) Then
                             ws_checked = CType(wb.Sheets(sheet), Excel.Worksheet)

@@ -1259,9 +1259,9 @@ Friend NotInheritable Class DbDataTable
     Dim xlBook As Workbook = CType(ws.Parent, Workbook)
     While ObjectsToReload.Count > 0
       Try
-        Dim xlsd As DbListObject = DbListObjects.GetDbListObjectByName(xlBook, ObjectsToReload(0))
-        If xlsd IsNot Nothing Then
-          ReloadQuery(xlsd, False, False)
+        Dim dlo As DbListObject = DbListObjects.GetDbListObjectByName(xlBook, ObjectsToReload(0))
+        If dlo IsNot Nothing Then
+          ReloadQuery(dlo, False, False)
         End If
       Finally
         ' Removing the head in Finally keeps the loop moving when a reload throws, so the queue

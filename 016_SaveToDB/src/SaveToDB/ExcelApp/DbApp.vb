@@ -1027,79 +1027,79 @@ Proc_exit:
 
             Dim r As Excel.Range = Application.ActiveCell
 
-            Dim dls As DbListObject = Nothing
+            Dim activeObject As DbListObject = Nothing
             If sheetDataInfo.Count > 0 Then
-                dls = DbListObjects.GetActiveDbListObject(wc)
+                activeObject = DbListObjects.GetActiveDbListObject(wc)
             End If
             ' Without an active database object, a table under the active cell or the sheet's only
             ' table still sets the merge and image flags. isActive stays False and no parameters
             ' or actions are added.
-            If dls Is Nothing Then
+            If activeObject Is Nothing Then
                 Dim lo As Excel.ListObject = r.ListObject
                 If lo Is Nothing AndAlso wc.ListObjectsCount = 1 Then
                     lo = wc.ListObjects(1)
                 End If
                 If lo IsNot Nothing Then
-                    dls = DbListObjects.GetDbListObject(lo)
-                    isMergeable = dls.IsMergeable
-                    isShowImages = dls.ShowTaskPanes
+                    activeObject = DbListObjects.GetDbListObject(lo)
+                    isMergeable = activeObject.IsMergeable
+                    isShowImages = activeObject.ShowTaskPanes
                     Exit Sub
                 End If
             End If
 
-            If dls Is Nothing Then
+            If activeObject Is Nothing Then
                 Exit Sub
             End If
 
-            name = dls.Name
+            name = activeObject.Name
             isActive = True
 
-            isPivotTable = dls.IsPivotTable
-            isRoutine = dls.ObjectType.IsParametersSupported
-            isEditable = dls.IsEditable
-            isShowImages = dls.ShowTaskPanes
+            isPivotTable = activeObject.IsPivotTable
+            isRoutine = activeObject.ObjectType.IsParametersSupported
+            isEditable = activeObject.IsEditable
+            isShowImages = activeObject.ShowTaskPanes
             If isPivotTable Then
                 isShowFilterNew = False
                 isShowFilterChanged = False
             Else
-                isShowFilterChanged = isEditable AndAlso Not dls.IsSavedByMerge
-                isShowFilterNew = ListObjectExtensions.HasRowNumbers(dls.ListObject)
+                isShowFilterChanged = isEditable AndAlso Not activeObject.IsSavedByMerge
+                isShowFilterNew = ListObjectExtensions.HasRowNumbers(activeObject.ListObject)
             End If
-            isMergeable = dls.IsMergeable
-            queryLocked = dls.QueryLocked OrElse dls.IsPivotTable
+            isMergeable = activeObject.IsMergeable
+            queryLocked = activeObject.QueryLocked OrElse activeObject.IsPivotTable
 
 #End Region
 
-            Dim coi As DbConnectedObjectInfo = dls.ConnectedObject
+            Dim connectedObject As DbConnectedObjectInfo = activeObject.ConnectedObject
 
             ' Complex selects get no parameters, actions or query list in the ribbon.
-            If coi.ObjectType.IsDbComplexSelect Then
+            If connectedObject.ObjectType.IsDbComplexSelect Then
                 Exit Sub
             End If
 
             ' Routines expose their input parameters that are not context parameters and are
             ' usable in WHERE. Other objects expose the fields that already have command values.
-            If coi.ObjectType.IsParametersSupported Then
+            If connectedObject.ObjectType.IsParametersSupported Then
                 Dim pr As DbRibbonParameterInfo
-                For Each prm As DbParameterInfo In coi.Parameters
+                For Each prm As DbParameterInfo In connectedObject.Parameters
                     If (Not prm.IsContextParameter) AndAlso
                         prm.IsInputParameter AndAlso
                         prm.DataTypeProperties.IsWhereSuitable Then
-                        pr = New DbRibbonParameterInfo(prm, coi.CommandRibbonValue(prm.Name))
+                        pr = New DbRibbonParameterInfo(prm, connectedObject.CommandRibbonValue(prm.Name))
                         parameters.Add(pr)
                     End If
                 Next prm
             Else
                 Dim pr As DbRibbonParameterInfo
-                For Each f As DbFieldInfo In coi.Fields
-                    If coi.CommandValues.ContainsKey(f.Name) Then
-                        pr = New DbRibbonParameterInfo(f, coi.CommandRibbonValue(f.Name))
+                For Each f As DbFieldInfo In connectedObject.Fields
+                    If connectedObject.CommandValues.ContainsKey(f.Name) Then
+                        pr = New DbRibbonParameterInfo(f, connectedObject.CommandRibbonValue(f.Name))
                         parameters.Add(pr)
                     End If
                 Next f
             End If
 
-            Dim handlers As IList(Of DbHandlerInfo) = DbHandlers.GetActionHandlers(dls, r)
+            Dim handlers As IList(Of DbHandlerInfo) = DbHandlers.GetActionHandlers(activeObject, r)
 
             If handlers IsNot Nothing AndAlso handlers.Count > 0 Then
                 For Each hi As DbHandlerInfo In handlers
@@ -1119,28 +1119,28 @@ Proc_exit:
                 Next hi
             End If
 
-            Dim queryObject As String = coi.QueryObject
+            Dim queryObject As String = connectedObject.QueryObject
             If String.IsNullOrEmpty(queryObject) Then
                 queryListKey = Nothing
                 Exit Sub
             End If
 
-            If dls.IsPivotTable Then
-                queryList.Add(New KeyValuePair(Of String, String)(queryObject, dls.TranslatedName))
+            If activeObject.IsPivotTable Then
+                queryList.Add(New KeyValuePair(Of String, String)(queryObject, activeObject.TranslatedName))
                 queryListItemIndex = queryList.Count - 1
                 queryListKey = queryObject
                 Exit Sub
             End If
 
             Dim dbObjectList As SortedList(Of String, DbObjectInfo) =
-                DbQueryList.GetObjectList(dls.Workbook, dls.Connection, dls.QueryList)
+                DbQueryList.GetObjectList(activeObject.Workbook, activeObject.Connection, activeObject.QueryList)
             ' -1 when the current query is not in the workbook's query list. The box then shows
             ' just this one entry.
             queryListItemIndex = dbObjectList.IndexOfKey(queryObject)
 
             If queryListItemIndex < 0 Then
                 ' раскрывающийся список запросов не содержит запроса для этой таблицы
-                queryList.Add(New KeyValuePair(Of String, String)(queryObject, dls.TranslatedName))
+                queryList.Add(New KeyValuePair(Of String, String)(queryObject, activeObject.TranslatedName))
                 queryListItemIndex = queryList.Count - 1
                 queryListKey = queryObject
                 Exit Sub
@@ -1148,7 +1148,7 @@ Proc_exit:
 
             ' проверяем, не изменился ли формат раскрывающегося списка запросов
             Dim keyNew As String = String.Format(CultureInfo.InvariantCulture, "{0} {1} {2} {3}",
-                dls.Workbook.Name, dls.Connection.ServerKey, dls.Connection.DatabaseKey, dls.QueryList)
+                activeObject.Workbook.Name, activeObject.Connection.ServerKey, activeObject.Connection.DatabaseKey, activeObject.QueryList)
 
             If String.Equals(queryListKey, keyNew, StringComparison.OrdinalIgnoreCase) Then
                 ' if formatting was not changed
@@ -1156,25 +1156,25 @@ Proc_exit:
             End If
 
             queryListKey = keyNew
-            Dim set1Query As HashSet(Of String) = New HashSet(Of String)
+            Dim usedNames As HashSet(Of String) = New HashSet(Of String)
 
-            For Each kvpDO As KeyValuePair(Of String, DbObjectInfo) In dbObjectList
-                Dim queryObjectI As String = kvpDO.Key
-                Dim o As DbObjectInfo = kvpDO.Value
+            For Each kvp As KeyValuePair(Of String, DbObjectInfo) In dbObjectList
+                Dim objectKey As String = kvp.Key
+                Dim o As DbObjectInfo = kvp.Value
                 ' Entries are deduplicated by translated name. A later object with the same
                 ' translated name is listed under its raw key instead, and is dropped if that key
                 ' was already used as a display text.
-                If Not set1Query.Contains(o.TranslatedName) Then
+                If Not usedNames.Contains(o.TranslatedName) Then
                     ' add table name which is not added before
-                    set1Query.Add(o.TranslatedName)
-                    queryList.Add(New KeyValuePair(Of String, String)(queryObjectI, o.TranslatedName))
-                ElseIf Not set1Query.Contains(queryObjectI) Then
+                    usedNames.Add(o.TranslatedName)
+                    queryList.Add(New KeyValuePair(Of String, String)(objectKey, o.TranslatedName))
+                ElseIf Not usedNames.Contains(objectKey) Then
                     ' add query name which is not added before
-                    set1Query.Add(queryObjectI)
-                    queryList.Add(New KeyValuePair(Of String, String)(queryObjectI, queryObjectI))
+                    usedNames.Add(objectKey)
+                    queryList.Add(New KeyValuePair(Of String, String)(objectKey, objectKey))
                 End If
                 o = Nothing
-            Next kvpDO
+            Next kvp
 
         End Sub
 

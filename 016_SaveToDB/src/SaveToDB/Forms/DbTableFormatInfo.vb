@@ -245,13 +245,13 @@ Namespace SaveToDB.Forms
         Private Shared Sub LoadObjectSaveKeys(wb As Workbook, list As IList(Of String))
             If Not AddInGlobal.AddInEnabled(wb) Then Exit Sub
 
-            Dim list2 As List(Of String) = WorkbookAsDB.GetListNameList(wb, "SaveToDB_Data", "Column Properties of object [")
+            Dim names As List(Of String) = WorkbookAsDB.GetListNameList(wb, "SaveToDB_Data", "Column Properties of object [")
             Dim fragment As String
             Dim objectSaveKey As String
-            For i = 0 To list2.Count - 1
+            For i = 0 To names.Count - 1
                 ' Names look like "Column Properties of object [Orders]". The last character is
                 ' dropped and the text after the first "[" is kept, giving "Orders".
-                fragment = list2(i).Substring(0, list2(i).Length - 1)
+                fragment = names(i).Substring(0, names(i).Length - 1)
                 objectSaveKey = fragment.Substring(fragment.IndexOf("["c) + 1)
                 If String.IsNullOrEmpty(objectSaveKey) Then Continue For
 
@@ -305,10 +305,10 @@ Namespace SaveToDB.Forms
                 If Not DbLoader.LoadObjectsWithTableFormats(conn, objectList) Then
                     DbLoader.ShowLastMessage()
                 End If
-                Dim key2 As String = conn.ServerDatabaseKey
+                Dim connectionKey As String = conn.ServerDatabaseKey
                 For i = 0 To objectList.Count - 1
-                    Dim arg As String = key2 & "." & objectList(i)
-                    formatInDB.Add(arg)
+                    Dim formatKey As String = connectionKey & "." & objectList(i)
+                    formatInDB.Add(formatKey)
                 Next
 
             Next
@@ -338,25 +338,25 @@ Namespace SaveToDB.Forms
 
                 If String.IsNullOrEmpty(objectSaveKey3) Then Continue For
 
-                Dim fok As String = Nothing
+                Dim serverKey As String = Nothing
                 ' Save keys with no known object get an empty server key, so their composite key
                 ' starts with a dot.
-                If Not objectServerDatabaseKeys.TryGetValue(objectSaveKey, fok) Then
-                    fok = String.Empty
+                If Not objectServerDatabaseKeys.TryGetValue(objectSaveKey, serverKey) Then
+                    serverKey = String.Empty
                 End If
-                objectSaveKey2 = fok & "."c & objectSaveKey
+                objectSaveKey2 = serverKey & "."c & objectSaveKey
                 exists.Add(objectSaveKey2)
-                Dim fi2 As DbTableFormatInfo = Nothing
-                If Not formatInfos.TryGetValue(objectSaveKey2, fi2) Then
+                Dim formatInfo As DbTableFormatInfo = Nothing
+                If Not formatInfos.TryGetValue(objectSaveKey2, formatInfo) Then
                     ' A layout stored only in the workbook gets an item without a table, so the
                     ' sheet actions exit early for it.
-                    fi2 = New DbTableFormatInfo(wb) With {
+                    formatInfo = New DbTableFormatInfo(wb) With {
                         .ObjectSaveKey = objectSaveKey,
-                        .ServerDatabaseKey = fok}
-                    tableFormatInfoList.Add(fi2)
-                    formatInfos(objectSaveKey2) = fi2
+                        .ServerDatabaseKey = serverKey}
+                    tableFormatInfoList.Add(formatInfo)
+                    formatInfos(objectSaveKey2) = formatInfo
                 End If
-                With fi2
+                With formatInfo
                     .SavedInWB = True
                     .SavedInDB = formatInDB.Contains(objectSaveKey2)
                 End With
@@ -365,9 +365,9 @@ Namespace SaveToDB.Forms
             Dim objectSaveKey4 As String
             ' This sets the flags for items with no layout in the workbook. It also covers tables
             ' whose key the map above no longer points to.
-            For Each fi3 As DbTableFormatInfo In tableFormatInfoList
-                If Not fi3.SavedInWB Then
-                    With fi3
+            For Each formatInfo As DbTableFormatInfo In tableFormatInfoList
+                If Not formatInfo.SavedInWB Then
+                    With formatInfo
                         objectSaveKey4 = .ServerDatabaseKey & "."c & .ObjectSaveKey
                         .SavedInWB = exists.Contains(objectSaveKey4)
                         .SavedInDB = formatInDB.Contains(objectSaveKey4)
