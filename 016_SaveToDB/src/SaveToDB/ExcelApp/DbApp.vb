@@ -1312,8 +1312,8 @@ Proc_exit:
             ' Any other tool text does nothing, and the result is always False.
             If tool.StartsWith("cmd ", StringComparison.OrdinalIgnoreCase) Then
                 ' run cmd window
-                Dim asmu As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
-                Dim startPath As String = Path.GetDirectoryName(asmu.LocalPath)
+                Dim assemblyUri As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
+                Dim startPath As String = Path.GetDirectoryName(assemblyUri.LocalPath)
                 Dim message As String = Nothing
                 If Not ExecuteHelper.ExecuteCmd(tool, startPath, message) Then
                     MsgBox(tool & vbCr & vbCr & message, MsgBoxStyle.Exclamation)
@@ -1322,8 +1322,8 @@ Proc_exit:
                 tool.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) OrElse
                 tool.IndexOf(".exe ", StringComparison.OrdinalIgnoreCase) > 0 Then
                 ' run exe files
-                Dim asmu As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
-                Dim startPath As String = Path.GetDirectoryName(asmu.LocalPath)
+                Dim assemblyUri As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
+                Dim startPath As String = Path.GetDirectoryName(assemblyUri.LocalPath)
                 Dim message As String = Nothing
                 If Not ExecuteHelper.StartProcess(tool, startPath, message) Then
                     MsgBox(tool & vbCr & vbCr & message, MsgBoxStyle.Exclamation)
@@ -1331,8 +1331,8 @@ Proc_exit:
             ElseIf tool.EndsWith(".chm", StringComparison.OrdinalIgnoreCase) Then
                 'run help
 
-                Dim asmu As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
-                Dim startPath As String = Path.GetDirectoryName(asmu.LocalPath)
+                Dim assemblyUri As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
+                Dim startPath As String = Path.GetDirectoryName(assemblyUri.LocalPath)
                 Dim filePath = AppHelp.FindHelpFile(startPath, tool, LocalizationManager.CultureInfo)
                 If String.IsNullOrEmpty(filePath) Then
                     MsgBox(GetString("File {0} does not exist", tool),
@@ -1473,8 +1473,8 @@ Proc_exit:
                 fileName = fileName.Substring(1)
             End If
             ' CodeBase is a URI; LocalPath turns it into a file-system path to the add-in folder.
-            Dim asmu As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
-            Dim startPath As String = Path.GetDirectoryName(asmu.LocalPath)
+            Dim assemblyUri As Uri = New Uri(Assembly.GetExecutingAssembly.CodeBase)
+            Dim startPath As String = Path.GetDirectoryName(assemblyUri.LocalPath)
             Dim languageSupported As String = Path.GetDirectoryName(Path.Combine(startPath, fileName))
             Dim fileTitle As String = Path.GetFileNameWithoutExtension(fileName)
             ' Any title ending in "en" is treated as carrying a language suffix and loses its last
@@ -1531,8 +1531,8 @@ Proc_exit:
             Dim r As Excel.Range = Application.ActiveCell
             Dim wc As ListObjectContext
             Dim dlo As DbListObject
-            Dim lor As Excel.ListObject = r.ListObject
-            If lor IsNot Nothing Then
+            Dim lo As Excel.ListObject = r.ListObject
+            If lo IsNot Nothing Then
                 wc = New ListObjectContext(Application.ActiveCell)
                 dlo = wc.DbListObject
             Else
@@ -1558,7 +1558,7 @@ Proc_exit:
                     End If
                 Next h
 
-                If lor IsNot Nothing Then
+                If lo IsNot Nothing Then
                     ShowPictures(wc)
                     DbHandlers.SelectionChange(wc, True)
                 End If
@@ -1650,7 +1650,7 @@ Proc_exit:
                 End If
             End While
             Dim dlo As DbListObject = DbListObjects.GetDbListObject(lo)
-            Dim hd As IDictionary(Of String, String) = dlo.HeaderTranslations
+            Dim headerTranslations As IDictionary(Of String, String) = dlo.HeaderTranslations
             Dim cursorRow As Integer = dlo.CursorRow
             ' Values are taken from the cursor row; with no cursor yet, row 1 becomes the cursor.
             If cursorRow < 1 Then
@@ -1687,7 +1687,7 @@ Proc_exit:
                     Continue For
                 End If
                 Dim translatedName As String = Nothing
-                If Not hd.TryGetValue(lc.Name, translatedName) Then
+                If Not headerTranslations.TryGetValue(lc.Name, translatedName) Then
                     translatedName = lc.Name
                 End If
                 translatedName = translatedName.Replace(" ", "")
