@@ -563,8 +563,8 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
         ' A Nothing result is not cached, so the next read tries again.
         If Me.ConnectionInfo Is Nothing Then Return Nothing
         If Not _IsField AndAlso String.IsNullOrEmpty(ValueQueryName) Then Return Nothing
-        Dim voi As New DbConnectedObjectInfo(Me.ConnectionInfo.DbWorkbook)
-        With voi
+        Dim valueQueryObject As New DbConnectedObjectInfo(Me.ConnectionInfo.DbWorkbook)
+        With valueQueryObject
             .ValueQueryField = Me
             .Connection.ExcelConnectionString = Me.ConnectionInfo.Connection.ExcelConnectionString
             If Not String.IsNullOrEmpty(ValueQueryName) Then
@@ -581,7 +581,7 @@ Friend Class DbFieldBaseInfo : Implements IDbQueryBuilderField, IDbFieldBaseInfo
             .AutoLoad = True
         End With
 
-        Return voi
+        Return valueQueryObject
     End Function
 
     ''' <summary>

@@ -129,10 +129,10 @@ Friend NotInheritable Class DbLoader
 
     Friend Shared Function LoadFieldValues(ByVal ci As DbConnectedObjectInfo, ByVal field As DbFieldBaseInfo, ByVal force As Boolean) As Boolean
         If Not force AndAlso field.HasValues() Then Return True
-        Dim vqo As DbConnectedObjectInfo = field.ValueQueryConnectedObject
-        If vqo Is Nothing Then Return True
+        Dim valueQueryObject As DbConnectedObjectInfo = field.ValueQueryConnectedObject
+        If valueQueryObject Is Nothing Then Return True
         field.PrepareValueQueryCommandText()
-        Return GetLoader(vqo).LoadFieldValues(field, vqo.CommandText)
+        Return GetLoader(valueQueryObject).LoadFieldValues(field, valueQueryObject.CommandText)
     End Function
 
     Friend Shared Function LoadDataToArray(ByVal ci As DbConnectedObjectInfo, ByRef values As Object(,)) As Boolean

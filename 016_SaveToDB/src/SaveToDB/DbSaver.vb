@@ -272,31 +272,31 @@ Friend NotInheritable Class DbSaver
         Dim sheet As Excel.Worksheet = CType(connectionInfo.Workbook.Sheets("SaveToDB_Data"), Excel.Worksheet)
         Dim app As Excel.Application = sheet.Application
         Dim col As Excel.Range = CType(sheet.Columns(1), Excel.Range)
-        Dim fnd As Excel.Range, lastRow As Integer, content As String
+        Dim foundCell As Excel.Range, lastRow As Integer, content As String
         ' Events stay off while key cells are rewritten, so the add-in's own sheet handlers do not
         ' react to these edits. The Finally block turns them back on, even when the loop ends
         ' early through Exit Sub.
         app.EnableEvents = False
         Try
-            fnd = col.Find(objectKey, col.Cells(1), Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlPart, Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False, , False)
+            foundCell = col.Find(objectKey, col.Cells(1), Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlPart, Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False, , False)
             lastRow = 0
 
-            Do While fnd IsNot Nothing
+            Do While foundCell IsNot Nothing
                 ' FindNext wraps around to the first match after the last one. A match at or above
                 ' the previous row means the whole column has been visited, which ends the loop.
-                If fnd.Row <= lastRow Then Exit Sub
-                lastRow = fnd.Row
-                content = CStr(fnd.Value)
+                If foundCell.Row <= lastRow Then Exit Sub
+                lastRow = foundCell.Row
+                content = CStr(foundCell.Value)
 
                 ' Only keys that also name the old server are rewritten. For example "Event
                 ' handlers of object [DB1.X] on server [S1]" becomes "Event handlers of object
                 ' [DB2.X] on server [S2]".
                 If InStr(content, serverKey, CompareMethod.Text) > 0 Then
-                    fnd.Value = content.Replace(serverKey, newServerKey).Replace(objectKey, newObjectKey)
+                    foundCell.Value = content.Replace(serverKey, newServerKey).Replace(objectKey, newObjectKey)
                 End If
 
                 'Looking for next:
-                fnd = col.FindNext(fnd)
+                foundCell = col.FindNext(foundCell)
             Loop
         Finally
             app.EnableEvents = True

@@ -482,18 +482,18 @@ Friend NotInheritable Class DbTableFormat
                   dataRange.Select()
                   ' The relative address lets the rule shift row by row. A rule written for C6 is
                   ' checked against C7 in the next row.
-                  Dim r1 = DirectCast(dataRange.Cells(1, 1), Excel.Range).Address(False, False)
-                  Dim txt = String.Format(CultureInfo.InvariantCulture, "=ISBLANK({0})", r1)
-                  Dim fmc As Excel.FormatCondition
+                  Dim firstCellAddress = DirectCast(dataRange.Cells(1, 1), Excel.Range).Address(False, False)
+                  Dim txt = String.Format(CultureInfo.InvariantCulture, "=ISBLANK({0})", firstCellAddress)
+                  Dim blankCondition As Excel.FormatCondition
                   Try
-                     fmc = DirectCast(dataRange.FormatConditions.Add(Excel.XlFormatConditionType.xlExpression,
+                     blankCondition = DirectCast(dataRange.FormatConditions.Add(Excel.XlFormatConditionType.xlExpression,
                                  Formula1:=txt), Excel.FormatCondition)
-                     With fmc.Interior
+                     With blankCondition.Interior
                         .Color = 65535
                      End With
                      ' Later conditional formats still apply to a blank cell after this one
                      ' matches.
-                     fmc.StopIfTrue = False
+                     blankCondition.StopIfTrue = False
                   Catch ex As System.Runtime.InteropServices.COMException
                      ' Ignore errors due to full table
                   End Try

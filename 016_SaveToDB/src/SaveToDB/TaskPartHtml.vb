@@ -90,10 +90,10 @@ Public Class TaskPartHtml
                 End If
                 If Not String.IsNullOrEmpty(f) Then
                     Try
-                        Dim furi = New Uri(f).ToString
+                        Dim fileUri = New Uri(f).ToString
                         ' Replace rewrites every occurrence of the href text, not only the one
                         ' inside the processing instruction.
-                        value = value.Replace(hr, furi)
+                        value = value.Replace(hr, fileUri)
                     Catch ex As Exception
                     End Try
                 End If

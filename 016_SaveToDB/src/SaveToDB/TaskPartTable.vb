@@ -302,7 +302,7 @@ Public Class TaskPartTable
 
         IgnoreColumnWidthChanged = True
 
-        Dim aszm As DataGridViewAutoSizeColumnsMode = Table.AutoSizeColumnsMode
+        Dim savedSizeMode As DataGridViewAutoSizeColumnsMode = Table.AutoSizeColumnsMode
         ' Fill mode sizes columns by FillWeight. Autosizing is switched off while the saved widths
         ' are applied as weights, then the previous mode is restored.
         Table.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
@@ -327,7 +327,7 @@ Public Class TaskPartTable
 
         RestoreTransposedColumns()
 
-        Table.AutoSizeColumnsMode = aszm
+        Table.AutoSizeColumnsMode = savedSizeMode
 
         IgnoreColumnWidthChanged = False
     End Sub
