@@ -188,8 +188,7 @@ Namespace SaveToDB
             For Each lo As DbListObject In DbListObjects.GetListObjects(ws)
                 ' Matching ignores case, and the first matching table on the sheet wins.
                 If String.Equals(server, lo.Connection.Server, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(database, lo.Connection.Database, StringComparison.OrdinalIgnoreCase) Then
-                    Dim connection As DbObjectConnection = New DbObjectConnection(wb.Path) With {.ExcelConnectionString = lo.Connection.ExcelConnectionString}
-                    Return connection
+                    Return New DbObjectConnection(wb.Path) With {.ExcelConnectionString = lo.Connection.ExcelConnectionString}
                 End If
             Next
             Return Nothing

@@ -666,8 +666,7 @@ Friend NotInheritable Class dbPivotTable
         ' unformatted.
         If rng Is Nothing Then Return "General"
         rng = CType(rng.Cells(1), Range)
-        Dim numberFormat As String = CStr(rng.NumberFormat)
-        Return numberFormat
+        Return CStr(rng.NumberFormat)
     End Function
 
     ''' <summary>
