@@ -134,16 +134,16 @@ Friend NotInheritable Class DbTableFormat
       End If
 
       ' Save views
-      Const tv As String = "TableViews_Data"
+      Const viewsSheetName As String = "TableViews_Data"
       Dim hasNodes As Boolean = False
       For Each prefix In {"query:", "pivotquery:"}
-         Dim tvLoc As String = If(prefix = "pivotquery:", "table/pivotviews", "table/views")
-         Dim nodes = domDoc.SelectSingleNode(tvLoc)
+         Dim viewsPath As String = If(prefix = "pivotquery:", "table/pivotviews", "table/views")
+         Dim nodes = domDoc.SelectSingleNode(viewsPath)
          If nodes Is Nothing Then Continue For
 
          hasNodes = True
 
-         WorkbookAsDB.InsertSheet(wb, tv)
+         WorkbookAsDB.InsertSheet(wb, viewsSheetName)
          ' Holds one row per view node. Only column 0 is filled; it receives the view names.
          Dim data(nodes.ChildNodes.Count - 1, 1) As Object
          For i = 0 To nodes.ChildNodes.Count - 1
@@ -153,10 +153,10 @@ Friend NotInheritable Class DbTableFormat
             Dim nodeName = node.Attributes("name").Value
             data(i, 0) = nodeName
             sheetSaveKey = prefix & objectSaveKey & " - " & nodeName
-            ExcelTableFormat.SaveFormatXML(wb, tv, sheetSaveKey, node)
+            ExcelTableFormat.SaveFormatXML(wb, viewsSheetName, sheetSaveKey, node)
          Next
          sheetSaveKey = prefix & objectSaveKey
-         WorkbookAsDB.SaveArray(wb, tv,
+         WorkbookAsDB.SaveArray(wb, viewsSheetName,
                                 String.Format(CultureInfo.InvariantCulture, "Views of [{0}]", sheetSaveKey),
                                 data)
 
@@ -164,7 +164,7 @@ Friend NotInheritable Class DbTableFormat
          If String.Equals(prefix, "pivotquery:", StringComparison.Ordinal) Then Continue For
          Dim rowCount As Integer = 0
          Dim nameExists = False
-         Dim names = WorkbookAsDB.LoadArray(wb, tv, "Queries", 2)
+         Dim names = WorkbookAsDB.LoadArray(wb, viewsSheetName, "Queries", 2)
          If names IsNot Nothing Then
             ' Adds one spare row so objectSaveKey can be appended when missing. Example: names
             ' with upper bound 3 gives rows 0..4, rows 0..2 are copied, and the new key goes into
@@ -190,7 +190,7 @@ Friend NotInheritable Class DbTableFormat
          End If
          ' rowCount limits the write to the filled rows, leaving the spare row unused when the
          ' name already existed.
-         WorkbookAsDB.SaveArray(wb, tv, "Queries", data, rowCount)
+         WorkbookAsDB.SaveArray(wb, viewsSheetName, "Queries", data, rowCount)
       Next
 
       ' The workbook is reloaded only when the XML contained some view section.

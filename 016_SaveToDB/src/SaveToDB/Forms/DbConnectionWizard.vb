@@ -346,7 +346,7 @@ Public NotInheritable Class DbConnectionWizard
                 End If
 
                 'check a column at left of data columns
-                Dim lo1 As Excel.ListObject = lo
+                Dim sourceListObject As Excel.ListObject = lo
                 Dim cell As Excel.Range = CType(lo.Range.Cells(1, 1), Excel.Range)
                 ' The new table starts one column further left when the source table has no
                 ' row-number column and does not begin in column A. Example: a source table at C3
@@ -367,7 +367,7 @@ Public NotInheritable Class DbConnectionWizard
                         app.ScreenUpdatingLogged("RunConnectionWizard", False)
                     End If
                     Try
-                        PublishTable.FormatNewListObject(lo1, lo, sd.QueryObject, columnInfoList)
+                        PublishTable.FormatNewListObject(sourceListObject, lo, sd.QueryObject, columnInfoList)
                     Finally
                         app.ScreenUpdatingLogged("RunConnectionWizard", screenState)
                     End Try
@@ -627,9 +627,9 @@ Public NotInheritable Class DbConnectionWizard
                 address = address.Substring(address.IndexOf("!"c) + 1)
                 If Not AddInGlobal.WorksheetExists(wb, wsName) Then
                     Try
-                        Dim ws1 As Excel.Worksheet = CType(wb.Worksheets.Add(, ws, , ), Excel.Worksheet)
+                        Dim newSheet As Excel.Worksheet = CType(wb.Worksheets.Add(, ws, , ), Excel.Worksheet)
                         Try
-                            ws1.Name = wsName
+                            newSheet.Name = wsName
                         Catch cex As System.Runtime.InteropServices.COMException
                             MsgBox(LocalizationManager.GetString("A sheet renaming to {0} is failed.\r\n" & _
                                                                  "Change a sheet name.", wsName), MsgBoxStyle.Exclamation)
