@@ -169,9 +169,9 @@ Namespace SaveToDB
                 Dim cacheIdx As Integer = pt.CacheIndex
                 Dim cacheIdxCount As Integer = 0
                 'Check if it is the only Pivot Table using this connection
-                For Each ws0 As Worksheet In CType(ws.Parent, Workbook).Sheets
-                    For Each pt0 As PivotTable In ws0.PivotTables
-                        If pt0.CacheIndex = cacheIdx Then
+                For Each sheet As Worksheet In CType(ws.Parent, Workbook).Sheets
+                    For Each sheetPivotTable As PivotTable In sheet.PivotTables
+                        If sheetPivotTable.CacheIndex = cacheIdx Then
                             cacheIdxCount += 1
                             If cacheIdxCount > 1 Then Exit For '...already found more user connections
                         End If
@@ -214,11 +214,11 @@ Namespace SaveToDB
                     'Set in a temporal sheet and then move the Range of the Pivot Table
                     Dim app As Application = ws.Application
                     Dim alertsStatus As Boolean = app.DisplayAlerts
-                    Dim ws0 As Worksheet = Nothing
+                    Dim tempSheet As Worksheet = Nothing
                     Try
                         app.EnableEvents = False
-                        ws0 = wb.Sheets.Add() 'create temp sheet
-                        ptCache.CreatePivotTable(ws0.Cells(1, 1), ptName, False)
+                        tempSheet = wb.Sheets.Add() 'create temp sheet
+                        ptCache.CreatePivotTable(tempSheet.Cells(1, 1), ptName, False)
                         ' A new cache only gets an index once a pivot table uses it. The temporary
                         ' pivot table provides that, the existing pivot table is rebound, and the
                         ' temp sheet is removed.
@@ -227,7 +227,7 @@ Namespace SaveToDB
                         ' DisplayAlerts is switched off only while the sheet is deleted, so no
                         ' confirmation prompt appears.
                         If alertsStatus Then app.DisplayAlerts = False
-                        If ws0 IsNot Nothing Then ws0.Delete()
+                        If tempSheet IsNot Nothing Then tempSheet.Delete()
                         If alertsStatus Then app.DisplayAlerts = True
                         app.EnableEvents = True
                     End Try

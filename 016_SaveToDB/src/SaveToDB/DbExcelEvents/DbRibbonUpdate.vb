@@ -318,17 +318,17 @@ Namespace SaveToDB.DbExcelEvents
                     Exit Sub
                 End If
             Else
-                Dim do_listobj As Microsoft.Office.Interop.Excel.ListObject = Nothing
+                Dim lo As Microsoft.Office.Interop.Excel.ListObject = Nothing
                 Dim pt As Microsoft.Office.Interop.Excel.PivotTable = Nothing
-                Dim do_objname As String = Nothing
-                Dim pt_objname As String = Nothing
+                Dim loName As String = Nothing
+                Dim ptName As String = Nothing
                 If wc.ListObjectsCount > 0 Then
-                    do_listobj = target.ListObject
+                    lo = target.ListObject
                 End If
-                If Not do_listobj Is Nothing Then
-                    do_objname = do_listobj.Name
+                If Not lo Is Nothing Then
+                    loName = lo.Name
                 End If
-                If Not do_listobj Is Nothing AndAlso do_objname = LastListObjectName Then
+                If Not lo Is Nothing AndAlso loName = LastListObjectName Then
                     If Not DbRibbonUpdate.MyRibbon.ButtonPublishToDB.Enabled Then
                         DbRibbonUpdate.ChangeState(DbRibbonUpdate.RibbonState.ListObjectIsActive, True)
                         Exit Sub
@@ -338,15 +338,15 @@ Namespace SaveToDB.DbExcelEvents
                         pt = wc.GetPivotTable(target)
                     End If
                     If Not pt Is Nothing Then
-                        pt_objname = pt.Name
+                        ptName = pt.Name
                     End If
-                    If Not pt Is Nothing AndAlso pt_objname = LastListObjectName Then
+                    If Not pt Is Nothing AndAlso ptName = LastListObjectName Then
                         If DbRibbonUpdate.MyRibbon.ButtonPublishToDB.Enabled Then
                             DbRibbonUpdate.ChangeState(DbRibbonUpdate.RibbonState.PivotTableIsActive, True)
                             Exit Sub
                         End If
                     Else
-                        If do_listobj Is Nothing AndAlso pt Is Nothing Then
+                        If lo Is Nothing AndAlso pt Is Nothing Then
 
                             If IsDbRibbonOff Then
                                 Exit Sub
@@ -381,9 +381,9 @@ Namespace SaveToDB.DbExcelEvents
                             ' both a table and a pivot table, the pivot name wins.
                             DbRibbonUpdate.UpdateRibbon(ws, wc)
                             If Not pt Is Nothing Then
-                                DbRibbonUpdate.LastListObjectName = pt_objname
+                                DbRibbonUpdate.LastListObjectName = ptName
                             Else
-                                DbRibbonUpdate.LastListObjectName = do_objname
+                                DbRibbonUpdate.LastListObjectName = loName
                             End If
                             Exit Sub
                         End If
