@@ -56,13 +56,13 @@ Namespace SaveToDB
             Dim command As String
             Dim database As String
             Dim server As String
-            Dim wsd As Excel.Worksheet = CType(CType(ws.Parent, Excel.Workbook).Worksheets("SaveToDB_SQLDebug"), Excel.Worksheet)
+            Dim debugSheet As Excel.Worksheet = CType(CType(ws.Parent, Excel.Workbook).Worksheets("SaveToDB_SQLDebug"), Excel.Worksheet)
 
             Dim firstRow As Integer = 3
-            If wsd.UsedRange IsNot Nothing Then
+            If debugSheet.UsedRange IsNot Nothing Then
                 ' New commands go below the used rows. If rows 1 to 10 are used, writing starts at
                 ' row 11.
-                firstRow = wsd.UsedRange.Rows.Count + 1
+                firstRow = debugSheet.UsedRange.Rows.Count + 1
             End If
 
             Dim sheet As String = ws.Name
@@ -92,15 +92,15 @@ Namespace SaveToDB
             Try
                 ' The range spans only the index non-empty commands, so unused trailing rows of
                 ' the array are never written.
-                With wsd.Range(wsd.Cells(firstRow, 1), wsd.Cells(firstRow + index - 1, 4))
+                With debugSheet.Range(debugSheet.Cells(firstRow, 1), debugSheet.Cells(firstRow + index - 1, 4))
                     .Value = values
                     .Rows.VerticalAlignment = Excel.XlVAlign.xlVAlignTop
                     .Columns(4).WrapText = True
                 End With
 
-                wsd.Columns(1).AutoFit()
-                wsd.Columns(2).AutoFit()
-                wsd.Columns(3).AutoFit()
+                debugSheet.Columns(1).AutoFit()
+                debugSheet.Columns(2).AutoFit()
+                debugSheet.Columns(3).AutoFit()
 
             Finally
                 app.EnableEvents = True

@@ -123,7 +123,7 @@ Friend NotInheritable Class DbSaveAs
             ' rest are Key=Value pairs.
             Dim s As String() = fileName.Trim().Split(";"c)
             Dim i As Integer
-            Dim ss As String()
+            Dim keyValue As String()
             Dim number As Integer
 
             fileName = s(0)
@@ -136,27 +136,27 @@ Friend NotInheritable Class DbSaveAs
                 ' ignored.
                 If s(i) IsNot Nothing AndAlso s(i).IndexOf("="c) > 0 Then
                     ' The split is limited to two parts, so a value may itself contain "=".
-                    ss = s(i).Split(New Char() {"="c}, 2)
-                    Select Case ss(0).ToUpperInvariant()
+                    keyValue = s(i).Split(New Char() {"="c}, 2)
+                    Select Case keyValue(0).ToUpperInvariant()
                         Case "CODEPAGE"
                             ' An unparsable code page keeps the value already held by the format.
-                            If Integer.TryParse(ss(1), number) Then
+                            If Integer.TryParse(keyValue(1), number) Then
                                 format.CodePage = number
                             End If
                         Case "FORMAT"
                             ' The type is stored upper-cased so callers can compare it with "CSV"
                             ' and "INSERT" exactly.
-                            format.ExportType = ss(1).ToUpperInvariant()
+                            format.ExportType = keyValue(1).ToUpperInvariant()
                         Case "SEPARATOR"
                             ' A ";" separator is written as "Separator=;". Splitting on ";" then
                             ' leaves an empty value here, which the CSV default below turns back
                             ' into ";".
-                            format.Separator = ss(1)
+                            format.Separator = keyValue(1)
                         Case "SERVER"
                             ' The name is matched exactly against the enum names, so "2" or a
                             ' differently cased name is ignored.
-                            If [Enum].IsDefined(GetType(DbServerType), ss(1)) Then
-                                format.ServerType = CType([Enum].Parse(GetType(DbServerType), ss(1)), DbServerType)
+                            If [Enum].IsDefined(GetType(DbServerType), keyValue(1)) Then
+                                format.ServerType = CType([Enum].Parse(GetType(DbServerType), keyValue(1)), DbServerType)
                             End If
                     End Select
                 End If

@@ -218,8 +218,8 @@ Friend NotInheritable Class dbPivotTable
     End Function
 
     Friend Shared Function CleanPivotItems(ByVal ws As Worksheet) As Boolean
-        Dim wsp As PivotTables = CType(ws.PivotTables, PivotTables)
-        For Each pt As PivotTable In wsp
+        Dim sheetPivotTables As PivotTables = CType(ws.PivotTables, PivotTables)
+        For Each pt As PivotTable In sheetPivotTables
             ' The refresh comes first so RecordCount reflects the current source. ManualUpdate
             ' batches the deletions until the final refresh.
             pt.RefreshTable()
@@ -278,9 +278,9 @@ Friend NotInheritable Class dbPivotTable
                 ' Visible items are counted only when the page cell text has '(' after its first
                 ' character. Otherwise the field is treated as a single selection.
                 If dataValue.IndexOf("("c) > 0 Then
-                    Dim pis As PivotItems = CType(f.PivotItems, PivotItems)
+                    Dim fieldItems As PivotItems = CType(f.PivotItems, PivotItems)
                     Dim count As Integer = 0
-                    For Each pi As PivotItem In pis
+                    For Each pi As PivotItem In fieldItems
                         If Not pi.Visible Then Continue For
                         count += 1
                         If count > 1 Then Return True

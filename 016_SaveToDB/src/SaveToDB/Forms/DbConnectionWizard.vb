@@ -99,8 +99,8 @@ Public NotInheritable Class DbConnectionWizard
             FindConnectionData(ws, connectedInfo, startAddress)
         End If
 
-        Dim wh As New ConnectionWizardHelper
-        wh.Workbook = wb
+        Dim wizardHelper As New ConnectionWizardHelper
+        wizardHelper.Workbook = wb
 
         Using fc As New FormConnect()
             Try
@@ -109,7 +109,7 @@ Public NotInheritable Class DbConnectionWizard
                     Dim cd As DbConnectionData = .ConnectionData
                     With cd
                         .Factory = DbObjectFactory.GetObjectFactory
-                        .Helper = wh
+                        .Helper = wizardHelper
                         .DataCultureInfo = dbw.DataCultureInfo
                         .EnableAddIn = AddInGlobal.AddInEnabled(wb)
                         .InitialDirectory = wb.Path
