@@ -426,8 +426,8 @@ Friend NotInheritable Class DbDataTable
         Continue For
       End If
 
-      Dim abcRange As Range = rng.Offset(-1, 0)
-      Dim fieldName As String = CType(abcRange.Value, String)
+      Dim headerCell As Range = rng.Offset(-1, 0)
+      Dim fieldName As String = CType(headerCell.Value, String)
       requiredNames.Add(fieldName)
     Next
 
@@ -779,8 +779,8 @@ Friend NotInheritable Class DbDataTable
           'worksheet version has different limits on date
           If dateVal <= New Date(1899, 12, 30) OrElse dateVal > New Date(9999, 12, 31) Then
             'Replacing invalid values with General format
-            Dim invRng As Range = loDataRange.Columns(i)
-            invRng.NumberFormat = "General"
+            Dim invalidColumn As Range = loDataRange.Columns(i)
+            invalidColumn.NumberFormat = "General"
           ElseIf dateVal > New Date(1900, 1, 2) AndAlso dateVal < New Date(1970, 1, 1) OrElse _
               dateVal > New Date(2050, 1, 1) Then
             Dim rng As Range = loDataRange.Columns(i)

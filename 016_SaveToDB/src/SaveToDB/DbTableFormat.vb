@@ -64,7 +64,7 @@ Friend NotInheritable Class DbTableFormat
             prefixes = {"query:"}
          End If
          For Each prefix In prefixes
-            Dim ll As New List(Of String)
+            Dim viewNames As New List(Of String)
             Dim sheetSaveKey = prefix & objectSaveKey
             ' This "Views of [prefix:key]" name must stay identical to the one SaveFormatXML
             ' writes, or saved view lists will not be found.
@@ -83,12 +83,12 @@ Friend NotInheritable Class DbTableFormat
                   ' Range.Value arrays are 1-based, so rows start at 1 and only the first column,
                   ' the view name, is read.
                   For i = 1 To data.GetUpperBound(0)
-                     ll.Add(CStr(data(i, 1)))
+                     viewNames.Add(CStr(data(i, 1)))
                   Next
                End If
-               If ll.Count > 0 Then
+               If viewNames.Count > 0 Then
                   sb.AppendLine(If(prefix = "pivotquery:", "<pivotviews>", "<views>"))
-                  For Each viewName In ll
+                  For Each viewName In viewNames
                      ' The key format "prefix + key + ' - ' + view name" must match the one
                      ' SaveFormatXML builds for each view node.
                      sheetSaveKey = prefix & objectSaveKey & " - " & viewName

@@ -1103,10 +1103,10 @@ Proc_exit:
 
             If handlers IsNot Nothing AndAlso handlers.Count > 0 Then
                 For Each hi As DbHandlerInfo In handlers
-                    Dim aa As DbRibbonActionInfo = New DbRibbonActionInfo
-                    With aa
+                    Dim action As DbRibbonActionInfo = New DbRibbonActionInfo
+                    With action
                         If hi.HandlerType.IsMenuSeparator Then
-                            aa.IsSeparator = True
+                            action.IsSeparator = True
                         Else
                             .Label = hi.TranslatedHandlerName
                             .ScreenTip = hi.TranslatedHandlerDescription
@@ -1115,7 +1115,7 @@ Proc_exit:
                             .ImageMso = hi.ImageMso
                         End If
                     End With
-                    actions.Add(aa)
+                    actions.Add(action)
                 Next hi
             End If
 

@@ -139,14 +139,14 @@ Friend NotInheritable Class dbPivotTable
         Dim pivotObject As DbListObject = DbListObjects.GetDbListObject(pt)
         'Get the database related to the PivotTable
         Dim baseObject As DbListObject = pivotObject.ConnectedObject
-        Dim ro As Microsoft.Office.Interop.Excel.ListObject = Nothing
-        ' When the connected object is itself a pivot table, ro stays Nothing and nothing is
+        Dim baseListObject As Microsoft.Office.Interop.Excel.ListObject = Nothing
+        ' When the connected object is itself a pivot table, baseListObject stays Nothing and nothing is
         ' written.
         If Not baseObject.IsPivotTable Then
-            ro = baseObject.ListObject
+            baseListObject = baseObject.ListObject
         End If
 
-        If ro Is Nothing Then 'Query
+        If baseListObject Is Nothing Then 'Query
             'Query Table
             'PivotTable Data fields must be either Count or Max or Average
             '(Sum fields are disallowed on change value since the assignment may fail 
@@ -196,14 +196,14 @@ Friend NotInheritable Class dbPivotTable
             GetPivotTableAxisValues(firstPivotCell, columnRowValues)
 
             'Update the row in the database
-            If ro IsNot Nothing Then
-                UpdateListObjectValue(ro, firstPivotCell.DataField.SourceName, cell.Value, columnRowValues, baseObject.CommandValues)
+            If baseListObject IsNot Nothing Then
+                UpdateListObjectValue(baseListObject, firstPivotCell.DataField.SourceName, cell.Value, columnRowValues, baseObject.CommandValues)
             End If
         Next
 
         'Refresh the PivotTable
         Dim isPivotRefreshed As Boolean
-        If ro IsNot Nothing Then
+        If baseListObject IsNot Nothing Then
             Try
                 ' The flag is set before the refresh because the refresh raises the update event
                 ' that consumes it.
