@@ -902,15 +902,15 @@ Friend NotInheritable Class DbSaver
 
         For j As Integer = 2 To values.GetUpperBound(0)
             Dim val As Object = If(isDateType, FixDateValue(values(j, 1)), values(j, 1))
-            Dim disp As String = ConfigString(values(j, 2))
-            If disp IsNot Nothing Then
+            Dim displayName As String = ConfigString(values(j, 2))
+            If displayName IsNot Nothing Then
                 fieldInfo.HasValueNames = True
             Else
                 ' Without a saved display name, the text is derived from the value itself.
-                disp = DbSqlHelper.ExcelValueToRibbonValue(val)
+                displayName = DbSqlHelper.ExcelValueToRibbonValue(val)
             End If
 
-            list.Add(New KeyValuePair(Of String, Object)(disp, val))
+            list.Add(New KeyValuePair(Of String, Object)(displayName, val))
         Next
     End Sub
 

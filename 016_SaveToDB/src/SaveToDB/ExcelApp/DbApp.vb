@@ -928,44 +928,44 @@ Namespace SaveToDB.ExcelApp
             Dim ws As Excel.Worksheet = CType(Application.ActiveSheet, Excel.Worksheet)
             Dim wb As Excel.Workbook = CType(ws.Parent, Excel.Workbook)
             Dim dlo As DbListObject = DbListObjects.GetActiveDbListObject(ws)
-            Dim co As DbListObject = dlo.ConnectedObject
+            Dim connectedObject As DbListObject = dlo.ConnectedObject
 
             ' The ribbon box is reset to oldRibbonValue on every non-success path below (failed
             ' save check or failed reload), so the box never shows a value that was not applied.
             ' In edit mode and on a format error, ribbonValue is returned unchanged.
-            Dim oldRibbonValue As String = co.CommandRibbonValue(parameterName)
+            Dim oldRibbonValue As String = connectedObject.CommandRibbonValue(parameterName)
             If AppInEditMode(Application) Then
                 Return True
             End If
 
-            If Not co.CheckCommandRibbonValue(parameterName, ribbonValue) Then
-                Dim dataTypeName As String = co.GetCommandValueDataType(parameterName)
+            If Not connectedObject.CheckCommandRibbonValue(parameterName, ribbonValue) Then
+                Dim dataTypeName As String = connectedObject.GetCommandValueDataType(parameterName)
                 MsgBox(LocalizationManager.GetString("The value is not match {0} format", dataTypeName),
                        MsgBoxStyle.Exclamation)
                 Return True
             End If
 
-            If Not DbDataTable.CheckAndSaveChanges(co) Then
+            If Not DbDataTable.CheckAndSaveChanges(connectedObject) Then
                 ' value is not changed, so update ribbon box value
                 GoTo Proc_exit
             End If
 
-            co.CommandRibbonValue(parameterName) = ribbonValue
+            connectedObject.CommandRibbonValue(parameterName) = ribbonValue
 
             ' Captured before the reload because the reload may replace the list object; the
             ' object is looked up again by this name afterwards.
-            Dim loName As String = co.LastListObjectName
-            ws = co.Worksheet
+            Dim loName As String = connectedObject.LastListObjectName
+            ws = connectedObject.Worksheet
 
-            If DbDataTable.ReloadQuery(co, False, False) Then
+            If DbDataTable.ReloadQuery(connectedObject, False, False) Then
                 ' parameter is changed and query is reloaded
                 Dim lo As DbListObject = DbListObjects.GetDbListObjectByName(wb, loName)
                 If lo IsNot Nothing Then
-                    co = lo
+                    connectedObject = lo
                 End If
 
                 ' update named cell
-                Dim newValue As Object = co(parameterName)
+                Dim newValue As Object = connectedObject(parameterName)
                 DbNamedCells.UpdateNamedCell(ws, parameterName, newValue)
 
                 If dlo.IsPivotTable AndAlso dlo.ListObject IsNot Nothing Then
@@ -979,10 +979,10 @@ Namespace SaveToDB.ExcelApp
 
             Else
                 ' значение параметра не было изменено
-                co.CommandRibbonValue(parameterName) = oldRibbonValue
+                connectedObject.CommandRibbonValue(parameterName) = oldRibbonValue
                 ' A value that failed to reload is removed from the ribbon history as well as
                 ' reverted.
-                co.RemoveRibbonValue(parameterName, ribbonValue)
+                connectedObject.RemoveRibbonValue(parameterName, ribbonValue)
             End If
 
 Proc_exit:
