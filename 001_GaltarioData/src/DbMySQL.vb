@@ -146,7 +146,7 @@ Friend NotInheritable Class DbMySQL
     ''' </summary>
     Friend Shared Function ParseParamList(ByVal paramList As String) As IList(Of ParameterData)
         Dim result As New List(Of ParameterData)
-        Dim s As String = paramList.Trim.Replace(vbCr, " ").Replace(vbCrLf, " ").Replace(vbTab, " ")
+        Dim s As String = paramList.Trim.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ")
         Dim i As Integer = 0
         Dim startParenthesisPosition As Integer = s.IndexOf("("c)
         Dim endParenthesisPosition As Integer = s.IndexOf(")"c)
@@ -156,8 +156,8 @@ Friend NotInheritable Class DbMySQL
                 result.Add(ParseDeclaration(s.Substring(i, commaPosition - i).Trim, result.Count + 1))
                 i = commaPosition + 1
                 commaPosition = s.IndexOf(","c, commaPosition + 1)
-                startParenthesisPosition = s.IndexOf("("c, commaPosition + 1)
-                endParenthesisPosition = s.IndexOf(")"c, commaPosition + 1)
+                startParenthesisPosition = s.IndexOf("("c, i)
+                endParenthesisPosition = s.IndexOf(")"c, i)
             ElseIf commaPosition > startParenthesisPosition AndAlso commaPosition < endParenthesisPosition Then
                 commaPosition = s.IndexOf(","c, endParenthesisPosition + 1)
             Else

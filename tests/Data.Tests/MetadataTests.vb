@@ -54,4 +54,15 @@ Public Class MetadataTests
         Assert.Equal({"p_id", "p_name"}, parameters.Select(Function(p) p.Name))
     End Sub
 
+    <Fact>
+    Public Sub MySqlParametersWithScaledTypes()
+        Dim c = Connect("MySql.Data.MySqlClient", MySqlCs)
+        Exec(c, "DROP PROCEDURE IF EXISTS md_scaled")
+        Exec(c, "CREATE PROCEDURE md_scaled(IN p_a DECIMAL(10,2), IN p_b DECIMAL(12,4), IN p_c DECIMAL(5,1)) SELECT p_a")
+        Dim parameters As New List(Of IDbParameterInfo)
+        Assert.True(Loader(c).LoadParameters("testdb", "md_scaled", parameters), DbLastExecuteStatus.LastMessage)
+        Assert.Equal({"p_a", "p_b", "p_c"}, parameters.Select(Function(p) p.Name))
+        Assert.All(parameters, Sub(p) Assert.Equal("decimal", p.DataType.ToLowerInvariant()))
+    End Sub
+
 End Class
