@@ -100,8 +100,8 @@ Public NotInheritable Class DbProviderFactory
             serverType = DbServerType.SqlServerCE
             providerType = DbProviderType.SqlServerCeOleDb
         Else
-            ' Unrecognised providers leave the key empty, so they all share the "" cache entry.
-            provider = ""
+            ' Unrecognised providers share the "Provider=" cache entry, apart from other kinds.
+            provider = "Provider="
             serverType = DbServerType.Unknown
             providerType = DbProviderType.Unknown
             Exit Sub
@@ -151,7 +151,7 @@ Public NotInheritable Class DbProviderFactory
             If String.IsNullOrEmpty(fileName) Then
 
                 ' driver does not exist
-                provider = ""
+                provider = "Driver="
                 Exit Sub
             Else
                 If fileName.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Contains("SQORA32.DLL") Then
@@ -160,7 +160,7 @@ Public NotInheritable Class DbProviderFactory
                     providerType = DbProviderType.OracleOdbc
                 Else
                     ' unknown odbc driver
-                    provider = ""
+                    provider = "Driver="
                     Exit Sub
                 End If
             End If
@@ -345,8 +345,8 @@ Public NotInheritable Class DbProviderFactory
         For Each item In providerItems
             ' A key already in the dictionary is reused and only gets its description and
             ' Installed flag updated.
+            ParseConnectionString(item.Key, providerName, provider, providerClassType, providerType, serverType)
             If Not _ProviderInfoList.TryGetValue(item.Key, p) Then
-                ParseConnectionString(item.Key, providerName, provider, providerClassType, providerType, serverType)
                 ' Items whose server kind cannot be classified are left out of the list.
                 If serverType = DbServerType.Unknown Then
                     Continue For
