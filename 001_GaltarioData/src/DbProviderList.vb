@@ -153,7 +153,9 @@ Friend NotInheritable Class DbProviderList
         End Select
         For i = 1 To keys.Length - 1
             ' Any missing key along the path gives an empty list instead of an error.
-            subkey = subkey.OpenSubKey(keys(i))
+            Dim parent As RegistryKey = subkey
+            subkey = parent.OpenSubKey(keys(i))
+            If i > 1 Then parent.Close()
             If subkey Is Nothing Then
                 'no entries
                 Return result
