@@ -77,28 +77,29 @@ Namespace Galtario.Data
                 ' With no parameters, values are ignored and ReplaceSqlIsNull is not applied.
                 Return commandText
             Else
-                Dim SQL As New StringBuilder(commandText)
                 Dim value As Object = Nothing
-                ' After sorting, a name sorts before any longer name it prefixes. Going from last
-                ' to first replaces "@id2" before "@id", so "@id" never cuts into "@id2".
+                Dim replacements As New Dictionary(Of String, String)(StringComparer.Ordinal)
+                ' Each name is replaced only as a whole name, so "@id" never cuts into "@id2" or
+                ' into a longer declared variable.
                 queryVariables.Sort()
-                ' Sort the parameters so we can substitute them in order from last to first
+                ' Sort the parameters so their values are worked out in order from last to first
                 For q = queryVariables.Count - 1 To 0 Step -1
                     queryName = queryVariables(q)
                     ' Replace the variable with its value
                     queryName = queryName.Replace("@", "").Replace(":", "")
                     ' A missing key and a Nothing value both become the NULL literal.
                     If values.TryGetValue(queryName, value) AndAlso value IsNot Nothing Then
-                        ' StringBuilder.Replace changes every occurrence of the name in the whole
-                        ' text.
-                        SQL = SQL.Replace(queryVariables(q), server.DataTypes.ExcelValueToSqlValueByType(value))
+                        ' Every occurrence of the whole name in the text is changed below.
+                        replacements(queryVariables(q)) = server.DataTypes.ExcelValueToSqlValueByType(value)
                     Else
-                        SQL = SQL.Replace(queryVariables(q), "NULL")
+                        replacements(queryVariables(q)) = "NULL"
                     End If
                 Next
+                ' A name followed by a further word character is part of a longer name and stays.
+                Dim names As New Regex("(?:" & String.Join("|", replacements.Keys.Select(Function(name) Regex.Escape(name))) & ")(?!(?<=\w)\w)")
                 ' Substitution can leave comparisons against the NULL literal, so the text goes
                 ' through ReplaceSqlIsNull.
-                Return DbSqlParser.ReplaceSqlIsNull(SQL.ToString())
+                Return DbSqlParser.ReplaceSqlIsNull(names.Replace(commandText, Function(m) replacements(m.Value)))
             End If
         End Function
 

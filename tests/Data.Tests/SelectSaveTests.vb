@@ -121,6 +121,14 @@ Public Class SelectSaveTests
     End Sub
 
     <Fact>
+    Public Sub SqlCodeReplacesEveryUseOfAParameterAsAWholeName()
+        Dim server = Connect("System.Data.SQLite", SqliteCs()).Provider.Server
+        Dim sql = DbQueryBuilderSqlCode.ExpandDbCodeQuery(server, "DECLARE @idx INT; SET @idx = @id + 1; SELECT @idx FROM t WHERE id IN (@id,@id)",
+                                                          New Dictionary(Of String, Object) From {{"id", 5}})
+        Assert.Equal("DECLARE @idx INT; SET @idx = 5 + 1; SELECT @idx FROM t WHERE id IN (5,5)", sql)
+    End Sub
+
+    <Fact>
     Public Sub ProceduresCallTheRoutineWithRowValuesByParameterName()
         Dim c = Connect("MySql.Data.MySqlClient", MySqlCs)
         Exec(c, "DROP TABLE IF EXISTS proc_items")
