@@ -37,11 +37,14 @@ Public NotInheritable Class DbSQLiteHelper
         message = "Type System.Data.SQLite.SQLiteConnection not found"
         Return False
       End If
-      ' Invoke wraps errors from CreateFile in TargetInvocationException, which none of the
-      ' handlers below catch.
+      ' Invoke wraps errors from CreateFile in TargetInvocationException, which is caught below
+      ' and reported with the message of the inner exception.
       connectionType.GetMethod("CreateFile", BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, {fileName})
     Catch ex As DbException
       message = ex.Message
+      Return False
+    Catch ex As TargetInvocationException
+      message = If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)
       Return False
     Catch ex As ArgumentException
       message = ex.Message
