@@ -63,9 +63,15 @@ Namespace Galtario.Data
                     End If
                 End If
             Next
-            ' The constraint is always written last, which is why every column line above ends
-            ' with a comma. A key of two fields comes out as PRIMARY KEY ("A", "B").
-            s.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, key.ToString))
+            ' The constraint is written last when there is a key, which is why every column line
+            ' above ends with a comma; without a key the last comma is removed instead. A key of
+            ' two fields comes out as PRIMARY KEY ("A", "B").
+            If key.Length > 0 Then
+                s.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, key.ToString))
+            Else
+                Dim comma As Integer = s.Length - Environment.NewLine.Length - 1
+                If comma >= 0 AndAlso s(comma) = ","c Then s.Remove(comma, 1)
+            End If
             s.AppendLine(");")
             s.AppendLine()
             s.AppendLine(String.Format(CultureInfo.InvariantCulture, "echo Table {0}.{1} has been created", schema, name))
