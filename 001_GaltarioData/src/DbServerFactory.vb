@@ -28,6 +28,7 @@ Friend NotInheritable Class DbServerFactory
   ''' <remarks></remarks>
   Friend Shared Function GetServer(serverType As DbServerType) As DbServer
     Dim server As DbServer = Nothing
+    SyncLock Servers
     ' Construction and tracing happen only on the first request for a type.
     If Not Servers.TryGetValue(serverType, server) Then
       Select Case serverType
@@ -61,6 +62,7 @@ Friend NotInheritable Class DbServerFactory
         Trace.WriteLine(String.Format(CultureInfo.InvariantCulture, "DbServer created: {0}", server.DebugName()))
       End If
     End If
+    End SyncLock
     Return server
   End Function
 
