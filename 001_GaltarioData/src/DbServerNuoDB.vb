@@ -72,9 +72,17 @@ Namespace Galtario.Data
                 End If
             Next
 
-            ' Each column line above ends with a comma, so this clause is what closes the column
-            ' list. Key columns appear in the order the fields were supplied.
-            sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKey.ToString()))
+            ' Each column line above ends with a comma, so this clause closes the column list, or
+            ' the last comma is dropped when no key column is given. Key columns appear in the
+            ' order the fields were supplied.
+            If (primaryKey.Length > 0) Then
+                sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKey.ToString()))
+            Else
+                Dim commaIndex As Integer = sql.Length - Environment.NewLine.Length - 1
+                If (commaIndex >= 0 AndAlso sql(commaIndex) = ","c) Then
+                    sql.Remove(commaIndex, 1)
+                End If
+            End If
             sql.AppendLine(");")
             sql.AppendLine()
             sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))
