@@ -59,8 +59,13 @@ Namespace Galtario.Data
 			Next
 
 			' Every column line ends with a comma, so this constraint line must follow the last
-			' column.
-			script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, pk.ToString()))
+			' column. Without a primary key the comma after the last column is removed instead.
+			If pk.Length > 0 Then
+				script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, pk.ToString()))
+			Else
+				Dim columnTail As String = "," & Environment.NewLine
+				If script.ToString().EndsWith(columnTail, StringComparison.Ordinal) Then script.Remove(script.Length - columnTail.Length, 1)
+			End If
 			script.AppendLine(");")
 			script.AppendLine()
 			script.AppendLine(String.Format(CultureInfo.InvariantCulture, "prompt Table {0}.{1} has been created", schema, name))
@@ -214,8 +219,8 @@ Namespace Galtario.Data
 
 			' http://technet.microsoft.com/en-us/library/cc716729(v=ws.10).aspx
 
-			DataTypes.AddDataType("FLOAT", DbExcelType.DoubleType, DbType.Single, "{0}", ColumnNameFormat, True, floatFormat, "G")
-			DataTypes.AddDataType("BINARY_FLOAT", DbExcelType.DoubleType, DbType.Double, "{0}", ColumnNameFormat, True, floatFormat, "G")
+			DataTypes.AddDataType("FLOAT", DbExcelType.DoubleType, DbType.Double, "{0}", ColumnNameFormat, True, floatFormat, "G")
+			DataTypes.AddDataType("BINARY_FLOAT", DbExcelType.DoubleType, DbType.Single, "{0}", ColumnNameFormat, True, floatFormat, "G")
 			DataTypes.AddDataType("BINARY_DOUBLE", DbExcelType.DoubleType, DbType.Double, "{0}", ColumnNameFormat, True, floatFormat, "G")
 			' Precision and scale fill {2} and {3}.
 			DataTypes.AddDataType("NUMBER", DbExcelType.DoubleType, DbType.Decimal, "{0}({2},{3})", ColumnNameFormat, True, floatFormat, "G")
@@ -303,7 +308,7 @@ Namespace Galtario.Data
 			DataTypes.AddDataType("BLOB", DbExcelType.ImageType, DbType.Binary, "{0}", Nothing, False, Nothing, Nothing)
 			' http://docs.oracle.com/cd/E11882_01/server.112/e26088/sql_elements001.htm#i54357
 
-			DataTypes.AddDataType("LANG RAW", DbExcelType.NotSupported, DbType.Binary, "{0}", Nothing, False, Nothing, Nothing)
+			DataTypes.AddDataType("LONG RAW", DbExcelType.NotSupported, DbType.Binary, "{0}", Nothing, False, Nothing, Nothing)
 			' There are no LOB conversion functions while suppoting Long and Long RAW and all the LONG RAW conversions are not supported by OLEDB
 			' http://docs.oracle.com/cd/B28359_01/server.111/b28320/ch5general.htm
 
