@@ -39,7 +39,7 @@ Namespace Galtario.Data
 
             Dim triggerSql As String = Nothing
             ' Columns appear in the order of the field list. Every column line ends in a comma
-            ' because the PRIMARY KEY clause always follows.
+            ' because the PRIMARY KEY clause follows; without a key the last comma is removed.
             For Each field As IDbCreateTableFieldInfo In fields
                 If Not String.IsNullOrEmpty(field.FieldName) Then
                     If field.IsIdentity Then
@@ -66,7 +66,12 @@ Namespace Galtario.Data
                 End If
             Next
             ' The key clause closes the column list that the trailing commas left open.
-            ddlBuilder.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pkBuilder.ToString))
+            If pkBuilder.Length > 0 Then
+                ddlBuilder.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pkBuilder.ToString))
+            Else
+                Dim comma As Integer = ddlBuilder.Length - Environment.NewLine.Length - 1
+                If comma >= 0 AndAlso ddlBuilder(comma) = ","c Then ddlBuilder.Remove(comma, 1)
+            End If
             ddlBuilder.AppendLine(");")
             ddlBuilder.AppendLine()
             ddlBuilder.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))

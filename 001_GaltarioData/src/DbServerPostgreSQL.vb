@@ -75,9 +75,16 @@ Namespace Galtario.Data
                 End If
             Next
 
-            ' The key clause is always the last entry in the column list. That is why every column
-            ' line above ends in a comma.
-            Build.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", PrimaryKey.ToString))
+            ' When there is a key, its clause is the last entry in the column list. That is why every
+            ' column line above ends in a comma; without a key the last comma is removed.
+            If PrimaryKey.Length > 0 Then
+                Build.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", PrimaryKey.ToString))
+            Else
+                Dim trimAt As Integer = Build.Length - Environment.NewLine.Length - 1
+                If trimAt >= 0 AndAlso Build.Chars(trimAt) = ","c Then
+                    Build.Remove(trimAt, 1)
+                End If
+            End If
             Build.AppendLine(");")
             Build.AppendLine()
             Build.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))

@@ -88,14 +88,18 @@ Namespace Galtario.Data
                 End If
             Next
 
-            ' Every column line ends with a comma, so the constraint can follow without trimming.
-            ' This clause is always written, so at least one named field must have IsPrimaryKey
-            ' for the script to run. The name puts the table before the schema, as in
-            ' PK_Orders_dbo.
-            ret.Append(String.Format(CultureInfo.InvariantCulture, "  CONSTRAINT [PK_{1}_{0}] PRIMARY KEY CLUSTERED", schema, name))
-            ret.AppendLine(" (")
-            ret.AppendLine(pkBuilder.ToString())
-            ret.AppendLine("  )")
+            ' Every column line ends with a comma, so the constraint can follow without trimming;
+            ' without a key the last comma is removed instead. The name puts the table before the
+            ' schema, as in PK_Orders_dbo.
+            If pkBuilder.Length > 0 Then
+                ret.Append(String.Format(CultureInfo.InvariantCulture, "  CONSTRAINT [PK_{1}_{0}] PRIMARY KEY CLUSTERED", schema, name))
+                ret.AppendLine(" (")
+                ret.AppendLine(pkBuilder.ToString())
+                ret.AppendLine("  )")
+            Else
+                Dim comma As Integer = ret.Length - Environment.NewLine.Length - 1
+                If comma >= 0 AndAlso ret(comma) = ","c Then ret.Remove(comma, 1)
+            End If
             ret.AppendLine(")")
             ret.AppendLine("GO")
             ' The default goes in its own batch after CREATE TABLE because ALTER TABLE needs the

@@ -46,12 +46,17 @@ Namespace Galtario.Data
                     End If
                 End If
             Next
-            ' Every column line ends with a comma because this constraint clause always follows
-            ' the last column.
-            script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
-            script.AppendLine(" (")
-            script.AppendLine(SqlPrimaryKey.ToString)
-            script.AppendLine(" )")
+            ' Every column line ends with a comma because this constraint clause follows the last
+            ' column; without a key the last comma is removed instead.
+            If SqlPrimaryKey.Length > 0 Then
+                script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
+                script.AppendLine(" (")
+                script.AppendLine(SqlPrimaryKey.ToString)
+                script.AppendLine(" )")
+            Else
+                Dim comma As Integer = script.Length - Environment.NewLine.Length - 1
+                If comma >= 0 AndAlso script(comma) = ","c Then script.Remove(comma, 1)
+            End If
             script.AppendLine(");")
             script.AppendLine()
             script.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been created;", name))
