@@ -324,7 +324,7 @@ Namespace Galtario.Data
             ColumnNameFormat = "[{0}]"
 
             ' sAsIs writes values unquoted for numbers and bit. sQuote wraps values in single
-            ' quotes for dates, times, xml and guids.
+            ' quotes for dates, times and guids.
             Dim sAsIs As String = "{0}"
             Dim sQuote As String = "'{0}'"
 
@@ -540,10 +540,10 @@ Namespace Galtario.Data
                 "N'{0}'", Nothing)
 
             ' The value is cast to NVARCHAR(MAX) before LEN because LEN does not accept xml. The
-            ' literal uses plain quotes rather than N''.
+            ' literal uses N'' so Unicode text is kept.
             DataTypes.AddDataType("xml", DbExcelType.StringType, DbType.Xml, "{0}",
                 "CASE WHEN LEN(CAST([{0}] AS NVARCHAR(MAX))) > 32767 THEN '<...>' ELSE CAST([{0}] AS NVARCHAR(MAX)) END AS [{0}]", False,
-                sQuote, Nothing)
+                "N'{0}'", Nothing)
 
             DataTypes.AddDataType("sql_variant", DbExcelType.VariantType, DbType.Object, "{0}",
                  ColumnNameFormat, True,
