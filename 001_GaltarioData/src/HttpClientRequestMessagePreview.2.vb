@@ -102,7 +102,7 @@ Friend Class HttpClientRequestMessagePreview
     ''' Gets the request data from the message as string.
     ''' </summary>
     Friend Function GetQuery() As String
-        Dim encoding As New System.Text.ASCIIEncoding()
+        Dim encoding As New System.Text.UTF8Encoding()
         ' The buffer covers the whole stream; an empty stream gives a zero-length array and an
         ' empty string.
         Dim Buffer() As Byte = New Byte(CInt(RequestStream.Length) - 1) {}
@@ -114,7 +114,7 @@ Friend Class HttpClientRequestMessagePreview
         ' The stream is closed here, so GetQuery works only once; a second call fails when it
         ' reads Length.
         RequestStream.Close()
-        ' ASCII decoding turns any byte above 127 into "?".
+        ' UTF-8 decoding keeps non-ASCII characters written by the writer.
         Return encoding.GetString(Buffer)
     End Function
 

@@ -89,11 +89,11 @@ namespace Galtario.Data
 
 		/// <summary>
 		/// Reads the whole body from the start, then closes the stream, so the message cannot be
-		/// written or queried again after this call. Bytes are decoded as ASCII.
+		/// written or queried again after this call. Bytes are decoded as UTF-8.
 		/// </summary>
 		internal string GetQuery()
 		{
-			ASCIIEncoding encoder = new ASCIIEncoding();
+			UTF8Encoding encoder = new UTF8Encoding();
 			byte[] bytes = new byte[checked((int)RequestStream.Length)];
 			RequestStream.Seek(0, System.IO.SeekOrigin.Begin);
 			RequestStream.Read(bytes, 0, checked((int)RequestStream.Length));

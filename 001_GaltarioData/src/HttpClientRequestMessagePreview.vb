@@ -103,8 +103,8 @@ Partial Friend Class HttpClientRequestMessagePreview
     ''' <returns>The query string preview</returns>
     Friend Function GetQuery() As String
 
-        ' ASCII decoding turns every byte above 127 into '?'.
-        Dim ascii As New ASCIIEncoding()
+        ' UTF-8 decoding keeps the non-ASCII characters the writer wrote.
+        Dim utf8 As New UTF8Encoding()
 
         ' The length is cast to Integer, so a payload over Integer.MaxValue bytes overflows.
         Dim buffer As Byte() = New Byte(CInt(RequestStream.Length) - 1) {}
@@ -115,7 +115,7 @@ Partial Friend Class HttpClientRequestMessagePreview
         ' Closing the stream makes GetQuery usable once. Later calls, or writes through GetStream,
         ' fail on the closed stream.
         RequestStream.Close()
-        Return ascii.GetString(buffer)
+        Return utf8.GetString(buffer)
     End Function
 
     ''' <summary>
