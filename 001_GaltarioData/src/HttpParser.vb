@@ -239,9 +239,9 @@ AddLink:
                             Continue For
                         End If
                     End If
-                    ' EscapeUriString leaves characters such as "/", "?", "&" and "=" unescaped,
-                    ' unlike EscapeDataString used in BuildHttpQuery.
-                    values(key) = Uri.EscapeUriString(value.ToString.TrimEnd())
+                    ' EscapeDataString also escapes characters such as "/", "?", "&" and "=",
+                    ' as in BuildHttpQuery.
+                    values(key) = Uri.EscapeDataString(value.ToString.TrimEnd())
                 End If
             Next
         End If
