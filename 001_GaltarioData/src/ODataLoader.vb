@@ -99,7 +99,7 @@ Public Class ODataLoader
         ' Read before the request so that only a failure with stored credentials clears them and
         ' retries.
         Dim isAuthUsed As Boolean = Not String.IsNullOrEmpty(WebAuthClient.GetServiceAuthData(baseUri))
-        Dim url As String = baseUri & "$metadata"
+        Dim url As String = If(baseUri.EndsWith("/", StringComparison.Ordinal), baseUri, baseUri & "/") & "$metadata"
         Dim message As New HttpClientRequestMessage(url)
         message.SetHeader("Accept", "application/xml")
         ' The V4 headers let a V4 service answer as V4 (OData V3 services are not read: ODataLib 5 is not served).

@@ -62,7 +62,7 @@ Public NotInheritable Class ODataModel
         ' Read before the request so that, after "Access denied", it is known whether stored
         ' credentials were sent.
         Dim MayHasPermission As Boolean = Not String.IsNullOrEmpty(WebAuthClient.GetServiceAuthData(baseUri))
-        Dim Uri As String = baseUri & "$metadata"
+        Dim Uri As String = If(baseUri.EndsWith("/", StringComparison.Ordinal), baseUri, baseUri & "/") & "$metadata"
         Dim content As New HttpClientRequestMessage(Uri)
 
         content.SetHeader("Accept", "application/xml")

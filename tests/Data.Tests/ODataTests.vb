@@ -49,4 +49,26 @@ Public Class ODataTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LoadsFromServiceUrlWithoutTrailingSlash()
+        Dim server As WebTextTests.LocalServer = Nothing
+        server = New WebTextTests.LocalServer(
+            Function(r)
+                If r.Url.AbsolutePath = "/svc/$metadata" Then Return Metadata
+                If r.Url.AbsolutePath <> "/svc/Products" Then Return "not found"
+                Return "{""@odata.context"":""" & server.Url & "svc/$metadata#Products"",""value"":[{""ID"":1,""Name"":""apple"",""Price"":1.5}]}"
+            End Function,
+            Function(r) If(r.Url.AbsolutePath = "/svc/$metadata", "application/xml", If(r.Url.AbsolutePath = "/svc/Products", "application/json;odata.metadata=minimal", "text/plain")))
+        Using server
+            Dim serviceUrl = server.Url & "svc"
+            Dim l = Loader(Connect("Galtario.Data.Web", "Galtario.Data.Web;Data Source=" & serviceUrl & ";HasMetadata=True"))
+            Assert.Equal(DbExecuteStatus.Ok, l.TestConnection(True, 5))
+            Dim objects As New List(Of IDbObjectInfo)
+            Assert.True(l.LoadObjects("(Default)", objects), DbLastExecuteStatus.LastMessage)
+            Dim data As Object(,) = New Object(,) {}
+            Assert.True(l.LoadDataToArray(serviceUrl & "/Products", objects.Single().ObjectType, data), DbLastExecuteStatus.LastMessage)
+            Assert.Contains("apple", data.Cast(Of Object).Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
+        End Using
+    End Sub
+
 End Class
