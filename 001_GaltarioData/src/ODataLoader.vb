@@ -117,6 +117,7 @@ Public Class ODataLoader
             End Using
 
         Catch e As System.Net.WebException
+            If e.Response IsNot Nothing Then e.Response.Close()
             ' ServerNotFound is the default; only the exact messages below refine it.
             DbLastExecuteStatus.LastStatus = DbExecuteStatus.ServerNotFound
             DbLastExecuteStatus.LastMessage = url & vbCrLf & vbCrLf & e.Message

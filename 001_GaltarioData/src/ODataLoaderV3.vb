@@ -52,7 +52,7 @@ Public Class ODataLoaderV3
 				Case EdmContainerElementKind.FunctionImport
 					Dim funcImport As IEdmFunctionImport = CType(element, IEdmFunctionImport)
 
-					If funcImport.Operation().ReturnType.Definition.TypeKind = EdmTypeKind.Collection Then
+					If funcImport.Operation().ReturnType IsNot Nothing AndAlso funcImport.Operation().ReturnType.Definition.TypeKind = EdmTypeKind.Collection Then
 						If Not funcImport.EntitySet Is Nothing AndAlso funcImport.EntitySet.ExpressionKind = Microsoft.Data.Edm.Expressions.EdmExpressionKind.EntitySetReference Then
 							Dim entitySet As IEdmEntitySet = DirectCast(funcImport.EntitySet, Microsoft.Data.Edm.Expressions.IEdmEntitySetReferenceExpression).ReferencedEntitySet
 							funcEntitySets.Add(entitySet.Container.Name + "." + entitySet.Name)
@@ -77,7 +77,7 @@ Public Class ODataLoaderV3
 				Case EdmContainerElementKind.FunctionImport
 					Dim funcImport As IEdmFunctionImport = DirectCast(element, IEdmFunctionImport)
 
-					If funcImport.Operation().ReturnType.Definition.TypeKind = EdmTypeKind.Collection Then
+					If funcImport.Operation().ReturnType IsNot Nothing AndAlso funcImport.Operation().ReturnType.Definition.TypeKind = EdmTypeKind.Collection Then
 						' Function imports are listed only if they return a collection with either
 						' no entity set or a direct entity set reference. All other function
 						' imports are omitted.
@@ -314,7 +314,11 @@ Public Class ODataLoaderV3
 		Dim errors As Boolean
 		Dim prevUrl As String = Nothing
 		Dim nextLink As Uri
-		nextLink = New Uri(baseUri + commandText)
+		If baseUri.EndsWith("/", StringComparison.Ordinal) OrElse commandText.StartsWith("/", StringComparison.Ordinal) Then
+			nextLink = New Uri(baseUri + commandText)
+		Else
+			nextLink = New Uri(baseUri + "/" + commandText)
+		End If
 
 		' Pages are read while each read succeeds and the service returns a next link. The result
 		' is that of the last page read.
@@ -412,6 +416,7 @@ Public Class ODataLoaderV3
 			DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
 			DbLastExecuteStatus.LastMessage = ex.Message
 		Catch ex As Net.WebException
+			If ex.Response IsNot Nothing Then ex.Response.Close()
 			DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
 			DbLastExecuteStatus.LastMessage = ex.Message
 			Select Case ex.Status
@@ -575,6 +580,7 @@ Public Class ODataLoaderV3
 		' The row number and edit link columns exist only for entity reads. The header cell is
 		' compared after XmlConvert.DecodeName, which leaves "_RowNum" unchanged.
 		Dim withRownum As Boolean = (CStr(arr(0, 0))) = "_RowNum"
+		Dim entryDepth As Integer = 0
 		' Rows are appended after the last filled row, so each page of a paged read adds to the
 		' rows already loaded. With only the header present, GetLength(1) is 1, rownum starts at 0
 		' and the array grows to rows 0..999.
@@ -589,7 +595,11 @@ Public Class ODataLoaderV3
 					' The next link is taken at the end of the feed and is Nothing on the last
 					' page, which ends the paging loop in LoadODataTable.
 					nextPageLink = currentFeed.NextPageLink
+				Case ODataReaderState.EntryStart
+					entryDepth += 1
 				Case ODataReaderState.EntryEnd
+					entryDepth -= 1
+					If entryDepth > 0 Then Continue While
 					Dim entry As ODataEntry = DirectCast(reader.Item, ODataEntry)
 					rownum += 1
 					' The array grows in steps of 1000 rows. When rownum reaches 1000 the bound
@@ -715,6 +725,7 @@ Public Class ODataLoaderV3
 				Else
 					DbLastExecuteStatus.LastStatus = DbExecuteStatus.GeneralError
 					DbLastExecuteStatus.LastMessage = ex.Message
+					If ex.Response IsNot Nothing Then ex.Response.Close()
 				End If
 			End If
 			Return False

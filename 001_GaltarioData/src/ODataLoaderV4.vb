@@ -362,6 +362,7 @@ Namespace Galtario.Data
 				DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
 				DbLastExecuteStatus.LastMessage = ex.Message
 			Catch ex As Net.WebException
+				If ex.Response IsNot Nothing Then ex.Response.Close()
 				DbLastExecuteStatus.LastStatus = DbExecuteStatus.SqlError
 				DbLastExecuteStatus.LastMessage = ex.Message
 				Select Case ex.Status
@@ -628,6 +629,7 @@ Namespace Galtario.Data
 					DbLastExecuteStatus.LastStatus = DbExecuteStatus.GeneralError
 					DbLastExecuteStatus.LastMessage = ex.Message
 				End If
+				If ex.Response IsNot Nothing Then ex.Response.Close()
 			Finally
 				' The response is closed on every path, including after an exception.
 				If response IsNot Nothing Then

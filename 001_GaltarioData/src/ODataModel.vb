@@ -78,6 +78,7 @@ Public NotInheritable Class ODataModel
             End Using
 
         Catch e As WebException
+            If e.Response IsNot Nothing Then e.Response.Close()
             ' Default status for any WebException; the cases below refine it.
             DbLastExecuteStatus.LastStatus = DbExecuteStatus.ServerNotFound
             DbLastExecuteStatus.LastMessage = Uri & ControlChars.NewLine & ControlChars.NewLine & e.Message

@@ -222,6 +222,7 @@ Friend Class AuthDataForms
             ' sign in.
             Return True
         Catch ex As WebException
+            If ex.Response IsNot Nothing Then ex.Response.Close()
         End Try
 
         ' Any WebException, including HTTP error status codes, ends up here.

@@ -109,6 +109,7 @@ Friend Class AuthDataOAuth2
                 Return ReadTokens(reader.ReadToEnd())
             End Using
         Catch ex As WebException When ex.Status = WebExceptionStatus.ProtocolError
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             Return False
         End Try
     End Function
