@@ -175,6 +175,7 @@ Namespace Galtario.Data
 			Return LoadODataTable(EdmModel, Me.Connection.ServiceUrl, commandText, objectType.TypeName, Me.Connection.Accept, dataArray)
 		End Function
 		Friend Function LoadODataTable(model As IEdmModel, baseUri As String, commandText As String, typeName As String, accept As String, ByRef arr(,) As Object) As Boolean
+			Dim separator As String = String.Empty
 			If commandText.StartsWith(baseUri, StringComparison.Ordinal) Then
 				' Strips the service root so commandText is relative. The extra character skipped
 				' when baseUri lacks a trailing slash is the separating "/".
@@ -182,6 +183,7 @@ Namespace Galtario.Data
 					commandText = commandText.Substring(baseUri.Length)
 				Else
 					commandText = commandText.Substring(baseUri.Length + 1)
+					separator = "/"
 				End If
 			End If
 			Dim schema As String = Nothing
@@ -272,7 +274,7 @@ Namespace Galtario.Data
 			End If
 
 			Dim _nextPageLink = String.Empty
-			Dim _uri = New System.Uri(baseUri & commandText)
+			Dim _uri = New System.Uri(baseUri & separator & commandText)
 			Dim ret As Boolean
 
 			' Each pass sets _uri to Nothing before the call, so the loop stops unless ReadMessage
