@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Globalization
 
 Namespace Galtario.Data
 
@@ -80,11 +81,11 @@ Public NotInheritable Class ODataQueryBuilder
                             ' %27 is an encoded single quote around the value, which itself is
                             ' percent-escaped with Uri.EscapeDataString.
                             sb.Append("%27")
-                            sb.Append(Uri.EscapeDataString(pv.ToString()))
+                            sb.Append(Uri.EscapeDataString(pv.ToString().Replace("'", "''")))
                             sb.Append("%27")
 
                         Case Else
-                            sb.Append(pv.ToString())
+                            sb.Append(Uri.EscapeDataString(Convert.ToString(pv, CultureInfo.InvariantCulture)))
                     End Select
                 End If
             Next
