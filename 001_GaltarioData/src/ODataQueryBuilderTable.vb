@@ -126,13 +126,14 @@ Public Class ODataQueryBuilderTable
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
+                If MessageWriter IsNot Nothing Then
+                    ' Dispose invokes FLush()
+                    MessageWriter.Dispose()
+                End If
                 If Message IsNot Nothing Then
                     If TypeOf Message Is HttpClientRequestMessagePreview Then
                         DirectCast(Message, HttpClientRequestMessagePreview).Dispose()
                     End If
-                ElseIf MessageWriter IsNot Nothing Then
-                    ' Dispose invokes FLush()
-                    MessageWriter.Dispose()
                 End If
             End If
         End If
@@ -301,7 +302,7 @@ Public Class ODataQueryBuilderTable
                 Dim fb As FieldBinding = FieldBindings(c)
                 If fb.IsUpdateField AndAlso
                     (fb.LoadedColumn = 0 OrElse
-                    Object.Equals(tableData(tableRow, fb.TableColumn), loadedData(loadedRow, fb.LoadedColumn))) Then
+                    Not Object.Equals(tableData(tableRow, fb.TableColumn), loadedData(loadedRow, fb.LoadedColumn))) Then
 
                     properties.Add(New ODataProperty() With {
                         .Name = fb.ColumnName,
