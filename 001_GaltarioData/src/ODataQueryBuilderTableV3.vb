@@ -315,7 +315,7 @@ Public Class ODataQueryBuilderTableV3
                 ' Null cells are omitted, so the service applies its own defaults for those
                 ' properties.
                 If binding.IsInsertField Then
-                    If Not tableData(tableRow, binding.TableColumn) Is Nothing Then
+                    If Not If(InverseArray, tableData(binding.TableColumn, tableRow), tableData(tableRow, binding.TableColumn)) Is Nothing Then
                         ' With InverseArray the array is column-major: the first index is the
                         ' column.
                         If InverseArray Then
@@ -419,8 +419,9 @@ Public Class ODataQueryBuilderTableV3
                     ' Object.Equals compares the boxed types too, so an Integer 5 against a Double
                     ' 5.0 counts as changed and is sent. If nothing differs, an entry with no
                     ' properties is still written and counted.
-                    If binding.LoadedColumn = 0 OrElse Not Object.Equals(tableData(tableRow, binding.TableColumn), loadedData(loadedRow, binding.LoadedColumn)) Then
-                        properties.Add(New ODataProperty With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(tableData(tableRow, binding.TableColumn), binding.DataType)})
+                    Dim cellValue As Object = If(InverseArray, tableData(binding.TableColumn, tableRow), tableData(tableRow, binding.TableColumn))
+                    If binding.LoadedColumn = 0 OrElse Not Object.Equals(cellValue, loadedData(loadedRow, binding.LoadedColumn)) Then
+                        properties.Add(New ODataProperty With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(cellValue, binding.DataType)})
                     End If
                 End If
             Next
