@@ -264,7 +264,7 @@ Public Class ODataQueryBuilderTableV4
                 Dim binding As FieldBinding = FieldBindings(i)
                 ' Cells holding Nothing are left out of the insert payload instead of being sent
                 ' as null.
-                If binding.IsInsertField AndAlso tableData(tableRow, binding.TableColumn) IsNot Nothing Then
+                If binding.IsInsertField AndAlso If(InverseArray, tableData(binding.TableColumn, tableRow), tableData(tableRow, binding.TableColumn)) IsNot Nothing Then
                     If InverseArray Then
                         props.Add(New ODataProperty() With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(tableData(binding.TableColumn, tableRow), binding.DataType)})
                     Else
@@ -360,8 +360,9 @@ Public Class ODataQueryBuilderTableV4
                     ' when its value differs from the loaded one. Object.Equals compares boxed
                     ' values, so a Double 1 and an Integer 1 count as different. If nothing
                     ' differs, a PATCH with an empty body is still queued and counted.
-                    If binding.LoadedColumn = 0 OrElse Not Object.Equals(tableData(tableRow, binding.TableColumn), loadedData(loadedRow, binding.LoadedColumn)) Then
-                        props.Add(New ODataProperty() With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(tableData(tableRow, binding.TableColumn), binding.DataType)})
+                    Dim value As Object = If(InverseArray, tableData(binding.TableColumn, tableRow), tableData(tableRow, binding.TableColumn))
+                    If binding.LoadedColumn = 0 OrElse Not Object.Equals(value, loadedData(loadedRow, binding.LoadedColumn)) Then
+                        props.Add(New ODataProperty() With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(value, binding.DataType)})
                     End If
                 End If
             Next
