@@ -169,7 +169,10 @@ Public Class TextLoader : Inherits DataLoader
         DbLastExecuteStatus.LastMessage = "OK"
 
         ' the file should exists
-        If Not File.Exists(Me.Connection.FullFileName) Then
+        Dim fileName As String = Me.Connection.FullFileName
+        Dim codePage As Integer = -1
+        TextLoader.ExtractFileName(fileName, codePage)
+        If Not File.Exists(fileName) Then
             DbLastExecuteStatus.LastMessage = "File not exists"
             Return DbExecuteStatus.DatabaseNotFound
         End If
