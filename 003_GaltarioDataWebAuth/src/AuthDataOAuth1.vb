@@ -237,7 +237,7 @@ Friend Class AuthDataOAuth1
         Dim iStart = data.IndexOf(term, StringComparison.OrdinalIgnoreCase)
         If iStart < 0 Then Return Nothing ' Not found
         Dim value = data.Substring(iStart + term.Length)
-        If value.IndexOf("&"c) > 0 Then value = value.Substring(0, value.IndexOf("&"c))
+        If value.IndexOf("&"c) >= 0 Then value = value.Substring(0, value.IndexOf("&"c))
         Return value
     End Function
 
