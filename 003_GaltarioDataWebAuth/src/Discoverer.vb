@@ -111,8 +111,8 @@ Friend NotInheritable Class Discoverer
 
   ''' <summary>
   ''' Unlike the metadata probe, this keeps walking after a hit. The result is the shortest path
-  ''' that answered 200 with a body starting with "&lt;?xml" or "{". Every probed path is
-  ''' recorded, hits included, so a later call skips them.
+  ''' that answered 200 with a body starting with "&lt;?xml" or "{". Only probed paths that did
+  ''' not match are recorded, so a later call skips them and probes hits again.
   ''' </summary>
   Private Shared Function DiscoverServiceUrlByServiceDocument(serviceUrl As String) As String
     Dim result As Integer
@@ -141,8 +141,9 @@ Friend NotInheritable Class Discoverer
           ElseIf result < 100 Then
             ' A network failure stops the walk and returns the best hit found so far.
             Return retVal '. networking failure, so do not recurse
+          Else
+            TestedServiceUrlsByServiceDocument.Add(uriTest) '. test further up tree, after skipping last token
           End If
-          TestedServiceUrlsByServiceDocument.Add(uriTest) '. test further up tree, after skipping last token
         End If
 
         ' reduce path to test by one token

@@ -128,4 +128,14 @@ Public Class WebAuthTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Discovery_FindsServiceRootByServiceDocument_OnEveryCall()
+        Using server As New LocalServer()
+            server.Add("/docs/", "<?xml version=""1.0""?><service><workspace><collection href=""Products""/></workspace></service>", "application/xml")
+            ' No $metadata anywhere: the root is found by its service document, the second time too.
+            Assert.Equal(server.Url & "docs/", WebAuthClient.DiscoverServiceUrl(server.Url & "docs/Products"))
+            Assert.Equal(server.Url & "docs/", WebAuthClient.DiscoverServiceUrl(server.Url & "docs/Products"))
+        End Using
+    End Sub
+
 End Class
