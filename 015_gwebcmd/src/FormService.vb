@@ -34,7 +34,7 @@ Public NotInheritable Class FormService
                     If value IsNot Nothing AndAlso Not (TypeOf value Is System.DBNull) Then Exit For
                 Next
 
-                If value IsNot Nothing Then
+                If value IsNot Nothing AndAlso Not (TypeOf value Is System.DBNull) Then
                     ' The match is on the full type name string. Integer, Decimal and other
                     ' numeric types fall into Case Else and are right aligned without a
                     ' format.

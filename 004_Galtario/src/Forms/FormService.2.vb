@@ -37,10 +37,10 @@ Public NotInheritable Class FormService
                 value = Nothing
                 For rc1 = 0 To rowCount - 1
                     value = table.Rows(rc1).Cells(col.Name).Value
-                    If Not value Is Nothing Then Exit For
+                    If Not value Is Nothing AndAlso Not TypeOf value Is DBNull Then Exit For
                 Next
-                ' A column is left untouched when its first three rows all hold Nothing.
-                If value Is Nothing Then Continue For
+                ' A column is left untouched when its first three rows all hold Nothing or DBNull.
+                If value Is Nothing OrElse TypeOf value Is DBNull Then Continue For
                 datatype = value.GetType.ToString
 
                 ' String, Char, DateTime and Boolean columns keep the default alignment. Only
