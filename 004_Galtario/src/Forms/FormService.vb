@@ -35,7 +35,7 @@ Partial Public Module FormService
 
         ' Spare width goes to the first column, less 5 pixels of slack: a 400-pixel grid with 300
         ' pixels of columns adds 95 to it.
-        If ((DataGridView.Width - TotalWidth) > 0) Then
+        If ((DataGridView.Width - TotalWidth) > 5) Then
             DataGridView.Columns(0).MinimumWidth = (DataGridView.Columns(0).MinimumWidth + (DataGridView.Width - _
             (TotalWidth + 5)))
         End If
