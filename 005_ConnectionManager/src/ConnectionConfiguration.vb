@@ -296,7 +296,7 @@ Public NotInheritable Class ConnectionConfiguration
                                       ByVal baseName As String) As String
         Dim nameList As New HashSet(Of String)
         For Each row As DataRow In dt.Rows
-            If Not IsDBNull(row(columnName)) Then
+            If row.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(row(columnName)) Then
                 nameList.Add(CStr(row(columnName)))
             End If
         Next
