@@ -327,7 +327,7 @@ Public Class PageConnectDB
                     DatabaseList.Add(ConnectionData.Connection.Database)
                 End If
 
-                IsNativeSecurity = Not ConnectionData.Connection.IntegratedSecurity
+                NotifyPropertyChanged("IsNativeSecurity")
 
                 IsDatabaseSelected = String.IsNullOrEmpty(ConnectionData.Connection.FileName)
 
@@ -477,7 +477,7 @@ Public Class PageConnectDB
             Return Not ConnectionData.Connection.IntegratedSecurity
         End Get
         Set(ByVal value As Boolean)
-            If ConnectionData.Connection.IntegratedSecurity = Not value Then
+            If ConnectionData.Connection.IntegratedSecurity = value Then
                 ConnectionData.Connection.IntegratedSecurity = Not value
 
                 ' Update the controls enabled on the form
