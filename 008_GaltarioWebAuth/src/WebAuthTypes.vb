@@ -164,7 +164,10 @@ Friend Class AuthDataWindows
             End If
         End Try
 
-        Select Case response.StatusCode
+        Dim statusCode As HttpStatusCode = response.StatusCode
+        response.Close()
+
+        Select Case statusCode
             ' Any of these means the server answered without asking for credentials again, so the
             ' sign-in counts as accepted.
             Case HttpStatusCode.OK, HttpStatusCode.Found, HttpStatusCode.MethodNotAllowed, HttpStatusCode.NotImplemented ' 200, 302, 405, 501
