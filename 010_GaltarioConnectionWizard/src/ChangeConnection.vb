@@ -177,7 +177,7 @@ Partial Public Class PageChange
 
     Friend Overrides Sub Reload()
         ' The grid is set up only on the first call, which also keeps the select-all handler from
-        ' being attached twice. Later calls just refill the bound list.
+        ' being attached twice. Later calls clear the header box and refill the bound list.
         If TableChangeConnection.DataSource Is Nothing Then
             TableChangeConnection.AutoGenerateColumns = False
             TableChangeConnection.DataSource = ChangeObjectList
@@ -195,6 +195,8 @@ Partial Public Class PageChange
             TableChangeConnection.Controls.Add(CheckBoxSelectAll)
         Else
             ChangeObjectList.Clear()
+            ' The list is empty here, so the CheckedChanged handler has no rows to write.
+            CheckBoxSelectAll.Checked = False
         End If
 
         For Each objectChange In ConnectionData.Helper.GetObjectsToChangeConnection(ConnectionData.Connection)
