@@ -620,11 +620,11 @@ Public Class PageConnectDB
 
         OpenFileDialog1.FileName = filePath 'Init the Filter control
         ' InitialDirectory is set only while empty, so later browses keep the first directory.
-        ' Empty paths, paths containing "|" and paths with no directory part fall back to
-        ' ConnectionData.InitialDirectory.
+        ' Empty paths, paths with characters not valid in a path and paths with no directory part
+        ' fall back to ConnectionData.InitialDirectory.
         If String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory) Then
             ' Avoid an error in OpenFileDialog routine
-            If String.IsNullOrEmpty(filePath) OrElse filePath.IndexOf("|"c) >= 0 _
+            If String.IsNullOrEmpty(filePath) OrElse filePath.IndexOfAny(IO.Path.GetInvalidPathChars()) >= 0 _
                 OrElse String.IsNullOrEmpty(IO.Path.GetDirectoryName(filePath)) Then
                 OpenFileDialog1.InitialDirectory = ConnectionData.InitialDirectory
             Else

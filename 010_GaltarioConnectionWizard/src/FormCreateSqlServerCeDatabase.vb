@@ -67,7 +67,7 @@ Public Class FormCreateSqlServerCeDatabase
             ' Source='C:\Data\a.sdf';LCID=1033;Case Sensitive=False".
             Dim builder As New StringBuilder()
 
-            builder.AppendFormat(CultureInfo.InvariantCulture, "Data Source='{0}'", FileName)
+            builder.AppendFormat(CultureInfo.InvariantCulture, "Data Source='{0}'", FileName.Replace("'", "''"))
             builder.AppendFormat(CultureInfo.InvariantCulture, ";LCID={0}", Collation)
             builder.AppendFormat(CultureInfo.InvariantCulture, ";Case Sensitive={0}", IsCaseSensitive)
             ' The three encryption keys appear only together, and only when Password is non-empty,
@@ -79,7 +79,7 @@ Public Class FormCreateSqlServerCeDatabase
                 builder.AppendFormat(CultureInfo.InvariantCulture, ";Encryption mode={0}", EncryptionMode)
             End If
             If Not String.IsNullOrEmpty(Password) Then
-                builder.AppendFormat(CultureInfo.InvariantCulture, ";Password={0}", Password)
+                builder.AppendFormat(CultureInfo.InvariantCulture, ";Password='{0}'", Password.Replace("'", "''"))
             End If
 
             Return builder.ToString()
@@ -149,11 +149,11 @@ Public Class FormCreateSqlServerCeDatabase
         OpenFileDialog1.FileName = FileName
         ' Use the initial directory only if there is no directory information in the filename.
         If String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory) Then
-            ' A '|' is tested before Path.GetDirectoryName is called, because on this framework
+            ' Invalid path characters are tested before Path.GetDirectoryName is called, because on this framework
             ' GetDirectoryName throws ArgumentException for invalid path characters; OrElse stops
             ' evaluation before that call.
             If String.IsNullOrEmpty(FileName) _
-                OrElse FileName.IndexOf("|"c) >= 0 _
+                OrElse FileName.IndexOfAny(Path.GetInvalidPathChars()) >= 0 _
                 OrElse String.IsNullOrEmpty(Path.GetDirectoryName(FileName)) Then
                 OpenFileDialog1.InitialDirectory = InitialDirectory
             Else
@@ -339,7 +339,7 @@ Public Class FormCreateSqlServerCeDatabase
             ' Check for invalid characters - strip off any semicolons
             ' because System.Data.SqlClient.SqlConnectionStringBuilder
             ' allows for encapsulating semicolons in double quotes
-            If fileName.IndexOfAny({";"c}) > 0 Then
+            If fileName.IndexOfAny({";"c}) >= 0 Then
                 Return False
             End If
 

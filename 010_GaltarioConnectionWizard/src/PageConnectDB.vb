@@ -772,11 +772,11 @@ Partial Public Class PageConnectDB
         ' The start directory is chosen only on the first use. After that the dialog keeps its own
         ' InitialDirectory.
         If String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory) Then
-            ' The '|' check comes before Path.GetDirectoryName, which throws ArgumentException for
-            ' invalid path characters. A name with '|' or with no directory falls back to
-            ' ConnectionData.InitialDirectory.
+            ' The invalid path characters check comes before Path.GetDirectoryName, which throws
+            ' ArgumentException for them. A name with such a character or with no directory falls
+            ' back to ConnectionData.InitialDirectory.
             If String.IsNullOrEmpty(selectedFileName) OrElse _
-               selectedFileName.IndexOf("|"c) >= 0 OrElse _
+               selectedFileName.IndexOfAny(IO.Path.GetInvalidPathChars()) >= 0 OrElse _
                String.IsNullOrEmpty(IO.Path.GetDirectoryName(selectedFileName)) Then
 
                 OpenFileDialog1.InitialDirectory = ConnectionData.InitialDirectory

@@ -98,7 +98,7 @@ Public Class PageConnectText
         If String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory) Then
             If String.IsNullOrEmpty(fileName) _
                 OrElse
-                    fileName.IndexOf("|"c) >= 0 _
+                    fileName.IndexOfAny(System.IO.Path.GetInvalidPathChars()) >= 0 _
                     OrElse
                     String.IsNullOrEmpty(System.IO.Path.GetDirectoryName(fileName)) Then
                 OpenFileDialog1.InitialDirectory = ConnectionData.InitialDirectory

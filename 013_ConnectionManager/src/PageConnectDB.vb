@@ -544,7 +544,7 @@ Public Class PageConnectDB
         ' An InitialDirectory already set on the dialog is kept, so later opens start where the
         ' last one ended.
         If Not String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory) Then
-        ElseIf Not (Not String.IsNullOrEmpty(file) AndAlso file.IndexOf("|"c) < 0) _
+        ElseIf Not (Not String.IsNullOrEmpty(file) AndAlso file.IndexOfAny(IO.Path.GetInvalidPathChars()) < 0) _
             OrElse String.IsNullOrEmpty(IO.Path.GetDirectoryName(file)) Then
             ' MS Access can link multiple files, and the OpenFileDialog on Vista
             ' can insert the file links in the filename
