@@ -613,7 +613,7 @@ Partial Public Class PageConnectDB
             Return Not ConnectionData.Connection.IntegratedSecurity
         End Get
         Set(ByVal value As Boolean)
-            If ConnectionData.Connection.IntegratedSecurity = Not value Then
+            If ConnectionData.Connection.IntegratedSecurity = value Then
 
                 ConnectionData.Connection.IntegratedSecurity = Not value
 
