@@ -58,7 +58,7 @@ Partial Public Class PageConnectWeb
         Me.ComboBoxOAuthProvider.DataSource = Me.OAuthProviders
         Me.ComboBoxOAuthProvider.DisplayMember = "FriendlyName"
         Me.ComboBoxOAuthProvider.ValueMember = "ProviderName"
-        Me.ComboBoxOAuthProvider.DataBindings.Add("Text", ConnectionData.Connection, "AuthProvider")
+        Me.ComboBoxOAuthProvider.DataBindings.Add("SelectedValue", ConnectionData.Connection, "AuthProvider")
         Me.ComboBoxServiceUrl.DataBindings.Add("Text", ConnectionData.Connection, "ServiceUrl")
         Me.ComboBoxScope.DataBindings.Add("Text", ConnectionData.Connection, "Scope")
         Me.ComboBoxAcceptText.DataBindings.Add("Text", ConnectionData.Connection, "Accept")
@@ -195,16 +195,15 @@ Partial Public Class PageConnectWeb
     Private Sub DiscoverOnUrlChange()
         If PageConnectWeb.IsUrlValid(Me.Url) Then
             Dim testedData As TestedUrlData = Nothing
-            ' The entry is cached before discovery starts. Coming back to this URL while its
-            ' worker still runs updates the form from an entry whose fields are not filled yet.
-            ' After a failed discovery the URL is not rediscovered; only Test Connection refreshes
+            ' A background discovery caches its entry only when it completes, unless a test has
+            ' cached the URL first. After a successful discovery only Test Connection refreshes
             ' the entry.
             If Not Me.TestedUrls.TryGetValue(Me.Url, testedData) Then
                 testedData = New TestedUrlData(Me.Url, GetUrlForTest(Me.Url))
-                Me.TestedUrls.Add(Me.Url, testedData)
                 If Me.IsDiscoverAsync Then
                     DiscoverUrlDataAsync(testedData)
                 Else
+                    Me.TestedUrls.Add(Me.Url, testedData)
                     DiscoverUrlData(testedData)
                 End If
             Else
@@ -247,6 +246,7 @@ Partial Public Class PageConnectWeb
         ' newer input.
         If String.Equals(t.Url, ComboBoxUrl.Text) Then
             Scopes.Clear()
+            Me.ComboBoxScope.Items.Clear()
             If t.Scopes IsNot Nothing AndAlso t.Scopes.Length > 0 Then
                 For Each scope As String In t.Scopes
                     Scopes.Add(scope)
@@ -308,10 +308,13 @@ Partial Public Class PageConnectWeb
 
     Private Sub BackgroundWorkerDiscoverer_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
         ' Runs on the UI thread, where the worker was started. On error or cancel the form is left
-        ' as is, while the cache entry stays.
+        ' as is and nothing is cached.
         If e.Error Is Nothing AndAlso e.Cancelled = False Then
             Dim t As TestedUrlData = CType(e.Result, TestedUrlData)
-            UpdateFormByTestedData(t)
+            If Not Me.TestedUrls.ContainsKey(t.Url) Then
+                Me.TestedUrls.Add(t.Url, t)
+                UpdateFormByTestedData(t)
+            End If
         End If
 
         ' Remove the background worker from the list.
@@ -537,7 +540,7 @@ Partial Public Class PageConnectWeb
                  (String.Equals(t.Scope, scope) OrElse
                   (String.IsNullOrEmpty(t.Scope) AndAlso String.IsNullOrEmpty(scope))) AndAlso
                  (t.StatusCode = 200))
-            Me.HasNextStep = t.HasMetadata
+            If Me.StepComplete Then Me.HasNextStep = t.HasMetadata AndAlso Not Me.NextStepDisabled AndAlso Not PageConnectWeb.IsODataCommand(serviceUrl, url)
         Else
             Me.StepComplete = False
         End If

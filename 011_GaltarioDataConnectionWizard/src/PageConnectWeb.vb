@@ -79,7 +79,7 @@ Public Class PageConnectWeb
         ComboBoxOAuthProvider.DataSource = OAuthProviders
         ComboBoxOAuthProvider.DisplayMember = "FriendlyName"
         ComboBoxOAuthProvider.ValueMember = "ProviderName"
-        ComboBoxOAuthProvider.DataBindings.Add("Text", ConnectionData.Connection, "AuthProvider")
+        ComboBoxOAuthProvider.DataBindings.Add("SelectedValue", ConnectionData.Connection, "AuthProvider")
         ComboBoxServiceUrl.DataBindings.Add("Text", ConnectionData.Connection, "ServiceUrl")
         ComboBoxScope.DataSource = Scopes
         ComboBoxScope.DataBindings.Add("Text", ConnectionData.Connection, "Scope")
