@@ -22,7 +22,7 @@ Public Class PageFramework
         ' clicked.
         UpdateSQL()
 
-        Return True
+        Return Not String.IsNullOrEmpty(ConnectionData.SQL)
     End Function
 
     Friend Overrides Sub Reload()

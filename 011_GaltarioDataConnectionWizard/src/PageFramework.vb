@@ -25,7 +25,7 @@ Public Class PageFramework
         ' SQL and the confirmation message are built here, at click time, so they use the final
         ' radio and language choices.
         UpdateSQL()
-        Return True
+        Return Not String.IsNullOrEmpty(ConnectionData.SQL)
 
     End Function
 
