@@ -132,7 +132,7 @@ Public Class PageObject
         If Not CheckBoxEnableAddIn.Checked Then
             If CheckBoxEnableQueryList.Checked Then CheckBoxEnableQueryList.Checked = False
         Else
-            If Not CheckBoxEnableQueryList.Checked Then CheckBoxEnableQueryList.Checked = True
+            If Not CheckBoxEnableQueryList.Checked AndAlso CheckBoxEnableQueryList.Enabled Then CheckBoxEnableQueryList.Checked = True
         End If
     End Sub
     Private Sub CheckBoxEnableQueryList_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBoxEnableQueryList.CheckedChanged
@@ -256,6 +256,8 @@ Public Class PageObject
                     Case ConnectDialogMode.ConfigureQuery
                         If Object.ReferenceEquals(CustomObjectInfo, Nothing) Then
                             FillObjectList(ComboBoxQueryList.SelectedValue.ToString(), ConnectionData.ObjectInfo.ObjectSchema, ConnectionData.ObjectInfo.ObjectName)
+                        Else
+                            ConnectionData.ObjectInfoList.Remove(CustomObjectInfo)
                         End If
                     Case Else
                         FillObjectList(ComboBoxQueryList.SelectedValue.ToString(), Nothing, Nothing)
@@ -282,7 +284,7 @@ Public Class PageObject
             For i As Integer = 0 To ConnectionData.ObjectInfoList.Count - 1
                 If (String.Equals(ConnectionData.ObjectInfo.ObjectName, ConnectionData.ObjectInfoList.Item(i).ObjectName, StringComparison.OrdinalIgnoreCase)) Then
                     ConnectionData.ObjectInfo.CopyFromObjectInfo(ConnectionData.ObjectInfoList.Item(i))
-                    selectedIndex = i
+                    selectedIndex = GridRowIndexOfId(i)
                     Exit For
                 End If
             Next
@@ -303,7 +305,7 @@ Public Class PageObject
             For i As Integer = 0 To ConnectionData.ObjectInfoList.Count - 1
                 If DbObjectInfo.EqualSchemaName(ConnectionData.ObjectInfo, ConnectionData.ObjectInfoList.Item(i)) Then
                     ConnectionData.ObjectInfo.ObjectType.TypeName = ConnectionData.ObjectInfoList.Item(i).ObjectType.TypeName
-                    selectedIndex = i
+                    selectedIndex = GridRowIndexOfId(i)
                     Exit For
                 End If
             Next
@@ -328,6 +330,12 @@ Public Class PageObject
 
         StepComplete = (TableObjects.SelectedRows.Count = 1)
     End Sub
+    Private Function GridRowIndexOfId(ByVal id As Integer) As Integer
+        For r As Integer = 0 To TableObjects.Rows.Count - 1
+            If CInt(CType(TableObjects.Rows(r).DataBoundItem, DataRowView).Row.Item("id")) = id Then Return r
+        Next
+        Return -1
+    End Function
     Private Property CustomObjectInfo As IDbObjectInfo
 
     Private Const CustomCodeName As String = "Custom Code"
@@ -542,7 +550,7 @@ Public Class PageObject
         ' previous term is cut out before the new one is appended. For example, "A AND B" with
         ' current "B" gives "A", "B AND A" gives "A", and "B" alone gives empty.
         Dim existingFilter As String = FilterWithoutCurrentColumn(binding.Filter, currentColumnFilter)
-        binding.Filter = existingFilter & If(String.IsNullOrEmpty(existingFilter), "", " AND ") & newColumnFilter
+        binding.Filter = existingFilter & If(String.IsNullOrEmpty(existingFilter) OrElse String.IsNullOrEmpty(newColumnFilter), "", " AND ") & newColumnFilter
         If keyValue Is Nothing Then Return
         If table.RowCount < rowCount Then
             If selectedIndex > table.RowCount - 1 Then selectedIndex = table.RowCount - 1

@@ -93,6 +93,24 @@ Friend NotInheritable Class Wizard
         Pump()
     End Sub
 
+    ''' <summary>
+    ''' Clicks a column header and picks a value from the list that the header opens, as a user
+    ''' filters an auto-filter column.
+    ''' </summary>
+    Friend Shared Sub PickHeaderValue(grid As DataGridView, column As DataGridViewColumn, value As String)
+        Dim r = grid.GetCellDisplayRectangle(column.Index, -1, False)
+        Raise(grid, "OnColumnHeaderMouseClick", New DataGridViewCellMouseEventArgs(column.Index, -1, r.Width \ 2, r.Height \ 2, New MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width \ 2, r.Y + r.Height \ 2, 0)))
+        ' The list is a ContextMenuStrip that no control holds; Mono's ToolStripManager keeps every
+        ' tool strip it has seen.
+        Dim strips = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of WeakReference))
+        Dim menu = strips.Select(Function(s) TryCast(s.Target, ContextMenuStrip)).Last(Function(m) m IsNot Nothing AndAlso m.Visible)
+        Dim item = menu.Items.Cast(Of ToolStripItem)().FirstOrDefault(Function(i) i.Text = value)
+        Assert.True(item IsNot Nothing, $"{value} is not in the list of {column.Name}")
+        item.PerformClick()
+        menu.Close()
+        Pump()
+    End Sub
+
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If f.GetType().Name = "MessageBoxForm" Then

@@ -70,6 +70,25 @@ Public Class WizardTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ObjectPage_ClearingTheNameFilterKeepsAColumnFilter()
+        Query("MySql", "DROP TABLE IF EXISTS wzf_items; CREATE TABLE wzf_items (id int PRIMARY KEY)")
+        Using w As New Wizard(ConnectDialogMode.ConnectDB)
+            Connect(w, "MySql")
+            w.NextPage()
+            Dim po = w.Page(Of PageObject)()
+            Wizard.PickHeaderValue(po.TableObjects, po.ColumnObjectSchema, "testdb")
+            po.TextBoxFilterName.Text = "wzf_it"
+            Wizard.Pump()
+            Assert.Equal({"wzf_items"}, Names(po.TableObjects, po.ColumnObjectName))
+            po.TextBoxFilterName.Text = ""
+            Wizard.Pump()
+            Assert.Contains("wzf_items", Names(po.TableObjects, po.ColumnObjectName))
+            Assert.All(Names(po.TableObjects, po.ColumnObjectSchema), Sub(s) Assert.Equal("testdb", s))
+            Assert.Empty(w.Messages.Skip(1))
+        End Using
+    End Sub
+
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub ConfigureQuery_ShowsOnlyTheConfiguredObject_ConfigureQueryListOpensOnTheList(server As String)
         Query(server, "DROP TABLE IF EXISTS wzq_a; DROP TABLE IF EXISTS wzq_b; CREATE TABLE wzq_a (id int PRIMARY KEY); CREATE TABLE wzq_b (id int PRIMARY KEY)")
@@ -78,6 +97,11 @@ Public Class WizardTests
             w.NextPage()
             Dim po = w.Page(Of PageObject)()
             Assert.Equal({"wzq_b"}, Names(po.TableObjects, po.ColumnObjectName))
+            ' Custom code joins the configured object once, also after the query list is picked again.
+            w.EditorSql = "SELECT id FROM wzq_b WHERE id > 0"
+            w.Click(w.Form.ButtonSqlCode)
+            w.Pick(po.ComboBoxQueryList, po.ComboBoxQueryList.Text)
+            Assert.Equal({"wzq_b", "Custom Code"}, Names(po.TableObjects, po.ColumnObjectName))
             w.Finish()
             Assert.Equal("wzq_b", w.Form.ConnectionData.ObjectInfo.ObjectName)
         End Using
