@@ -13,11 +13,14 @@ Public Class PageTargetTable
 
         Try
             ' The grid is bound to ObjectInfoList, so the selected row index is also the index
-            ' into that list. With no row selected, Item(0) throws and only the message is shown.
+            ' into that list. With no row selected, Item(0) throws, the message is shown and the
+            ' page is not confirmed.
             ConnectionData.ObjectInfo.CopyFromObjectInfo(ConnectionData.ObjectInfoList(TableObjects.SelectedRows.Item(0).Index))
             ConnectionData.SQL = GenerateSQL()
+            If ConnectionData.SQL Is Nothing Then Return False
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         End Try
         Return True
     End Function
@@ -83,6 +86,7 @@ Public Class PageTargetTable
                 With ConnectionData
                     If Not DbLoader.LoadObjects(.Connection, "(Default)", Objects, .DataLanguage) Then
                         Cursor = Cursors.Default
+                        LastFillQueryListConnectionString = String.Empty
                         DbLoader.ShowLastMessage(ParentForm.Text)
                         Exit Sub
                     End If
