@@ -488,8 +488,10 @@ Partial Public Class FormConnect
 	End Sub
 
 	Private Function GetTopicID() As String
-		' The connect page has a help topic per server type. Any other server type throws.
-		If SelectedPage.Name = PageConnect.Name Then
+		' The connect page has a help topic per database server type. OData uses the mode topic;
+		' any other server type throws.
+		If SelectedPage.Name = PageConnect.Name AndAlso
+		   Not ConnectionData.Connection.Provider.Server.IsOData Then
 			Select Case ConnectionData.Connection.Provider.Server.ServerType
 				Case DbServerType.Oracle
 					Return "1021"
