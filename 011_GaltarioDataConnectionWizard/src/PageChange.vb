@@ -52,6 +52,10 @@ Public Class PageChange
             Next
             If .Count = AppliedObjects Then
                 Me.CheckBoxSelectAll.Checked = True
+            Else
+                RemoveHandler CheckBoxSelectAll.CheckedChanged, AddressOf CheckBoxSelect_CheckChanged
+                Me.CheckBoxSelectAll.Checked = False
+                AddHandler CheckBoxSelectAll.CheckedChanged, AddressOf CheckBoxSelect_CheckChanged
             End If
         End With
 
