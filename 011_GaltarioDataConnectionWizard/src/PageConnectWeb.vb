@@ -338,9 +338,8 @@ Public Class PageConnectWeb
 
     End Class
     ''' <summary>
-    ''' Keys ignore case, so each URL is discovered once for the page's lifetime. The entry is added
-    ''' before discovery completes, so a repeat lookup during a running discovery reads its fields
-    ''' as they stand.
+    ''' Keys ignore case. A background discovery adds its entry only when it completes, unless a test
+    ''' has cached the URL first, so the form never reads an entry that a worker still fills.
     ''' </summary>
     Private TestedUrls As New Dictionary(Of String, TestedUrlData)(StringComparer.OrdinalIgnoreCase)
     Private IsDiscoverAsync As Boolean = True
@@ -349,10 +348,10 @@ Public Class PageConnectWeb
         Dim td As PageConnectWeb.TestedUrlData = Nothing
         If Not TestedUrls.TryGetValue(Me.Url, td) Then
             td = New TestedUrlData(Me.Url)
-            TestedUrls.Add(Me.Url, td)
             If IsDiscoverAsync Then
                 DiscoverUrlDataAsync(td)
             Else
+                TestedUrls.Add(Me.Url, td)
                 DiscoverUrlData(td)
             End If
         Else
@@ -431,11 +430,13 @@ Public Class PageConnectWeb
         e.Result = t
     End Sub
     Private Sub BackgroundWorkerDiscoverer_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
-        ' After a failure or cancellation the form stays unchanged, and the cached entry keeps
-        ' that URL from being discovered again automatically.
+        ' After a failure or cancellation the form stays unchanged and nothing is cached.
         If e.Error Is Nothing AndAlso Not e.Cancelled Then
             Dim t As TestedUrlData = DirectCast(e.Result, TestedUrlData)
-            UpdateFormByTestedData(t)
+            If Not TestedUrls.ContainsKey(t.Url) Then
+                TestedUrls.Add(t.Url, t)
+                UpdateFormByTestedData(t)
+            End If
         End If
         Dim bw As System.ComponentModel.BackgroundWorker = DirectCast(sender, System.ComponentModel.BackgroundWorker)
         If bw IsNot Nothing Then
@@ -584,8 +585,9 @@ Public Class PageConnectWeb
                                         (String.Equals(t.Scope, scope) OrElse
                                             (String.IsNullOrEmpty(t.Scope) AndAlso String.IsNullOrEmpty(scope))) AndAlso
                                         t.StatusCode = Net.HttpStatusCode.OK)
-                    ' Whether a next step exists comes from the cached metadata flag.
-                    HasNextStep = t.HasMetadata
+                    ' Whether a next step exists comes from the cached metadata flag, except that a
+                    ' logon HTTP query always finishes on this page.
+                    HasNextStep = t.HasMetadata AndAlso .DialogMode <> ConnectDialogMode.LogonHttpQuery
                 End With
             Else
                 StepComplete = False
