@@ -189,6 +189,14 @@ Public Class PageDesign
                     .ReadOnly = True
                     .Style.BackColor = SystemColors.Control
                 End With
+            Else
+                cell.ReadOnly = False
+                cell.Style.BackColor = Color.Empty
+                cell.DisplayStyle = ColumnDesignDbDataType.DisplayStyle
+                With TableDesign.Rows(i).Cells(ColumnDesignDbColumnName.Index)
+                    .ReadOnly = False
+                    .Style.BackColor = Color.Empty
+                End With
             End If
         Next
     End Sub

@@ -214,6 +214,14 @@ Public Class PageDesign
                         .ReadOnly = True
                         .Style.BackColor = SystemColors.Control
                     End With
+                Else
+                    .ReadOnly = False
+                    .Style.BackColor = Color.Empty
+                    .DisplayStyle = Me.ColumnDesignDbDataType.DisplayStyle
+                    With Me.TableDesign.Rows(i).Cells(Me.ColumnDesignDbColumnName.Index)
+                        .ReadOnly = False
+                        .Style.BackColor = Color.Empty
+                    End With
                 End If
             End With
         Next
