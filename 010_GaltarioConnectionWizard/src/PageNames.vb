@@ -169,6 +169,7 @@ Public Class PageNames
             LastFillConnectionString = ConnectionData.Connection.DatabaseConnectionString
         End If
         LastSchema = String.Empty
+        TableNamesLoaded = False
         FillObjectList()
 
         FillSchemaList()

@@ -138,9 +138,10 @@ Public Class PageNames
         End If
 
         LastFillConnectionString = ConnectionData.Connection.DatabaseConnectionString
-        ' Clearing LastSchema forces UpdateTableNames to rebuild the name list for the new object
-        ' list.
+        ' Clearing LastSchema and TableNamesLoaded forces UpdateTableNames to rebuild the name list
+        ' for the new object list.
         LastSchema = String.Empty
+        TableNamesLoaded = False
 
         'Update the object and schema lists
         FillObjectList()
@@ -179,11 +180,11 @@ Public Class PageNames
         End If
 
         'If the default schema available, select it.
-        If Not string.IsNullOrEmpty(ConnectionData.ObjectInfo.ObjectSchema) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema) > 0 Then
+        If Not string.IsNullOrEmpty(ConnectionData.ObjectInfo.ObjectSchema) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.ObjectInfo.ObjectSchema)
-        ElseIf Not string.IsNullOrEmpty(ConnectionData.Connection.Database) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database) > 0 Then
+        ElseIf Not string.IsNullOrEmpty(ConnectionData.Connection.Database) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.Database)
-        ElseIf Not string.IsNullOrEmpty(ConnectionData.Connection.UserName) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName) > 0 Then
+        ElseIf Not string.IsNullOrEmpty(ConnectionData.Connection.UserName) AndAlso ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName) > -1 Then
             ComboBoxTableSchema.SelectedIndex = ComboBoxTableSchema.Items.IndexOf(ConnectionData.Connection.UserName)
         Else
             ComboBoxTableSchema.SelectedIndex = 0
