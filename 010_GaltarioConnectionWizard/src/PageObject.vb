@@ -202,15 +202,17 @@ Public Class PageObject
         Next
 
         ' On SQL servers, index 0 is the "(Default)" entry. It is kept only when
-        ' CreatedFromExistingObject is set. Otherwise the first real list at index 1 is preferred.
-        If selectedIndex > 0 Then
+        ' CreatedFromExistingObject is set. Otherwise the first real list is preferred: index 1
+        ' there, index 0 on other servers.
+        Dim hasRootItem As Boolean = ConnectionData.Connection.Provider.Server.IsSqlDB
+        If selectedIndex > 0 OrElse (selectedIndex = 0 AndAlso Not hasRootItem) Then
             ComboBoxQueryList.SelectedIndex = selectedIndex
         ElseIf selectedIndex = 0 And CreatedFromExistingObject Then
             ComboBoxQueryList.SelectedIndex = selectedIndex
         ElseIf ComboBoxQueryList.Items.Count = 1 Then
             ComboBoxQueryList.SelectedIndex = 0
         ElseIf ComboBoxQueryList.Items.Count > 1 Then
-            ComboBoxQueryList.SelectedIndex = 1
+            ComboBoxQueryList.SelectedIndex = If(hasRootItem, 1, 0)
         End If
 
         FillTableObjects()

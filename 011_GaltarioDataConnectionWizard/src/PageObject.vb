@@ -70,7 +70,7 @@ Public Class PageObject
             If CheckBoxEnableQueryList.Checked Then
                 CheckBoxEnableQueryList.Checked = False
             End If
-        ElseIf Not CheckBoxEnableQueryList.Checked Then
+        ElseIf Not CheckBoxEnableQueryList.Checked AndAlso CheckBoxEnableQueryList.Enabled Then
             CheckBoxEnableQueryList.Checked = True
         End If
     End Sub
@@ -143,9 +143,10 @@ Public Class PageObject
                 index = i : Exit For
             End If
         Next
-        ' Index 0 is the root item, so it is chosen only for existing objects. With two or more
+        ' Index 0 is the root item when present, so it is chosen only for existing objects. With two or more
         ' items and no match, the first loaded list is chosen.
-        If index > 0 Then
+        Dim hasRootItem As Boolean = Not ConnectionData.Connection.Provider.Server.IsOData
+        If index > 0 OrElse (index = 0 AndAlso Not hasRootItem) Then
             ComboBoxQueryList.SelectedIndex = index
         ElseIf index = 0 And CreatedFromExistingObject Then
             ' Select the only existing Query List when obtaining information from existing query
@@ -153,7 +154,7 @@ Public Class PageObject
         ElseIf ComboBoxQueryList.Items.Count = 1 Then
             ComboBoxQueryList.SelectedIndex = 0
         ElseIf ComboBoxQueryList.Items.Count > 1 Then
-            ComboBoxQueryList.SelectedIndex = 1
+            ComboBoxQueryList.SelectedIndex = If(hasRootItem, 1, 0)
         End If
         FillTableObjects()
     End Sub
