@@ -64,7 +64,7 @@ Public Class PageProvider
         End Try
         TableProviders.AutoGenerateColumns = False
         TableProviders.DataSource = ProviderList
-        TextBoxProviderComment.DataBindings.Add("Text", ProviderList, "Message")
+        If TextBoxProviderComment.DataBindings("Text") Is Nothing Then TextBoxProviderComment.DataBindings.Add("Text", ProviderList, "Message")
         ' Switches the connection to its generic provider when the two names differ by more than
         ' case.
         If Not String.Equals(ConnectionData.Connection.Provider.Provider, ConnectionData.Connection.Provider.ProviderGeneric, StringComparison.OrdinalIgnoreCase) Then
