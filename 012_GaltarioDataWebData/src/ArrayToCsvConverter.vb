@@ -53,7 +53,7 @@ Public Class ArrayToCsvConverter
             Return Nothing
         End If
         Dim sb As New StringBuilder
-        Dim isRowNum As Boolean = dataArray(0, 0).ToString = "_RowNum"
+        Dim isRowNum As Boolean = dataArray(0, 0) IsNot Nothing AndAlso dataArray(0, 0).ToString = "_RowNum"
         Dim hasRowNum As Boolean = If(isRowNum AndAlso SkipRowNum = False, 1, 0)
         Dim minRow As Integer = If(isRowNum, 1, 0)
         ' Column index from which a separator goes before each value. It starts one column later

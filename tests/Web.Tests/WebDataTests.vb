@@ -61,6 +61,8 @@ Public Class WebDataTests
         converter.SkipRowNum = True
         converter.Separator = ","
         Assert.StartsWith("Name,Qty" & nl & """a;b"",1.5", converter.ConvertArrayToCsv(arr))
+        ' an empty first header cell, as a sheet range may have it
+        Assert.Equal(",Name" & nl & """x"",""a""" & nl, converter.ConvertArrayToCsv({{Nothing, "x"}, {"Name", "a"}}))
     End Sub
 
 End Class
