@@ -421,6 +421,11 @@ Friend Class ParserXml
                         End If
                         'empty elements are convenient for XML attributes
                         Dim isEmptyElement As Boolean = reader.IsEmptyElement
+                        If String.Equals(reader.LocalName, "link", StringComparison.Ordinal) AndAlso
+                           String.Equals(reader.GetAttribute("rel"), "next", StringComparison.Ordinal) Then
+                            Dim nextHref As String = reader.GetAttribute("href")
+                            If Not String.IsNullOrEmpty(nextHref) Then nextLinks.Add(nextHref)
+                        End If
                         propData = Nothing
                         ' IsEmptyElement is captured before this loop because, once
                         ' MoveToAttribute has moved the reader onto an attribute, it no longer
@@ -458,7 +463,11 @@ Friend Class ParserXml
                                         Case ColumnDataType.StringType
                                             arr(propData.OutputColumnIndex, rowNum) = propValue
                                         Case ColumnDataType.DateTimeType
-                                            arr(propData.OutputColumnIndex, rowNum) = XmlConvert.ToDateTime(propValue, XmlDateTimeSerializationMode.RoundtripKind)
+                                            Try
+                                                arr(propData.OutputColumnIndex, rowNum) = XmlConvert.ToDateTime(propValue, XmlDateTimeSerializationMode.RoundtripKind)
+                                            Catch ex As System.FormatException
+                                                arr(propData.OutputColumnIndex, rowNum) = propValue
+                                            End Try
                                     End Select
                                 End If
                             End If
@@ -489,7 +498,11 @@ Friend Class ParserXml
                                     Case ColumnDataType.StringType
                                         arr(cData.OutputColumnIndex, rowNum) = propValue
                                     Case ColumnDataType.DateTimeType
-                                        arr(cData.OutputColumnIndex, rowNum) = XmlConvert.ToDateTime(propValue, XmlDateTimeSerializationMode.RoundtripKind)
+                                        Try
+                                            arr(cData.OutputColumnIndex, rowNum) = XmlConvert.ToDateTime(propValue, XmlDateTimeSerializationMode.RoundtripKind)
+                                        Catch ex As System.FormatException
+                                            arr(cData.OutputColumnIndex, rowNum) = propValue
+                                        End Try
                                 End Select
                             End If
                         End If

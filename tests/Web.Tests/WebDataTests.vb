@@ -40,6 +40,19 @@ Public Class WebDataTests
     End Sub
 
     <Fact>
+    Public Sub GetWebData_Xml_FollowsNextLink_AndKeepsTextInDateColumn()
+        Using server As New LocalServer()
+            server.Add("/xp1", "<?xml version=""1.0""?><items><item><Name>a</Name><When>2024-01-02</When></item><item><Name>b</Name><When>unknown</When></item>" &
+                       "<link rel=""next"" href=""" & server.Url & "xp2""/></items>", "application/xml")
+            server.Add("/xp2", "<?xml version=""1.0""?><items><item><Name>c</Name><When>2024-03-04</When></item></items>", "application/xml")
+            Dim arr(,) As Object = Nothing
+            Assert.Equal(200, WebDataClient.GetWebData(server.Url & "xp1", arr))
+            Assert.Equal({"Name", "a", "b", "c"}, Enumerable.Range(0, arr.GetLength(1)).Select(Function(r) arr(1, r)))
+            Assert.Equal(New Object() {New Date(2024, 1, 2), "unknown", New Date(2024, 3, 4)}, {arr(2, 1), arr(2, 2), arr(2, 3)})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GetTextData_Csv_QuotesSeparatorsAndLineBreaks()
         Dim arr(,) As Object = Nothing
         Assert.Equal(200, WebDataClient.GetTextData("_RowNum;Name;Note" & vbLf & "7;""x;""""y"""""";" & vbLf & "8;""two" & vbLf & "lines"";n", arr))
