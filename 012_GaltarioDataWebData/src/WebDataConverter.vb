@@ -1,4 +1,5 @@
 Imports System.Globalization
+Imports System.Linq
 
 Friend NotInheritable Class WebDataConverter
 
@@ -68,7 +69,8 @@ Friend NotInheritable Class WebDataConverter
 
                 ' Values with a leading zero, such as "007", keep the column as text so the
                 ' zeros survive, while "0.5" can still be numeric.
-                If sValue.StartsWith("0", System.StringComparison.Ordinal) AndAlso Not sValue.StartsWith("0.", System.StringComparison.Ordinal) Then
+                If sValue.StartsWith("0", System.StringComparison.Ordinal) AndAlso Not sValue.StartsWith("0.", System.StringComparison.Ordinal) AndAlso
+                   sValue.Length > 1 AndAlso sValue.All(AddressOf Char.IsDigit) Then
                     dType = DataType.StringType
                 ElseIf sValue.IndexOf(","c) > 0 AndAlso
                    Double.TryParse(sValue, numberStyle, cultInfo, dValue) Then
@@ -127,7 +129,7 @@ Friend NotInheritable Class WebDataConverter
             ' Values that fail to parse keep their original string.
             Select Case dType
                 Case DataType.DoubleType
-                    For rowNum As Integer = 0 To dataArray.GetLength(1) - 1
+                    For rowNum As Integer = 1 To dataArray.GetLength(1) - 1
                         rValue = dataArray(colNum, rowNum)
                         If rValue Is Nothing Then Continue For
                         Dim sValue As String = CStr(rValue)
@@ -142,7 +144,7 @@ Friend NotInheritable Class WebDataConverter
                         End If
                     Next
                 Case DataType.DateType
-                    For rowNum As Integer = 0 To dataArray.GetLength(1) - 1
+                    For rowNum As Integer = 1 To dataArray.GetLength(1) - 1
                         rValue = dataArray(colNum, rowNum)
                         If rValue Is Nothing Then Continue For
                         Dim sValue As String = CStr(rValue)

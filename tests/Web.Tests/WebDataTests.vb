@@ -63,6 +63,11 @@ Public Class WebDataTests
         arr = Nothing
         Assert.Equal(200, WebDataClient.GetTextData("plain text", arr))
         Assert.Null(arr)
+        ' A zero does not keep a number column as text, and the header row stays text.
+        arr = Nothing
+        Assert.Equal(200, WebDataClient.GetTextData("Name,Qty,2024" & vbLf & "a,0,5" & vbLf & "b,2,6", arr))
+        Assert.Equal(New Object() {"Qty", 0.0, 2.0}, {arr(2, 0), arr(2, 1), arr(2, 2)})
+        Assert.Equal(New Object() {"2024", 5.0, 6.0}, {arr(3, 0), arr(3, 1), arr(3, 2)})
     End Sub
 
     <Fact>
