@@ -139,7 +139,7 @@ Public Class DbBatchCommand
         If _RowCount = 0 Then
             'Initialize our data array
             ReDim _Data(_Parameters.Count - 1, _Capacity - 1)
-        ElseIf _RowCount + 1 = _Capacity Then
+        ElseIf _RowCount + 1 >= _Capacity Then
             'Increment our data array by 100
             _Capacity = _Capacity + 100
             ' Growth happens when one slot is left. With capacity 10, the tenth row (index 9)
@@ -222,7 +222,7 @@ Public Class DbBatchCommand
 
         ' Database processing to escape single quote to prevent SQL Injection
 
-        If row < 0 OrElse row > _Capacity - 1 Then Return Nothing
+        If row < 0 OrElse row > _RowCount - 1 Then Return Nothing
 
         Dim val As Object
         Dim valString As String
