@@ -429,19 +429,26 @@ Friend NotInheritable Class DbConnectionManager
 			Return connectionString
 		End If
 
-		Dim prcEndIndex As Integer = connectionString.IndexOf("%"c, prcBeginIndex + 1)
-		If prcEndIndex < 0 Then
-			Return connectionString
-		End If
+		Do While prcBeginIndex >= 0
 
-		Dim prcName As String = connectionString.Substring(prcBeginIndex + 1, prcEndIndex - prcBeginIndex - 1)
-		Dim prcValue As String = Environment.GetEnvironmentVariable(prcName)
+			Dim prcEndIndex As Integer = connectionString.IndexOf("%"c, prcBeginIndex + 1)
+			If prcEndIndex < 0 Then
+				Return connectionString
+			End If
 
-		If String.IsNullOrEmpty(prcValue) Then
-			Return connectionString
-		End If
+			Dim prcName As String = connectionString.Substring(prcBeginIndex + 1, prcEndIndex - prcBeginIndex - 1)
+			Dim prcValue As String = Environment.GetEnvironmentVariable(prcName)
 
-		Return connectionString.Remove(prcBeginIndex, (prcEndIndex - prcBeginIndex) + 1).Insert(prcBeginIndex, prcValue)
+			If String.IsNullOrEmpty(prcValue) Then
+				prcBeginIndex = prcEndIndex
+			Else
+				connectionString = connectionString.Remove(prcBeginIndex, (prcEndIndex - prcBeginIndex) + 1).Insert(prcBeginIndex, prcValue)
+				prcBeginIndex = connectionString.IndexOf("%"c, prcBeginIndex + prcValue.Length)
+			End If
+
+		Loop
+
+		Return connectionString
 
 	End Function
 
@@ -472,9 +479,7 @@ Friend NotInheritable Class DbConnectionManager
 	Private Shared Function CorrectConnectionCertificate(connection As DbConnection) As Boolean
 
 		Dim substringList() As String = { _
-				";TrustServerCertificate=True", _
-				";Encrypt=Yes", _
-				";SSCE:Encrypt Database=True" _
+				";TrustServerCertificate=True" _
 			}
 
 		For Each substring In substringList
