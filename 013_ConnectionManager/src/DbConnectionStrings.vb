@@ -85,7 +85,7 @@ Public NotInheritable Class DbConnectionStrings
         ' This check must stay ahead of the Server= and Data Source= checks. A descriptor holds
         ' "(SERVER=DEDICATED)", which the substring search for "Server=" would hit, and Data
         ' Source= would return the whole "(DESCRIPTION=..." text up to the next semicolon.
-        If (connectionString.IndexOf("(DESCRIPTION=(ADDRESS_LIST=", System.StringComparison.OrdinalIgnoreCase) >= 0) Then
+        If (connectionString.IndexOf("(DESCRIPTION=", System.StringComparison.OrdinalIgnoreCase) >= 0) Then
             Return OracleServer(connectionString)
         End If
         If (connectionString.IndexOf("Server=", System.StringComparison.OrdinalIgnoreCase) >= 0) Then Return GetTerm(connectionString, "Server=")
@@ -415,7 +415,7 @@ Public NotInheritable Class DbConnectionStrings
                         ' not written.
                         credentials = If(String.IsNullOrEmpty(password), "", String.Format(CultureInfo.InvariantCulture, ";Password={0}", password))
                     Case DbProviderType.SqlServerCeOleDb
-                        credentials = If(String.IsNullOrEmpty(userName), "", String.Format(CultureInfo.InvariantCulture, ";SSCE:Database Password={0}", password))
+                        credentials = If(String.IsNullOrEmpty(password), "", String.Format(CultureInfo.InvariantCulture, ";SSCE:Database Password={0}", password))
                     Case DbProviderType.DB2Net
                         ' DB2 .NET takes UserID= with no space, read back through USERID=.
                         credentials = If(String.IsNullOrEmpty(userName), ";Integrated Security=SSPI", String.Format(CultureInfo.InvariantCulture, ";UserID={0};Password={1}", userName, password))
