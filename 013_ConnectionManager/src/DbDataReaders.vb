@@ -172,7 +172,7 @@ Public NotInheritable Class DbDataReaders
         Else
             ' Only the first column of the first row is read. With no rows, the context is
             ' left unchanged.
-            If reader.Read() Then context = CType(reader.GetValue(0), T)
+            If reader.Read() Then context = If(reader.IsDBNull(0), Nothing, CType(reader.GetValue(0), T))
         End If
     End Sub
 
@@ -235,7 +235,7 @@ Public NotInheritable Class DbDataReaders
                     Case "System.TimeSpan"
                         timeSpan = CType(Value, TimeSpan)
                         'This code speeds up teradata slightly
-                        result(x, rowCount) = timeSpan.ToString("hh\:mm\:ss", CultureInfo.InvariantCulture)
+                        result(x, rowCount) = If(timeSpan.Ticks < 0, "-", "") & Math.Abs(timeSpan.Days * 24 + timeSpan.Hours).ToString("00", CultureInfo.InvariantCulture) & timeSpan.ToString("\:mm\:ss", CultureInfo.InvariantCulture)
                     Case "System.Guid"
                         result(x, rowCount) = CType(Value, Guid).ToString()
                     Case Else
@@ -307,7 +307,7 @@ Public NotInheritable Class DbDataReaders
                     Case "System.TimeSpan"
                         timeSpan = CType(Value, TimeSpan)
                         'This code speeds up teradata slightly
-                        result(x + 1, rowCount) = timeSpan.ToString("hh\:mm\:ss", CultureInfo.InvariantCulture)
+                        result(x + 1, rowCount) = If(timeSpan.Ticks < 0, "-", "") & Math.Abs(timeSpan.Days * 24 + timeSpan.Hours).ToString("00", CultureInfo.InvariantCulture) & timeSpan.ToString("\:mm\:ss", CultureInfo.InvariantCulture)
                     Case "System.Guid"
                         result(x + 1, rowCount) = CType(Value, Guid).ToString()
                     Case "MySql.Data.Types.MySqlDateTime"

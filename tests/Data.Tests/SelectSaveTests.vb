@@ -39,6 +39,15 @@ Public Class SelectSaveTests
         Assert.Equal({"apple", "pear"}, name.Values.Select(Function(v) CStr(v.Value)))
     End Sub
 
+    <Theory>
+    <InlineData("MySql.Data.MySqlClient", MySqlCs, "SELECT CAST('25:30:00' AS TIME) AS t1, CAST('-01:15:00' AS TIME) AS t2")>
+    <InlineData("Npgsql", PgCs, "SELECT INTERVAL '25:30:00' AS t1, INTERVAL '-01:15:00' AS t2")>
+    Public Sub SelectsTimesOfADayOrMoreAndNegativeTimesWhole(providerName As String, connectionString As String, sql As String)
+        Dim data As Object(,) = New Object(,) {}
+        Assert.True(Loader(Connect(providerName, connectionString)).LoadDataToArray(sql, data), DbLastExecuteStatus.LastMessage)
+        Assert.Equal({"25:30:00", "-01:15:00"}, {CStr(data(1, 1)), CStr(data(2, 1))})
+    End Sub
+
     ''' <summary>Rows as the add-in holds them: [column, row], row 0 the header, column 0 the row number.</summary>
     Private Shared Function Rows(ParamArray values As Object()()) As Object(,)
         Dim a(values(0).Length - 1, values.Length - 1) As Object
