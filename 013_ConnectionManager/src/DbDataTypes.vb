@@ -386,6 +386,14 @@ Public Class DbDataTypes
                   ' both stay in the next piece.
                   size -= 1
                 End If
+                'keep each doubled quote in one piece
+                Dim quoteCount As Integer = 0
+                While quoteCount < size AndAlso sqlText(startIndex + size - 1 - quoteCount) = "'"c
+                  quoteCount += 1
+                End While
+                If quoteCount Mod 2 = 1 Then
+                  size -= 1
+                End If
                 If value.Length > 0 Then
                   value.Append(" || ")
                 End If
