@@ -20,15 +20,16 @@ Public Class DbObjectConnection
 
     ''' <summary>
     ''' Batches change events. While a connection string is being parsed, every name is queued and
-    ''' raised only just before the ExcelConnectionString event. Any other name clears both cached
-    ''' strings and is followed by ExcelConnectionString. Every path that gets past the early
+    ''' raised only just before the ExcelConnectionString event. Any other name except
+    ''' DatabaseConnectionString clears both cached strings and is followed by
+    ''' ExcelConnectionString. Every path that gets past the early
     ''' returns ends with DatabaseConnectionString.
     ''' </summary>
     Protected Sub NotifyPropertyChanged(ByVal propertyName As String)
 
         If PropertyChangedEvent Is Nothing Then
             ' No subscribers -> reset cached connection string
-            If Not ConnectionStringChanging AndAlso Not String.Equals(propertyName, "ExcelConnectionString", StringComparison.Ordinal) Then ResetConnectionString()
+            If Not ConnectionStringChanging AndAlso Not String.Equals(propertyName, "ExcelConnectionString", StringComparison.Ordinal) AndAlso Not String.Equals(propertyName, "DatabaseConnectionString", StringComparison.Ordinal) Then ResetConnectionString()
             Return
         End If
         If ConnectionStringChanging Then
@@ -42,6 +43,8 @@ Public Class DbObjectConnection
             Next
             delayedEvents.Clear()
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("ExcelConnectionString"))
+        ElseIf String.Equals(propertyName, "DatabaseConnectionString", StringComparison.Ordinal) Then
+            ' Keep cached connection strings; the event is raised below
         Else
             ' Reset cached connection string
             ResetConnectionString()
