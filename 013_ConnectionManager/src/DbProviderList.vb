@@ -121,7 +121,9 @@ Friend NotInheritable Class DbProviderList
 		End Select
 
            For I As Integer = 1 To S.Length - 1
+               Dim Parent As Microsoft.Win32.RegistryKey = RK
                RK = RK.OpenSubKey(S(I))
+               If I > 1 Then Parent.Close()
                If RK Is Nothing Then
                    Return B
                End If
