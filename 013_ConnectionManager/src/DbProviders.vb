@@ -125,9 +125,9 @@ Public NotInheritable Class DbProviders
             serverType = DbServerType.SqlServerCE
             providerType = DbProviderType.SqlServerCeOleDb
         Else
-            ' All unrecognised OLE DB providers share the empty ID and therefore one cached
-            ' DbProvider.
-            providerID = ""
+            ' All unrecognised OLE DB providers share the ID "Provider=" and therefore one cached
+            ' DbProvider, apart from other kinds.
+            providerID = "Provider="
             serverType = DbServerType.Unknown
             providerType = DbProviderType.Unknown
             Return
@@ -187,10 +187,10 @@ Public NotInheritable Class DbProviders
             providerType = DbProviderType.Unknown
 
             ' Drivers not known by name are identified by their DLL file. Only SQORA32.DLL is
-            ' mapped, to Oracle, and every other case clears the ID.
+            ' mapped, to Oracle, and every other case keeps only the "Driver=" prefix as the ID.
             Dim dllName As String = OdbcTools.OdbcDriverFile(providerID)
             If String.IsNullOrEmpty(dllName) Then
-                providerID = ""
+                providerID = "Driver="
                 Return
             End If
             ' The comparison is done in upper case with the invariant culture, so it is
@@ -199,7 +199,7 @@ Public NotInheritable Class DbProviders
                 serverType = DbServerType.Oracle
                 providerType = DbProviderType.OracleOdbc
             Else
-                providerID = ""
+                providerID = "Driver="
                 Return
             End If
         End If
@@ -322,8 +322,7 @@ Public NotInheritable Class DbProviders
             providerType = DbProviderType.SQLiteNet
             serverType = DbServerType.SQLite
         Else
-            ' Unknown .NET strings get an empty name and ID, sharing the empty-ID cache entry
-            ' with unknown OLE DB strings.
+            ' Unknown .NET strings get an empty name and ID.
             providerName = ""
             providerClassType = DbProviderClassType.Net
             providerType = DbProviderType.Unknown
@@ -412,6 +411,18 @@ Public NotInheritable Class DbProviders
         ' Clearing drops entries added by earlier GetProvider calls, so the first list holds
         ' only recognised installed providers plus the two Galtario ones.
         _ProviderInfoList.Clear()
+        ' The memo and the cached shared providers are reset too, so they are fetched again
+        ' from the rebuilt list.
+        LastProvider = Nothing
+        LastProviderName = Nothing
+        LastConnectionString = Nothing
+        _SqlServerOleDbProvider = Nothing
+        _SqlServerNetProvider = Nothing
+        _SqlServerCeNetProvider = Nothing
+        _NuoDbNetProvider = Nothing
+        _PostgreSqlNetProvider = Nothing
+        _WebProvider = Nothing
+        _TextProvider = Nothing
         Dim infoList As IList(Of KeyValuePair(Of String, String)) = DbProviderList.GetProviders()
         Dim webFound As Boolean = False
         Dim textFound As Boolean = False
@@ -454,7 +465,7 @@ Public NotInheritable Class DbProviders
                 ' the same providerID overwrite each other instead of throwing.
                 _ProviderInfoList(providerID) = installedProvider
             End If
-            dictionary(providerType) = installedProvider
+            dictionary(installedProvider.ProviderType) = installedProvider
             installedProvider.Description = info.Value
             installedProvider.Installed = True
         Next
