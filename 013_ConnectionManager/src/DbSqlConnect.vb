@@ -213,6 +213,7 @@ Public NotInheritable Class DbSqlConnect
                 '  command object needs a reference to the current connection
                 '  -----------------------------------------------------------------------------
                 Dim command As DbCommand = myDbConnection.CreateCommand()
+                Dim saveUseTransaction As Boolean = UseTransaction
                 Try
                     command.Connection = myDbConnection
                     command.CommandType = CommandType.Text
@@ -297,6 +298,7 @@ Public NotInheritable Class DbSqlConnect
                     End If
                     Throw
                 Finally
+                    UseTransaction = saveUseTransaction
                     If Not command Is Nothing Then
                         command.Dispose()
                     End If
@@ -455,6 +457,8 @@ Public NotInheritable Class DbSqlConnect
                     If UseTransaction = False Then
                         If Not myInfoMessageHandler Is Nothing Then
                             myInfoMessageHandler.InternalInfoMessageHandler(ex.Message)
+                        Else If Not IsCommentOnlyCommand(commands(i).CommandText) Then
+                            Throw
                         End If
                     Else If IsCommentOnlyCommand(commands(i).CommandText) Then
                     Else

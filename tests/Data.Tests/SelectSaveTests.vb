@@ -162,4 +162,18 @@ Public Class SelectSaveTests
         Assert.Equal({7, "O'Hara"}, {CInt(result(1, 1)), result(2, 1)})
     End Sub
 
+    <Theory>
+    <InlineData("MySql.Data.MySqlClient", MySqlCs)>
+    <InlineData("Npgsql", PgCs)>
+    Public Sub FailingScriptIsRolledBackAndReportedAlsoAfterACommit(providerName As String, connectionString As String)
+        Dim c = Connect(providerName, connectionString)
+        Exec(c, "DROP TABLE IF EXISTS tx_items")
+        Exec(c, "CREATE TABLE tx_items (id INTEGER NOT NULL PRIMARY KEY)")
+        Exec(c, "COMMIT") ' one command ending in COMMIT: run without a transaction
+        Assert.False(Loader(c).ExecuteNonQuery("INSERT INTO tx_items (id) VALUES (1); INSERT INTO tx_items (id) VALUES (1)", Nothing))
+        Dim result As Object(,) = New Object(,) {}
+        Assert.True(Loader(c).LoadDataToArray("SELECT id FROM tx_items", result), DbLastExecuteStatus.LastMessage)
+        Assert.Equal(1, result.GetLength(1)) ' the header row only: the first insert was rolled back
+    End Sub
+
 End Class
