@@ -179,7 +179,8 @@ Public NotInheritable Class DbSqlHelper
 
     command = command.TrimEnd()
 
-    If command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) Then
+    If command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) AndAlso
+       (command.Length = 2 OrElse Char.IsWhiteSpace(command(command.Length - 3)) OrElse command(command.Length - 3) = ";"c) Then
       command = command.Substring(0, command.Length - 2).TrimEnd()
     End If
     If command.EndsWith(";", StringComparison.Ordinal) Then
@@ -502,6 +503,7 @@ Public NotInheritable Class DbSqlHelper
 
         ' A value with a time part is rejected for a date-only type.
         If dt.Date <> dt Then
+          errorMessage = "Enter a date value"
           Return False
         Else
           excelValue = dt
@@ -519,6 +521,7 @@ Public NotInheritable Class DbSqlHelper
 
         ' A date part of either the default date or the OLE zero date counts as a pure time.
         If dt.Date <> Nothing AndAlso dt.Date <> OleMinDate Then
+          errorMessage = "Enter a time value"
           Return False
         Else
           excelValue = dt
@@ -614,11 +617,11 @@ Public NotInheritable Class DbSqlHelper
         Return CStr(excelValue)
 
       Case DbExcelType.IntegerType
-        ' ToString uses the current culture, matching the culture tried first when parsing back.
-        Return excelValue.ToString()
+        ' Formatted with the invariant culture, matching the culture tried first when parsing back.
+        Return Convert.ToString(excelValue, CultureInfo.InvariantCulture)
 
       Case DbExcelType.DoubleType
-        Return excelValue.ToString()
+        Return Convert.ToString(excelValue, CultureInfo.InvariantCulture)
 
       Case DbExcelType.DateTimeOffsetType
         Return CDate(excelValue).ToString(CultureInfo.CurrentCulture)
