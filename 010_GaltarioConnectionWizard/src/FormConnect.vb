@@ -574,6 +574,7 @@ Public Class FormConnect
   Private Sub ButtonFinish_Click(sender As System.Object, e As System.EventArgs) Handles ButtonFinish.Click
     If Not SelectedPage.Confirm() Then
       'incorrect input data
+      Me.DialogResult = DialogResult.None
       Exit Sub
     End If
     If DialogMode = ConnectDialogMode.ChangeConnection Then

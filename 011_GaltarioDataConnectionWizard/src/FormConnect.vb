@@ -440,7 +440,10 @@ Partial Public Class FormConnect
 	End Sub
 
 	Private Sub ButtonFinish_Click(sender As Object, e As EventArgs) Handles ButtonFinish.Click
-		If Not SelectedPage.Confirm Then Return
+		If Not SelectedPage.Confirm Then
+			Me.DialogResult = DialogResult.None
+			Return
+		End If
 		With ConnectionData
 			Select Case DialogMode
 				Case ConnectDialogMode.ConnectDB

@@ -209,7 +209,10 @@ Public Class FormConnect
   End Sub
 
   Private Sub ButtonFinish_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonFinish.Click
-    If Not SelectedPage.Confirm() Then Return
+    If Not SelectedPage.Confirm() Then
+      Me.DialogResult = DialogResult.None
+      Return
+    End If
     Me.Close()
   End Sub
 
@@ -236,10 +239,12 @@ Public Class FormConnect
   End Sub
 
   ''' <summary>
-  ''' On the connection page any server type not listed throws UnsupportedDbFeaturesException.
+  ''' On the connection page OData uses the general topic; any other server type not listed throws
+  ''' UnsupportedDbFeaturesException.
   ''' </summary>
   Private Function GetTopicID() As String
-    If SelectedPage.Name = TabConnectDB.Name Then
+    If SelectedPage.Name = TabConnectDB.Name AndAlso
+       Not Me.ConnectionData.Connection.Provider.Server.IsOData Then
       ' Return different topic IDs for different providers.
       Select Case Me.ConnectionData.Connection.Provider.Server.ServerType
         Case DbServerType.SqlServer
