@@ -124,7 +124,7 @@ Public Class FormCreateSqlServerCeDatabase
         OpenFileDialog1.FileName = Me.FileName
 
         If (Not String.IsNullOrEmpty(OpenFileDialog1.InitialDirectory)) Then
-        ElseIf Not String.IsNullOrEmpty(Me.FileName) AndAlso Me.FileName.IndexOf("|"c) < 0 AndAlso Not String.IsNullOrEmpty(Path.GetDirectoryName(Me.FileName)) Then
+        ElseIf Not String.IsNullOrEmpty(Me.FileName) AndAlso Me.FileName.IndexOfAny(Path.GetInvalidPathChars()) < 0 AndAlso Not String.IsNullOrEmpty(Path.GetDirectoryName(Me.FileName)) Then
             OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(Me.FileName)
         Else
             OpenFileDialog1.InitialDirectory = Me.InitialDirectory
@@ -190,7 +190,7 @@ Public Class FormCreateSqlServerCeDatabase
             End If
 
             ' the semicolon char can cause connection string syntax error if it exists in file name
-            If fileName.IndexOfAny(New Char() {";"c}) > 0 Then
+            If fileName.IndexOfAny(New Char() {";"c}) >= 0 Then
                 Return False
             End If
 
