@@ -293,7 +293,7 @@ Public Class PageConnectDB
                         _DatabaseList.Add(ConnectionData.Connection.Database)
                     End If
                 End If
-                Me.IsNativeSecurity = Not ConnectionData.Connection.IntegratedSecurity
+                NotifyPropertyChanged("IsNativeSecurity")
                 Me.IsDatabaseSelected = String.IsNullOrEmpty(ConnectionData.Connection.FileName)
                 UpdateBindedControls()
                 UpdateConnectionStatus()
@@ -413,7 +413,7 @@ Public Class PageConnectDB
         Set(ByVal value As Boolean)
             ' This comparison is true only when the logon mode actually changes, so no
             ' notification is raised for a no-op.
-            If ConnectionData.Connection.IntegratedSecurity = Not value Then
+            If ConnectionData.Connection.IntegratedSecurity = value Then
                 ConnectionData.Connection.IntegratedSecurity = Not value
                 NotifyPropertyChanged("IsNativeSecurity")
             End If
