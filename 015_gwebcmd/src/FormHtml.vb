@@ -82,9 +82,9 @@ Public Class FormHtml
         result.Height += 40
 
         ' A wide, flat page gets a taller height: width 500 and height 100 give 161.8 < 500, so
-        ' height becomes 809.
+        ' height becomes 309.
         If (result.Height * 1.618 < result.Width) Then
-            result.Height = CInt(Math.Round(result.Width * 1.618))
+            result.Height = CInt(Math.Round(result.Width / 1.618))
         End If
 
         Return result
