@@ -89,7 +89,7 @@ Friend NotInheritable Class HtmlNextPage
     Friend Shared Sub GetIeNextLink(ByVal doc As Object, ByVal url As String, ByRef nextUrl As String)
         Dim links As New List(Of PageLink)
 
-        For Each elem As Object In DirectCast(CallByName(doc, "anchors", CallType.Get), IEnumerable(Of Object))
+        For Each elem As Object In DirectCast(CallByName(doc, "anchors", CallType.Get), System.Collections.IEnumerable)
             Dim href As String = GetAttributeText(elem, "href")
             Dim value As String = Trim(CStr(CallByName(elem, "innerText", CallType.Get)))
             If Not String.IsNullOrEmpty(href) AndAlso Not String.IsNullOrEmpty(value) Then
@@ -104,7 +104,7 @@ Friend NotInheritable Class HtmlNextPage
 
     Private Shared Function GetAttributeText(ByVal element As Object, ByVal name As String) As String
         Dim attr As Object = CallByName(element, "getAttribute", CallType.Get, name)
-        Console.WriteLine(attr)
+        Debug.WriteLine(attr)
         ' A non-string attribute value becomes Nothing, which the caller skips as an empty
         ' href.
         Return If(TypeOf attr Is String, CStr(attr).Trim(), Nothing)
@@ -118,7 +118,7 @@ Friend NotInheritable Class HtmlNextPage
         If Not String.IsNullOrEmpty(url) Then
             Try
                 Dim parsedUri As New Uri(url)
-                rootUrl = url.Substring(0, url.IndexOf(parsedUri.Host, StringComparison.Ordinal) + parsedUri.Host.Length) & "/"
+                rootUrl = parsedUri.GetLeftPart(UriPartial.Authority) & "/"
             Catch ex As Exception
             End Try
         End If
