@@ -96,9 +96,9 @@ Public Class ParserCsv
             Return Nothing
         End If
         For Each seq As String In {vbCrLf, vbCr, vbLf}
-            ' The test is > 0, so a line break at position 0 is not detected. vbCrLf is tried
+            ' A line break at any position, including 0, is detected. vbCrLf is tried
             ' first so that CRLF text is not reported as vbCr.
-            If text.IndexOf(seq, StringComparison.Ordinal) > 0 Then
+            If text.IndexOf(seq, StringComparison.Ordinal) >= 0 Then
                 Return seq
             End If
         Next
