@@ -24,7 +24,7 @@ Public Class ParserHTML
             End If
             If parserParameters.TryGetValue("MaxDate", obj) Then
                 ' Without MaxDate it stays Date.MinValue, and the date filter in
-                ' GetYahooOptionsNextLinkOld then rejects every code.
+                ' GetYahooOptionsNextLinkOld then applies no upper limit.
                 MaxDate = CDate(obj)
             End If
             If Not String.IsNullOrEmpty(RootPath) Then
@@ -181,12 +181,13 @@ Public Class ParserHTML
 
         For Each dateCode As Tuple(Of String, Date) In dateCodes
             ' The first code later than the current one wins; if there is none, nextUrl is
-            ' left unchanged.
+            ' set to Nothing.
             If dateCode.Item1 > curDate Then
                 nextUrl = nextUrl.Replace(curDate, dateCode.Item1)
                 Return
             End If
         Next
+        nextUrl = Nothing
     End Sub
 
     Friend Sub GetYahooOptionsNextLinkOld(dateCodes As IList(Of Tuple(Of String, Date)),
@@ -208,7 +209,7 @@ Public Class ParserHTML
         Dim partialUrl As String = nextUrl.Substring(0, nextUrl.IndexOf(parameterNameAndEqualsSign, StringComparison.OrdinalIgnoreCase) + parameterNameAndEqualsSign.Length)
 
         For Each dateCode As Tuple(Of String, Date) In dateCodes
-            If partialUrl & dateCode.Item1 > nextUrl AndAlso dateCode.Item2 < MaxDate Then
+            If partialUrl & dateCode.Item1 > nextUrl AndAlso (MaxDate = Date.MinValue OrElse dateCode.Item2 < MaxDate) Then
                 nextUrl = partialUrl & dateCode.Item1
                 Return
             End If
