@@ -42,6 +42,7 @@ Module ExcelFunctions
         ' The Match method has a limit on the length of the string that it can
         ' process. Therefore we iterate over the array to find a match.
         If TypeOf lookupValue Is String Then
+            Dim original As String = CStr(lookupValue)
             ' Excape 'wildcard characters'.
             lookupValue = CStr(lookupValue).Replace("~", "~~").Replace("?", "~?").Replace("*", "~*")
             If CStr(lookupValue).Length > 255 Then
@@ -55,7 +56,7 @@ Module ExcelFunctions
                     count = .Row + .Rows.Count
                 End With
                 Dim data As Object(,) = app.Range(sh.Cells(1, lookupArray.Column), sh.Cells(count, lookupArray.Column)).Value
-                Dim str As String = CStr(lookupValue)
+                Dim str As String = original
                 ' The returned index is counted from sheet row 1, not from the first row of
                 ' lookupArray.
                 For i As Integer = 1 To data.GetLength(0)
