@@ -74,6 +74,7 @@ Friend NotInheritable Class ExcelFunctions
     Friend Shared Function ApplicationMatch(ByVal app As Excel.Application, ByVal lookupValue As Object, ByVal lookupArray As Excel.Range, ByVal matchType As Integer) As Integer
         If TypeOf lookupValue Is String Then
             ' Tilde is escaped first so the tildes added for ? and * are not doubled again.
+            Dim unescapedText As String = CStr(lookupValue)
             lookupValue = CStr(lookupValue).Replace("~", "~~").Replace("?", "~?").Replace("*", "~*")
             ' Match cannot take lookup text longer than 255 characters, so such values are
             ' compared cell by cell instead.
@@ -86,7 +87,7 @@ Friend NotInheritable Class ExcelFunctions
                 ur = Nothing
 
                 Dim values(,) As Object = app.Range(lookupSheet.Cells(1, lookupArray.Column), lookupSheet.Cells(count, lookupArray.Column)).Value
-                Dim s As String = CStr(lookupValue)
+                Dim s As String = unescapedText
                 Dim i As Integer
                 ' The scan starts at row 1, so i is a sheet row number. -1 means no cell matched.
                 For i = 1 To values.GetLength(0)
@@ -266,6 +267,9 @@ Friend NotInheritable Class ExcelFunctions
                 app.EnableEvents = False
                 app.CommandBars.FindControl(, 3125).Execute()
                 app.EnableEvents = True
+                If value Is Nothing Then
+                    Return
+                End If
 
             ElseIf isValueEmptyString Then
                 app.CommandBars.FindControl(, 3125).Execute()
