@@ -212,7 +212,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
                     End With
                 Else
                     ' The third argument is By, the interval for numeric grouping.
-                    c.Group(,, New Double() {gp.GroupBy})
+                    c.Group(,, gp.GroupBy)
                 End If
 
             Catch ex As _
