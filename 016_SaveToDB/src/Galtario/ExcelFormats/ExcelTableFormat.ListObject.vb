@@ -253,7 +253,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
         Dim resetSelectedRange As Range = selectedRange
         ' Activating another sheet changes the selection, so the selection on the table sheet is
         ' taken after activating and put back before leaving.
-        If activeSheet.Name <> loSheet.Name Then
+        If activeSheet.Name <> loSheet.Name OrElse activeSheet.Parent.Name <> loWS.Name Then
             app.EnableEvents = False
             loSheet.Activate()
             app.EnableEvents = True
@@ -425,18 +425,18 @@ Partial Friend NotInheritable Class ExcelTableFormat
             If notWrapTextColumns.Count >= wrapTextColumns.Count Then
                 lo.DataBodyRange.WrapText = False
                 If wrapTextColumns.Count > 0 Then
-                    Dim wrapTextUnion = wrapTextColumns(0).Range
+                    Dim wrapTextUnion = wrapTextColumns(0).DataBodyRange
                     For i = 1 To wrapTextColumns.Count - 1
-                        wrapTextUnion = app.Union(wrapTextUnion, wrapTextColumns(i).Range)
+                        wrapTextUnion = app.Union(wrapTextUnion, wrapTextColumns(i).DataBodyRange)
                     Next
                     wrapTextUnion.WrapText = True
                 End If
             Else
                 lo.DataBodyRange.WrapText = True
                 If notWrapTextColumns.Count > 0 Then
-                    Dim noWrapTextUnion = notWrapTextColumns(0).Range
+                    Dim noWrapTextUnion = notWrapTextColumns(0).DataBodyRange
                     For i = 1 To notWrapTextColumns.Count - 1
-                        noWrapTextUnion = app.Union(noWrapTextUnion, notWrapTextColumns(i).Range)
+                        noWrapTextUnion = app.Union(noWrapTextUnion, notWrapTextColumns(i).DataBodyRange)
                     Next
                     noWrapTextUnion.WrapText = False
                 End If
