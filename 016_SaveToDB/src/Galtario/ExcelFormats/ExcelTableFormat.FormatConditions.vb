@@ -170,7 +170,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 			colFConds = Nothing
 		Next c
 
-		listSeparator = CStr(app.International(XlApplicationInternational.xlColumnSeparator))
+		listSeparator = CStr(app.International(XlApplicationInternational.xlListSeparator))
 		'Restoring the original AppliesTo ranges
 		Dim body = bodyRange.FormatConditions
 		Dim addressValue As String
@@ -178,14 +178,14 @@ Partial Friend NotInheritable Class ExcelTableFormat
 			Dim dy = body.Item(sd)
 			addressValue = appliesToRanges.Item(CInt(dy.Priority))
 			If dy.AppliesTo.Address <> addressValue Then
-				' Multi-area addresses are comma-joined. Commas become Excel's column separator
-				' before the address is given to Range. A failure leaves the trimmed range in
-				' place.
+				' Multi-area addresses are comma-joined. Commas become Excel's list separator
+				' before the address is given to Range. A failure is reported and leaves the
+				' trimmed range in place.
 				addressValue = addressValue.Replace(",", listSeparator)
 				Try
 					dy.ModifyAppliesToRange(app.Range(addressValue))
 				Catch ex As COMException
-
+					MsgBox(ex.Message & vbNewLine & vbNewLine & addressValue, MsgBoxStyle.Exclamation, "Table Conditional Format Save")
 				End Try
 			End If
 		Next sd
