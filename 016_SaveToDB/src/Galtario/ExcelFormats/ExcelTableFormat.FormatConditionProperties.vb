@@ -30,6 +30,7 @@ Namespace Galtario.ExcelFormats
                 SaveObjectProperties(tmpObj, FormatConditionFontProperties, columnName, propParent & "Font.")
             End If
 
+            tmpObj = Nothing
             tmpObj = CallByName(fcObj, "Interior", CallType.Get)
             If Not tmpObj Is Nothing Then
                 SaveObjectProperties(tmpObj, FormatConditionInteriorProperties, columnName, propParent & "Interior.")
@@ -63,6 +64,7 @@ Namespace Galtario.ExcelFormats
                 LoadObjectProperties(tmpObj, FormatConditionFontProperties, columnName, propParent & "Font.", Nothing)
             End If
 
+            tmpObj = Nothing
             tmpObj = CallByName(fcObj, "Interior", CallType.Get)
             If Not tmpObj Is Nothing Then
                 LoadObjectProperties(tmpObj, FormatConditionInteriorProperties, columnName, propParent & "Interior.", Nothing)
