@@ -4,6 +4,7 @@ Imports xl = Microsoft.Office.Interop.Excel
 Imports System.Globalization
 Imports System.Runtime.InteropServices
 Imports System.Reflection
+Imports System.Linq
 Imports lp = Galtario.Core.LocalizationManager
 Imports Galtario.Data
 
@@ -199,15 +200,23 @@ Partial Friend NotInheritable Class ExcelTableFormat
                 Dim sheetName As String = leftPart.Substring(start).Replace("'", "")
                 If Not checkedNames.Contains(sheetName) Then
                     If Not ExcelFunctions.SheetExists(wb, sheetName) Then
+                        Dim newSheet As xl.Worksheet = Nothing
                         Try
                             ' The first new sheet goes after the active sheet and each later one
                             ' after the previous new sheet, so new sheets follow the order in
                             ' which the formula names them.
                             If lastSheet Is Nothing Then lastSheet = activeSheet
-                            Dim newSheet As xl.Worksheet = CType(wb.Sheets.Add(, lastSheet), xl.Worksheet)
+                            newSheet = CType(wb.Sheets.Add(, lastSheet), xl.Worksheet)
                             newSheet.Name = sheetName
                             lastSheet = newSheet
                         Catch ex As COMException
+                            ' A sheet that could not take the name is removed again.
+                            If newSheet IsNot Nothing Then
+                                Try
+                                    newSheet.Delete()
+                                Catch
+                                End Try
+                            End If
                         End Try
                     End If
                     checkedNames.Add(sheetName)
@@ -233,7 +242,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
 
         Dim replaced As Boolean = False
 
-        For Each address As String In newAddressColumns.Keys
+        For Each address As String In newAddressColumns.Keys.OrderByDescending(Function(k) k.Length)
             If formula.IndexOf(address, StringComparison.Ordinal) >= 0 Then
                 Dim column As Integer = newAddressColumns(address)
                 ' The first source entry with the same column number wins. A key with no matching
