@@ -242,6 +242,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
         Dim result As String = String.Empty
         For Each cell As Excel.Range In r
             Dim value As Object = cell.Value
+            If value Is Nothing Then value = String.Empty
             Select Case value.GetType.ToString
                 Case "System.Double"
                     value = CDbl(value).ToString(System.Globalization.CultureInfo.InvariantCulture)
@@ -251,7 +252,7 @@ Partial Friend NotInheritable Class ExcelTableFormat
                 Case "System.Boolean"
                     value = CBool(value).ToString(System.Globalization.CultureInfo.InvariantCulture)
             End Select
-            If InStr(1, result, value) = 0 Then
+            If InStr(1, result & ",", "," & value & ",") = 0 Then
                 result = result + "," + value
             End If
         Next
