@@ -204,6 +204,7 @@ Namespace SaveToDB.AppReg
                     Dim key As RegistryKey = _
                         Registry.CurrentUser.OpenSubKey(KeyName.Replace("HKEY_CURRENT_USER\", ""), True)
                     key.DeleteValue(name)
+                    key.Close()
                 End If
             Catch exArgument As ArgumentNullException
             Catch exSecurity As SecurityException
