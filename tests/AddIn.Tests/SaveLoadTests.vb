@@ -197,6 +197,40 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
+    ''' <summary>Save by merge that the database refuses (text in a number column): the add-in shows the refusal, the
+    ''' database keeps its rows and the edit stays in the table (no reload over it).</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub SaveByMerge_WithWrongType_ShowsMessageAndKeepsTheEdit(server As String)
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start(server, lo)
+            s.Type("E5", "many")
+            s.Click("ButtonDbSaveByMerge")
+            Assert.Single(s.Messages)
+            Assert.Contains("many", s.Messages(0))
+            Assert.Equal({"1 apple 10", "2 pear 20", "3 plum 30"}, Db(server))
+            Assert.Contains("2 pear many", AddInSession.Rows(lo))
+        End Using
+    End Sub
+
+    ''' <summary>Rows typed into a table loaded empty count as changes: Load asks to save them first, and Yes saves them.</summary>
+    <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
+    Public Sub Load_AfterRowsTypedIntoAnEmptyTable_AsksToSaveThem(server As String)
+        _server = server
+        Query(server, $"DROP TABLE IF EXISTS {Table}|CREATE TABLE {Table} (id int PRIMARY KEY, name varchar(20), qty int)")
+        Using s As New AddInSession()
+            Dim lo = s.Connect(server, Table)
+            Assert.Empty(AddInSession.Rows(lo))
+            ' Insert Table Row, then the row is typed in.
+            lo.ListRows.Add()
+            s.Type("C4", "5") : s.Type("D4", "kiwi") : s.Type("E4", "50")
+            s.Click("ButtonDbLoad")
+            Assert.Single(s.Messages)
+            Assert.Contains("save the changes", s.Messages(0))
+            Assert.Equal({"5 kiwi 50"}, Db(server))
+            Assert.Equal({"5 kiwi 50"}, AddInSession.Rows(lo))
+        End Using
+    End Sub
+
     ''' <summary>Manage Formats: the Last Column option and the style of a table saved in the workbook are restored.</summary>
     <Fact>
     Public Sub ManageFormats_RestoresTheLastColumnOption()

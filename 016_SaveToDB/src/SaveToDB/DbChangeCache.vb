@@ -655,8 +655,8 @@ Friend NotInheritable Class DbChangeCache
         If dbRange Is Nothing Then
             Return False
         End If
-        ' A snapshot with only its header row reports no changes.
-        If dbRange.Rows.Count <= 1 Then
+        ' A snapshot with only its header row reports no changes while the table has no rows.
+        If dbRange.Rows.Count <= 1 AndAlso sd.ListObject.ListRows.Count = 0 Then
             Return False
         End If
 
@@ -917,7 +917,7 @@ Friend NotInheritable Class DbChangeCache
         Dim col As Integer
         For Each item As KeyValuePair(Of String, Integer) In loadedFieldColumns
             If fieldColumns.TryGetValue(item.Key, col) AndAlso Left(CStr(CType(dbRange.Cells(2, col), Range).FormulaR1C1), 1) = "=" Then
-                result.Add(col, item.Value)
+                result(col) = item.Value
             End If
         Next
         Return result
@@ -1163,9 +1163,10 @@ Friend NotInheritable Class DbChangeCache
                 Return False
             End If
         ElseIf sd.IsSavedByMerge OrElse byMerge Then
-            ' In merge mode the result of ExecuteNonQuery is not checked, so this path always
-            ' returns True.
-            DbLoader.ExecuteNonQuery(dbConn, queryBuilder.Query, Nothing)
+            ' In merge mode a failed ExecuteNonQuery makes this path return False.
+            If Not DbLoader.ExecuteNonQuery(dbConn, queryBuilder.Query, Nothing) Then
+                Return False
+            End If
         Else
             If Not DbCache.ExecuteNonQuery(sd.Worksheet, dbConn, queryBuilder.Query, Nothing) Then
                 Return False
