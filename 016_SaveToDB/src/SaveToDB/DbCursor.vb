@@ -33,7 +33,8 @@ Namespace SaveToDB
             Dim rng As Excel.Range = DirectCast(ws.Cells(10, 1), Excel.Range)
 
             ' Events are off so writing the probe cell does not raise sheet change handlers. The
-            ' cell is cleared again straight after reading.
+            ' cell's previous content is put back straight after reading.
+            Dim previousFormula As Object = rng.Formula
             xlApp.EnableEvents = False
             Try
                 rng.Formula = "=ROW()"
@@ -41,7 +42,7 @@ Namespace SaveToDB
                 ' "=" leaves the local name of ROW (for example "ROW" in English). The
                 ' conditional-format formula is built with that name.
                 RowFunction = CStr(rng.FormulaLocal).Replace("()", "").Replace("=", "")
-                rng.Formula = Nothing
+                rng.Formula = previousFormula
             Finally
                 xlApp.EnableEvents = True
             End Try
@@ -85,8 +86,8 @@ Namespace SaveToDB
                 ' It assumes that the selection is inside the table.
                 cursorRow = selectedRange.Row - lo.Range.Row + If(lo.ShowHeaders, 0, 1)
 
-                ' Values above the table's cell count or below 1 fall back to the first data row.
-                If cursorRow > lo.Range.Count Then
+                ' Values above the table's row count or below 1 fall back to the first data row.
+                If cursorRow > lo.Range.Rows.Count Then
                     cursorRow = 1
                 ElseIf cursorRow < 1 Then
                     cursorRow = 1
