@@ -453,7 +453,7 @@ Friend NotInheritable Class DbDataTable
 
     requiredColumnNames = String.Join(", ", requiredNames.ToArray())
     ' Drops the leading ", " added before every name.
-    loadedColumnNames = loadedNames.ToString().Substring(2)
+    loadedColumnNames = If(loadedNames.Length > 0, loadedNames.ToString().Substring(2), String.Empty)
 
     For Each requiredName As String In requiredNames
       If Not availableNames.Contains(requiredName) Then
@@ -718,10 +718,10 @@ Friend NotInheritable Class DbDataTable
         ptc.Recordset = DbDataTableInsert.GetRecordSet(fieldValues)
 
         pt.ManualUpdate = False
-        If Not isManualUpdate Then
+        pt.RefreshTable()
+        If isManualUpdate Then
           pt.ManualUpdate = isManualUpdate
         End If
-        pt.RefreshTable()
       End If
 
       If updateSourcePivotTable Then
