@@ -71,6 +71,7 @@ Namespace SaveToDB
                 ptName = String.Format(CultureInfo.InvariantCulture, "{0}{1}{2}", baseName, suffix, nameIdx)
                 ' With On Error Resume Next, a lookup of a missing name fails without assigning,
                 ' so pt stays Nothing and that name is returned.
+                pt = Nothing
                 pt = CType(sheet.PivotTables(ptName), PivotTable)
                 If pt Is Nothing Then
                     Return ptName
@@ -562,7 +563,7 @@ Namespace SaveToDB
                         Return "'" & strValue
                     End If
                 End If
-                Return value
+                Return strValue
             Else
                 Return value
             End If
