@@ -406,7 +406,7 @@ Namespace SaveToDB.DbExcelEvents
 		Private Shared Sub ComboBoxParameter_TextChanged(
 			ByVal sender As Object, ByVal e As MyRibbonControlEventArgs)
 
-			CellInEditMode()
+			If CellInEditMode() Then Exit Sub
 
 			Dim thisControl As MyRibbonControl = CType(sender, MyRibbonControl)
 			' Each parameter box carries its parameter name in MyTag. All six boxes share this
@@ -435,7 +435,7 @@ Namespace SaveToDB.DbExcelEvents
 		''' </summary>
 		Private Shared Sub DropDownParameter_SelectionChanged(ByVal sender As System.Object, ByVal e As MyRibbonControlEventArgs)
 
-			CellInEditMode()
+			If CellInEditMode() Then Exit Sub
 
 			Dim thisControl As MyRibbonControl = CType(sender, MyRibbonControl)
 			Dim parameterName As String = CStr(thisControl.MyTag)
