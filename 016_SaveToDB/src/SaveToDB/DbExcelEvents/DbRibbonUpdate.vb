@@ -516,7 +516,7 @@ Namespace SaveToDB.DbExcelEvents
                         .ButtonFilterNewRows.Enabled = HasNewRows
                         .ButtonFilterChangedRows.Enabled = HasChangedRows
                         .ButtonFilterNewAndChangedRows.Enabled = (HasNewRows AndAlso HasChangedRows)
-                        .ButtonFilterClear.Enabled = (HasNewRows)
+                        .ButtonFilterClear.Enabled = (HasNewRows OrElse HasChangedRows)
                     End With
 
                     ' This runs after the buttons above are set, because DbFeaturesEnabled derives
