@@ -108,7 +108,8 @@ Friend Class DbHandlerInfo
                 Return False
             End If
 
-            If HandlerConnectedObject.Parameters.Count = 0 Then
+            If HandlerConnectedObject Is Nothing _
+                OrElse HandlerConnectedObject.Parameters.Count = 0 Then
                 Return False
             End If
 
