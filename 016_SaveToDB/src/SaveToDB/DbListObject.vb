@@ -712,7 +712,7 @@ Partial Friend Class DbListObject
             Next fieldName
         Finally
             If Not enableEvents Then app.EnableEvents = True
-            If allFields IsNot Nothing Then
+            If Not enableEvents Then
                 If screenUpdating Then app.ScreenUpdating = screenUpdating
             End If
         End Try
