@@ -366,7 +366,7 @@ Friend NotInheritable Class DbNamedCells
         If dbWorkbook.NamedCells.TryGetValue(ws.Name, lst) Then
             For Each name As String In lst.ToList
                 Try
-                    res(name) = app.Range(name).Value
+                    res(name) = ws.Range(name).Value
                 Catch ex As ExternalException
                     'Remove not existing cell
                     lst.Remove(name)
@@ -416,6 +416,8 @@ Friend NotInheritable Class DbNamedCells
         dbWorkbook.NamedCellsCount = nCount
         ' Workbook-level names live under the empty-string key, and sheet-scoped names live under
         ' their sheet name.
+        dbWorkbook.NamedRanges.Clear()
+        dbWorkbook.NamedCells.Clear()
         dbWorkbook.NamedCells("") = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each nm As Excel.Name In wb.Names
             Try
