@@ -432,12 +432,16 @@ Friend NotInheritable Class DbSaveAs
             IO.File.WriteAllText(If(fileName.IndexOf(";"c) > 0, fileName.Substring(0, fileName.IndexOf(";"c)), fileName), exportText, Text.Encoding.GetEncoding(exportFormat.CodePage))
         Catch ex As ArgumentException
             MsgBox(ex.Message & vbNewLine & vbNewLine & ex.StackTrace, MsgBoxStyle.Exclamation)
+            Return False
         Catch ex As IO.IOException
             MsgBox(ex.Message & vbNewLine & vbNewLine & ex.StackTrace, MsgBoxStyle.Exclamation)
+            Return False
         Catch ex As Security.SecurityException
             MsgBox(ex.Message & vbNewLine & vbNewLine & ex.StackTrace, MsgBoxStyle.Exclamation)
+            Return False
         Catch ex As NotSupportedException
             MsgBox(ex.Message & vbNewLine & vbNewLine & ex.StackTrace, MsgBoxStyle.Exclamation)
+            Return False
         End Try
 
         Return True
@@ -547,12 +551,14 @@ Friend NotInheritable Class DbSaveAs
         Dim fileName As String = Nothing
         Dim exportFormat As ExportFormat = Nothing
         Dim dlo As DbListObject = DbListObjects.GetDbListObject(lo)
+        If FileNames.TryGetValue(queryName, fileName) Then DbSaveAs.ExportFormat.ParseFileName(fileName, exportFormat)
 
         Dim includeInsert As Boolean = Not String.IsNullOrEmpty(dlo.InsertProcedure) OrElse
                                        dlo.ObjectType.IsDbTable
         If Not includeInsert AndAlso fileName IsNot Nothing AndAlso
                 String.Equals(IO.Path.GetExtension(fileName), ".sql", StringComparison.OrdinalIgnoreCase) Then
             fileName = IO.Path.ChangeExtension(fileName, ".csv")
+            exportFormat = Nothing
         End If
 
         If Not ShowSaveAsDialog(queryName, defaultFileName, wb.Path, fileName, exportFormat, includeInsert) Then Return
@@ -616,6 +622,7 @@ Friend NotInheritable Class DbSaveAs
         ' Screen updating is switched off only if it was on. The saved value is put back in
         ' Finally.
         If screenUpdating Then app.ScreenUpdatingLogged("SaveTableDataAs", False)
+        Dim enableEvents As Boolean = app.EnableEvents
         app.EnableEvents = False
         app.DisplayAlerts = False
 
@@ -655,7 +662,7 @@ Friend NotInheritable Class DbSaveAs
                 oldRange.Worksheet.Activate()
                 oldRange.Select()
             End If
-            app.EnableEvents = True
+            app.EnableEvents = enableEvents
             app.DisplayAlerts = displayAlerts
             app.ScreenUpdatingLogged("SaveTableDataAs", screenUpdating)
             If Not String.IsNullOrEmpty(msg) Then
