@@ -1001,11 +1001,11 @@ Friend NotInheritable Class DbSaver
 
     ''' <summary>
     ''' Strings get a leading apostrophe so Excel keeps them as text and does not turn them into
-    ''' numbers or dates. A string that already starts with an apostrophe is left as is. Non-string
+    ''' numbers or dates. A string that already starts with an apostrophe gets a second one. Non-string
     ''' values pass through unchanged so they keep their cell type.
     ''' </summary>
     Friend Shared Function ExcelValueToStorageValue(ByVal value As Object) As Object
-        If value IsNot Nothing AndAlso TypeOf value Is String AndAlso Not CStr(value).StartsWith("'", StringComparison.Ordinal) Then Return "'" & CStr(value)
+        If value IsNot Nothing AndAlso TypeOf value Is String Then Return "'" & CStr(value)
         Return value
     End Function
 
