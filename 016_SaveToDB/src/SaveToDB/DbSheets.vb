@@ -112,6 +112,7 @@ Friend NotInheritable Class DbSheets
                 ' at the end in Sheets order.
                 lastSheet = ws
                 Dim hideRows As Integer = 1
+                Dim eventsEnable As Boolean = app.EnableEvents
                 app.EnableEvents = False
                 Try
                     Select Case sheetName
@@ -152,7 +153,7 @@ Friend NotInheritable Class DbSheets
                     app.ActiveWindow.SplitRow = hideRows
                     app.ActiveWindow.FreezePanes = True
                 Finally
-                    app.EnableEvents = True
+                    app.EnableEvents = eventsEnable
                 End Try
             End If
         Next
