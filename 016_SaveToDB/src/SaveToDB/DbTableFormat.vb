@@ -39,7 +39,7 @@ Friend NotInheritable Class DbTableFormat
                                         tableViewsOnly As Boolean, ByRef skipPivotViews As Boolean) As String
       Dim sb As New System.Text.StringBuilder
       sb.AppendLine("<?xml version=""1.0"" encoding=""Unicode""?>")
-      sb.AppendFormat("<table name=""{0}"">{1}", objectSaveKey, vbCrLf)
+      sb.AppendFormat("<table name=""{0}"">{1}", objectSaveKey.Replace("&", "&#38;").Replace("""", "&#34;").Replace("<", "&#60;").Replace(">", "&#62;"), vbCrLf)
 
       If Not tableViewsOnly Then
          ' Load column formats
@@ -372,7 +372,7 @@ Friend NotInheritable Class DbTableFormat
       ' works on the active sheet, so ws is activated.
       vnActiveSheet = app.ActiveSheet
       selRange = If(ExcelFunctions.GetSheetType(vnActiveSheet) = Excel.XlSheetType.xlWorksheet,
-                    DirectCast(ws.Application.Selection, Excel.Range),
+                    TryCast(ws.Application.Selection, Excel.Range),
                     Nothing)
       If ws.Name <> ExcelFunctions.GetSheetName(vnActiveSheet) Then
          ws.Activate()
