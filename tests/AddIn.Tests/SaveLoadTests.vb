@@ -156,6 +156,25 @@ Public Class SaveLoadTests
         End Using
     End Sub
 
+    ''' <summary>Form fields (Add Form Fields at H3): after a Load from the header row the table has no cursor row, and a
+    ''' value typed into a field leaves the table's header as it is.</summary>
+    <Fact>
+    Public Sub FormField_WithNoCursorRow_KeepsTheHeader()
+        Dim lo As Excel.ListObject = Nothing
+        Using s = Start("MySql", lo)
+            s.SelectCell("D4")
+            s.OnInputBox("=$H$3")
+            s.Click("ButtonAddFormFields")
+            Assert.Equal({"id", "name", "qty"}, {"H3", "H4", "H5"}.Select(Function(a) CStr(s.Sheet.Range(a).Value)))
+            s.SelectCell("D3")
+            s.Click("ButtonDbLoad")
+            s.Type("I4", "kiwi")
+            Assert.Equal({"_RowNum", "id", "name", "qty"}, lo.HeaderRowRange.Cells.Cast(Of Excel.Range)().Select(Function(c) CStr(c.Value)))
+            Assert.Equal({"1 apple 10", "2 pear 20", "3 plum 30"}, AddInSession.Rows(lo))
+            Assert.Empty(s.Messages)
+        End Using
+    End Sub
+
     ''' <summary>Load Workbook: a click on an Apply box alone enables or disables Load as the ticks then stand;
     ''' only the ticked table is loaded.</summary>
     <Theory, InlineData("MySql")>

@@ -197,7 +197,7 @@ Namespace SaveToDB.ExcelApp
 
                 ' The field value is written only into the table's cursor row; keys with no
                 ' matching table or column are skipped.
-                If dlo.CursorRow >= 0 AndAlso dlo.CursorRow <= dlo.ListObject.ListRows.Count Then
+                If dlo.CursorRow >= 1 AndAlso dlo.CursorRow <= dlo.ListObject.ListRows.Count Then
                     CType(dlo.ListObject.DataBodyRange.Cells(dlo.CursorRow, columnNumber), Excel.Range).Value = kvp.Value
                 End If
             Next kvp
@@ -336,13 +336,14 @@ Namespace SaveToDB.ExcelApp
             OpenOpenedConnection()
 
             Dim result As Boolean = DbHandlers.SelectionChange(c, False)
-            ' The Finally always resets the keep-open and delayed-save flags and turns screen
-            ' updating back on, even if UpdateCursorRow throws.
+            ' The Finally always turns screen updating back on; if UpdateCursorRow throws, the
+            ' opened state is closed as well.
             Try
                 result = result Or c.DbListObject.UpdateCursorRow(c.ListObjectCellRow)
+            Catch
+                CloseOpenedConnection()
+                Throw
             Finally
-                KeepConnectionOpened = False
-                DbListObjects.IsDelayedSave = False
                 If Not Application.ScreenUpdating Then
                     Application.ScreenUpdating = True
                 End If
@@ -1729,7 +1730,7 @@ Proc_exit:
             DbNamedCells.ClearWorkbookData(wb)
             ' fit the columns
             For count As Integer = 0 To 1
-                Dim r As Excel.Range = CType(ws.Columns(top + 0), Excel.Range)
+                Dim r As Excel.Range = CType(ws.Columns(top + count), Excel.Range)
                 r.AutoFit()
                 ' AutoFit on long text can produce very wide columns, so the width is capped at
                 ' 500.
