@@ -49,6 +49,7 @@ Friend NotInheritable Class dbPivotTable
         ws.Activate()
         ' Setting cancel suppresses Excel's own double-click handling of the value cell.
         cancel = True
+        Return True
     End Function
 
     Friend Shared Function SheetPivotTableUpdate(ByVal sh As Object, ByVal pt As PivotTable) As Boolean
@@ -211,6 +212,7 @@ Friend NotInheritable Class dbPivotTable
                 pt.RefreshTable()
                 isPivotRefreshed = True
             Catch ex As COMException
+                IsPivotCellUpdated = False
             End Try
         End If
 
@@ -275,9 +277,9 @@ Friend NotInheritable Class dbPivotTable
             ElseIf f.EnableMultiplePageItems Then
                 Dim dataRange As Range = f.DataRange
                 Dim dataValue As String = CStr(dataRange.Value)
-                ' Visible items are counted only when the page cell text has '(' after its first
-                ' character. Otherwise the field is treated as a single selection.
-                If dataValue.IndexOf("("c) > 0 Then
+                ' Visible items are counted only when the page cell text contains '('.
+                ' Otherwise the field is treated as a single selection.
+                If dataValue.IndexOf("("c) >= 0 Then
                     Dim fieldItems As PivotItems = CType(f.PivotItems, PivotItems)
                     Dim count As Integer = 0
                     For Each pi As PivotItem In fieldItems
@@ -383,7 +385,7 @@ Friend NotInheritable Class dbPivotTable
                         If pageItem.RecordCount = 0 Then Continue For
                         singlePageFieldValues.Add(GetPivotItemValue(pageItem))
                     Next
-                    hasMultipleItemsPageField = singlePageFieldValues.Count > 1
+                    hasMultipleItemsPageField = hasMultipleItemsPageField OrElse singlePageFieldValues.Count > 1
                     values.Item(pageField.SourceName) = singlePageFieldValues
                 Else
                     Dim pageItemCount As Integer = pivotItems.Count
@@ -411,7 +413,7 @@ Friend NotInheritable Class dbPivotTable
                     singlePageFieldValues.Add(GetPivotItemValue(pageItem))
                 Next
 
-                hasMultipleItemsPageField = singlePageFieldValues.Count > 1
+                hasMultipleItemsPageField = hasMultipleItemsPageField OrElse singlePageFieldValues.Count > 1
                 values.Item(pageField.SourceName) = singlePageFieldValues
             Else
                 'PivotField is single-select
@@ -721,7 +723,7 @@ Friend NotInheritable Class dbPivotTable
             ' by replacing each known piece. The longer pieces are replaced first ("2010" before
             ' "10", "03" before "3", "05" before "5") so a year or a padded day is not split. For
             ' example "05.03.10" becomes "05.03.yy", then "05.mm.yy", then "dd.mm.yy".
-            If text.IndexOf("3"c) > 0 Then
+            If text.IndexOf("3"c) >= 0 Then
                 'Replace to the Date Format Specifiers
                 numberFormat = text.Replace("2010", "yyyy").Replace("10", "yy").Replace("03", "mm").Replace("3", "m").Replace("05", "dd").Replace("5", "d")
                 Return numberFormat
