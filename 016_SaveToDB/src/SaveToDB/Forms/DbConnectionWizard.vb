@@ -74,6 +74,10 @@ Public NotInheritable Class DbConnectionWizard
                     lo = ws.ListObjects(1)
                     sd = DbListObjects.GetDbListObject(lo)
                 End If
+                If lo Is Nothing Then
+                    MsgBox(LocalizationManager.GetString("Select a cell of a table to publish."), MsgBoxStyle.Information)
+                    Return False
+                End If
 
             Case ConnectDialogMode.ChangeConnection
                 If Not DbExcelObjectTools.HasDatabaseQueryTables(wb) Then
@@ -197,11 +201,13 @@ Public NotInheritable Class DbConnectionWizard
                         Case ConnectDialogMode.MergeWizard
                             ' Stores the merge destination on sd so the next MergeWizard
                             ' starts from it, then persists it in the workbook.
-                            sd.MergeConnectionString = cd.Connection.ExcelConnectionString
-                            sd.MergeObjectTypeName = cd.ObjectInfo.ObjectType.TypeName
-                            sd.MergeObjectSchema = cd.ObjectInfo.ObjectSchema
-                            sd.MergeObjectName = cd.ObjectInfo.ObjectName
-                            DbListObjects.SaveInWorkbook(wb)
+                            If Not sd Is Nothing Then
+                                sd.MergeConnectionString = cd.Connection.ExcelConnectionString
+                                sd.MergeObjectTypeName = cd.ObjectInfo.ObjectType.TypeName
+                                sd.MergeObjectSchema = cd.ObjectInfo.ObjectSchema
+                                sd.MergeObjectName = cd.ObjectInfo.ObjectName
+                                DbListObjects.SaveInWorkbook(wb)
+                            End If
                             Return True
                         Case Else
                             'do nothing
