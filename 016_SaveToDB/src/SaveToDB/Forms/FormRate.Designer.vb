@@ -151,7 +151,7 @@ Partial Class FormRate
         Me.RadioButtonVeryGood.Text = "Very Good"
         Me.RadioButtonVeryGood.UseVisualStyleBackColor = True
         'FormRate
-        Me.AcceptButton = Me.ButtonCancel
+        Me.AcceptButton = Me.ButtonRate
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.White
