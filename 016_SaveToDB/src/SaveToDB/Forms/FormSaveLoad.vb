@@ -132,9 +132,11 @@ Public Class FormSaveLoad
             .EndEdit()
         End With
 
+        ' In Save mode the per-mode selection above stays; in Load mode every row is checked,
+        ' tables with unsaved changes too, as RunNextTask asks about them before reloading.
         With TableObjects
             For iLoop As Integer = 0 To .RowCount - 1
-                .Item(0, iLoop).Value = chkBox.Checked
+                .Item(0, iLoop).Value = chkBox.Checked AndAlso (DialogMode <> FormSaveLoadMode.Save OrElse CBool(.Item(0, iLoop).Value))
             Next
             .EndEdit()
         End With
