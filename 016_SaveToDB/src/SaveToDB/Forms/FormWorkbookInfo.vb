@@ -165,7 +165,7 @@ Friend Class FormWorkbookInfo
                          .ObjectSaveKey = DbConnectedObjectInfo.GetObjectSaveKey(objectInfo, connectedObjectInfo.Connection), _
                          .TranslatedType = objectInfo.TranslatedType, _
                          .DisplayIsEditable = If(objectInfo.ObjectType.IsDbTable OrElse objectInfo.ObjectType.IsOData OrElse _
-                                                 Not String.IsNullOrEmpty(.InsertProcedure), LocalizationManager.GetString("Yes"), String.Empty), _
+                                                 Not String.IsNullOrEmpty(objectInfo.InsertProcedure), LocalizationManager.GetString("Yes"), String.Empty), _
                          .ServerKey = connectedObjectInfo.Connection.ServerKey, _
                          .ServerType = connectedObjectInfo.Connection.Provider.Server.ServerType, _
                          .Server = connectedObjectInfo.Connection.ServerDisplayName, _
@@ -268,7 +268,7 @@ Friend Class FormWorkbookInfo
         Select Case TabControl.SelectedTab.Name
             Case "TabPageDataTables"
                 Return "1013"
-            Case "TabPageQueryLists"
+            Case TabPageDatabaseObjects.Name
                 Return "1014"
             Case "TabPageEventHandlers"
                 Return "1015"
