@@ -78,7 +78,7 @@ Namespace SaveToDB
 
         Friend ReadOnly Property DbListObjectCount As Integer
             Get
-                Return ListObjectsCount + PivotTablesCount
+                Return ListObjectsCount + Math.Max(PivotTablesCount, 0)
             End Get
         End Property
         Friend ReadOnly Property ListObjects As Excel.ListObjects
@@ -138,6 +138,7 @@ Namespace SaveToDB
             Return Result
         End Function
         Friend Function HasEditablePivotTables() As Boolean
+            If PivotTables Is Nothing Then Return False
             For Each tmpPivotTable As Excel.PivotTable In PivotTables
                 ' xlDatabase means the pivot cache is built from a worksheet range. One such pivot
                 ' table is enough.
@@ -201,9 +202,11 @@ Namespace SaveToDB
                 ' the same row can change the column.
                 _CellColumn = Nothing
                 _CellColumnName = Nothing
-                ' Only _Worksheet is cleared. _Workbook and _Application are kept across cell
-                ' changes.
+                ' _Worksheet, _Workbook and _DbWorkbook are cleared. _Application is kept across
+                ' cell changes.
                 _Worksheet = Nothing
+                _Workbook = Nothing
+                _DbWorkbook = Nothing
 
                 Dim NewListObject = value.ListObject
                 Dim NewListObjectName As String = If(NewListObject Is Nothing, _
@@ -213,7 +216,9 @@ Namespace SaveToDB
                 ' cells outside any table both give Nothing, but _ListObject must also be set for
                 ' the caches to be kept.
                 If _ListObject IsNot Nothing _
-                        AndAlso ListObjectName = NewListObjectName Then
+                        AndAlso ListObjectName = NewListObjectName _
+                        AndAlso DirectCast(DirectCast(_ListObject.Parent, Excel.Worksheet).Parent, Excel.Workbook).Name = _
+                            DirectCast(value.Worksheet.Parent, Excel.Workbook).Name Then
 
                     ' Same table: the cached table ranges stay valid, so only the row cache is
                     ' dropped, and only when no values were loaded yet or the new cell is on
