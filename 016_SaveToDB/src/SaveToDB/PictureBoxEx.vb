@@ -26,7 +26,9 @@ Public Class PictureBoxEx
     Dim strm As Stream = Nothing
     Try
       strm = New MemoryStream(data)
-      Me.Image = Drawing.Image.FromStream(strm)
+      Using tmpImage As Drawing.Image = Drawing.Image.FromStream(strm)
+        Me.Image = New Bitmap(tmpImage)
+      End Using
     Catch ex As ArgumentException
       MsgBox(ex.Message)
     Finally
@@ -44,6 +46,7 @@ Public Class PictureBoxEx
     Else
       Me.NextURL = Nothing
       Me.CurrentURL = url
+      Me.IsLoading = True
       Dim imageCacheUrl = GetCacheUrl(url, ImageCachePath)
       If File.Exists(imageCacheUrl) Then
         SaveToCache = False
@@ -56,7 +59,7 @@ Public Class PictureBoxEx
   End Sub
 
   Friend Shared Function GetOleImageHeaderLength(data As Byte()) As Integer
-    Dim textEncoding As System.Text.Encoding = System.Text.Encoding.UTF7
+    Dim textEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
     Dim headerPart As String = textEncoding.GetString(data, 0, Math.Min(300, data.Length))
     headerPart = headerPart.Substring(0, Math.Min(300, headerPart.Length))
     Dim signatures As String() = {
