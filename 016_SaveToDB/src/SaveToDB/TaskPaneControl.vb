@@ -38,6 +38,7 @@ Public Class TaskPaneControl
             If part IsNot Nothing Then
                 If part.Visible Then _VisibleCount -= 1
                 Controls.Remove(part)
+                part.Dispose()
             End If
 
             part = DirectCast(Activator.CreateInstance(t), TaskPartBase)
@@ -119,7 +120,7 @@ Public Class TaskPaneControl
                 ' left in top or bottom panes.
                 Dim style = GetControlDockStyle(Me.CustomTaskPane)
                 For Each part In TaskParts.Values
-                    If part.Visible Then ResetPartDock(part, style)
+                    If part.Visible OrElse part Is newPart Then ResetPartDock(part, style)
                 Next
         End Select
 
@@ -182,6 +183,7 @@ Public Class TaskPaneControl
             End If
             Me.TaskParts.Remove(info.ID)
             Me.Controls.Remove(part)
+            part.Dispose()
         End If
     End Sub
 
