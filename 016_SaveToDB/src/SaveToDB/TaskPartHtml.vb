@@ -181,7 +181,7 @@ Public Class TaskPartHtml
         Return sz
     End Function
 
-    Private Sub WebBrowser1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs)
+    Private Sub WebBrowser1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted
         Dim title = WebBrowser1.DocumentTitle
         If Not String.IsNullOrEmpty(title) Then
             Text = title
