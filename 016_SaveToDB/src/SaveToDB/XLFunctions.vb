@@ -413,9 +413,11 @@ Namespace SaveToDB
         ''' </summary>
         <System.Runtime.InteropServices.ComRegisterFunction()> _
         Private Shared Sub RegisterFunction(type As Type)
-            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(GetSubKeyName(type, "Programmable"))
-            Dim key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(GetSubKeyName(type, "InprocServer32"), True)
-            key.SetValue("", Environment.SystemDirectory + "\mscoree.dll", Microsoft.Win32.RegistryValueKind.String)
+            Using Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(GetSubKeyName(type, "Programmable"))
+            End Using
+            Using key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(GetSubKeyName(type, "InprocServer32"), True)
+                key.SetValue("", Environment.SystemDirectory + "\mscoree.dll", Microsoft.Win32.RegistryValueKind.String)
+            End Using
         End Sub
 
         <System.Runtime.InteropServices.ComUnregisterFunction()> _
