@@ -350,6 +350,7 @@ NotInheritable Class DvApp
             ' Inside a table, only the rows of the data body are copied, never the header or
             ' totals rows.
             rowsData = app.Intersect(loBodyRange, rowsRange)
+            If rowsData Is Nothing Then Exit Sub
         End If
 
         ' pasteCount counts the tables that share the selected rows; only a count above 1 switches
@@ -1015,6 +1016,7 @@ NotInheritable Class DvApp
             End If
         Catch ex As ComponentModel.Win32Exception
         Catch ex As FileNotFoundException
+        Catch ex As InvalidOperationException
 
         End Try
         ' Shown whenever no process was started, including when Process.Start throws one of the
