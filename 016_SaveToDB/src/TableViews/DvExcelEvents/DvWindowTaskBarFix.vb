@@ -30,7 +30,7 @@ Namespace TableViews.DvExcelEvents
         ''' </summary>
         Friend Shared Sub FixShowWindowsInTaskbarOnIdle(wb As Excel.Workbook)
             If ShowWindowsInTaskbarFixed Then Return
-            If wb.Windows.Count = 1 Then Return
+            If wb.Windows.Count = 0 Then Return
 
             Dim app As Excel.Application = wb.Application
             If Not app.ShowWindowsInTaskbar Then Return
