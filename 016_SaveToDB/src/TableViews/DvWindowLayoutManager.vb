@@ -91,14 +91,18 @@ Friend Class DvWindowLayoutManager
             Dim srcSheet As Object = xlApp.ActiveSheet
             dstWindow.Activate()
             Dim dstSheet As Object = xlApp.ActiveSheet
-            For Each xlSheet As Xl.Worksheet In wb.Worksheets
-                If xlSheet.Visible = Xl.XlSheetVisibility.xlSheetVisible Then
+            For Each sh As Object In wb.Sheets
+                Dim xlSheet As Xl.Worksheet = TryCast(sh, Xl.Worksheet)
+                Dim xlChart As Xl.Chart = TryCast(sh, Xl.Chart)
+                Dim shVisible As Xl.XlSheetVisibility = If(xlSheet IsNot Nothing, xlSheet.Visible,
+                    If(xlChart IsNot Nothing, xlChart.Visible, Xl.XlSheetVisibility.xlSheetHidden))
+                If shVisible = Xl.XlSheetVisibility.xlSheetVisible Then
                     ' Freeze and split settings are read and written through the window showing
                     ' the sheet, so each sheet is activated in the source window and then in the
                     ' destination window.
                     srcWindow.Activate()
-                    xlSheet.Activate()
-                    Select Case ExcelFunctions.GetSheetType(xlSheet)
+                    ExcelFunctions.SheetActivate(sh)
+                    Select Case ExcelFunctions.GetSheetType(sh)
                         Case Xl.XlSheetType.xlWorksheet
                             ' These values are captured while the source window shows this sheet,
                             ' before the destination window is activated.
@@ -141,7 +145,7 @@ Friend Class DvWindowLayoutManager
                             End If
                         Case Xl.XlSheetType.xlChart
                             dstWindow.Activate()
-                            xlSheet.Activate()
+                            ExcelFunctions.SheetActivate(sh)
                             If dstWindow.DisplayHorizontalScrollBar <> srcWindow.DisplayHorizontalScrollBar Then
                                 dstWindow.DisplayHorizontalScrollBar = srcWindow.DisplayHorizontalScrollBar
                             End If
