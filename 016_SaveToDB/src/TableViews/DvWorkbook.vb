@@ -462,7 +462,7 @@ Namespace TableViews
                 ElseIf InStr(query, " FROM ", CompareMethod.Text) > 0 Then
                     query = Trim(Mid(query, InStr(query, " FROM ", CompareMethod.Text) + 7))
                     If InStr(query, " WHERE", CompareMethod.Text) > 0 Then
-                        query = Trim(Left(query, InStr(query, " WHERE ", CompareMethod.Text) - 1))
+                        query = Trim(Left(query, InStr(query, " WHERE", CompareMethod.Text) - 1))
                     End If
                     If InStr(query, " ORDER BY ", CompareMethod.Text) > 0 Then
                         query = Trim(Left(query, InStr(query, " ORDER BY ", CompareMethod.Text) - 1))
