@@ -539,6 +539,15 @@ Public Class OptionsViewsTests
             Assert.False(f.Visible)
             Assert.Equal(picked, CDate(s.Sheet.Range("D3").Value))
             Assert.False(s.App.OnSheetBeforeDoubleClick(s.Sheet, s.Sheet.Range("C3")))
+            ' A text in a cell of date format: the calendar opens on today.
+            s.Type("D4", "soon")
+            s.Sheet.Range("D4").NumberFormat = "m/d/yyyy"
+            Assert.True(s.App.OnSheetBeforeDoubleClick(s.Sheet, s.Sheet.Range("D4")))
+            s.Pump()
+            f = FormOf("FormCalendar")
+            Assert.NotNull(f)
+            Assert.Equal(Date.Today, AddInSession.Ctl(Of MonthCalendar)(f, "MonthCalendar1").SelectionEnd.Date)
+            f.Close()
             Assert.Empty(s.Messages)
         End Using
     End Sub

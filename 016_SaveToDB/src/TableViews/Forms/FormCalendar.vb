@@ -41,7 +41,7 @@ Public Class FormCalendar
             CellDate = DateTime.Now
         ElseIf IsDate(Target.Value) Then
             CellDate = CDate(Target.Value)
-        ElseIf CDbl(Target.Value) < 0 Then
+        ElseIf Not IsNumeric(Target.Value) OrElse CDbl(Target.Value) < 0 Then
             CellDate = DateTime.Now
         Else
             CellDate = DateTime.FromOADate(CDbl(Target.Value))
