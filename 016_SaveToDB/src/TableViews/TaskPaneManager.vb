@@ -84,7 +84,10 @@ Public NotInheritable Class TaskPaneManager
 
     Private Shared Function GetTaskPane(name As String) As Tools.CustomTaskPane
         Dim tp As Tools.CustomTaskPane = Nothing
-        If TaskPaneByName.TryGetValue(name, tp) Then Return tp
+        If TaskPaneByName.TryGetValue(name, tp) Then
+            tp.Visible = True
+            Return tp
+        End If
 
         ' When panes float, or none exist yet, each name gets its own pane. When docked, an
         ' existing docked pane is shared, but it is not stored under the new name, so this search
@@ -96,6 +99,7 @@ Public NotInheritable Class TaskPaneManager
 
         For Each tp In TaskPanes
             If tp.DockPosition <> Office.MsoCTPDockPosition.msoCTPDockPositionFloating Then
+                tp.Visible = True
                 Return tp
             End If
         Next
