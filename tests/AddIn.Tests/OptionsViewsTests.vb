@@ -517,6 +517,15 @@ Public Class OptionsViewsTests
             Assert.False(tiled())
             s.Click("ButtonArrangeWindows")
             Assert.True(tiled())
+            ' The other windows overlap the lower part of the active one, each in a column of its own: tiled again.
+            Dim others = wb.Windows.Cast(Of Excel.Window)().Where(Function(x) x IsNot active).ToList()
+            active.Left = 0 : active.Top = 0 : active.Width = 800 : active.Height = 500
+            For i = 0 To others.Count - 1
+                others(i).Left = 150 * (i + 1) : others(i).Top = 250 : others(i).Width = 150 : others(i).Height = 200
+            Next
+            active.Activate()
+            s.Click("ButtonArrangeWindows")
+            Assert.True(tiled())
             Assert.Empty(s.Messages)
         End Using
     End Sub

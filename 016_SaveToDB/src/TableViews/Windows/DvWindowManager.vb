@@ -397,7 +397,7 @@ Namespace TableViews.Windows
                     ' more com ina that cell
                     Columns(aw.Col).Left = aw.Left
                 Else
-                    Columns(aw.Col).Left = Columns(aw.Col + 2).Left - MinWidth - hSpace - (aw.Left + aw.Width + hSpace)
+                    Columns(aw.Col).Left = Columns(aw.Col + 2).Left - MinWidth - hSpace - (aw.Width + hSpace)
                 End If
             End If
 
@@ -417,7 +417,7 @@ Namespace TableViews.Windows
                     ' more com ina that cell
                     Rows(aw.Row).Top = aw.Top
                 Else
-                    Rows(aw.Row).Top = Rows(aw.Row + 2).Top - MinHeight - vSpace - (aw.Top + aw.Height + vSpace)
+                    Rows(aw.Row).Top = Rows(aw.Row + 2).Top - MinHeight - vSpace - (aw.Height + vSpace)
                 End If
             End If
 
@@ -506,7 +506,7 @@ Namespace TableViews.Windows
 
             ' Try to stretch current cell borders up to a neighbour window
             If aw.Row > 0 AndAlso Not Cells(aw.Row - 1, aw.Col).IsUsed Then
-                If aw.Row > 1 AndAlso Cells(aw.Row - 2, aw.Col).Windows.Count = 1 AndAlso Cells(aw.Row - 2, aw.Col).Windows(0).Right < Columns(aw.Col + 1).Left + MinHeight Then
+                If aw.Row > 1 AndAlso Cells(aw.Row - 2, aw.Col).Windows.Count = 1 AndAlso Cells(aw.Row - 2, aw.Col).Windows(0).Right < Columns(aw.Col + 1).Left + MinWidth Then
                     ' can extend the window above
                     Cells(aw.Row - 2, aw.Col).Windows(0).Bottom = Rows(aw.Row).Top - vSpace
                 ElseIf aw.Row > 0 AndAlso aw.Col > 0 AndAlso Cells(aw.Row - 1, aw.Col - 1).Windows.Count = 1 AndAlso Cells(aw.Row - 1, aw.Col - 1).Windows(0).Right < Columns(aw.Col).Left + MinWidth AndAlso Cells(aw.Row - 1, aw.Col - 1).Windows(0).Bottom < Rows(aw.Row).Top + MinHeight Then
@@ -528,7 +528,7 @@ Namespace TableViews.Windows
 
             ' Try to stretch current cell borders down to a neighbour window
             If aw.Row < MaxRow AndAlso Not Cells(aw.Row + 1, aw.Col).IsUsed AndAlso aw.Bottom < Rows(aw.Row + 1).Top + MinHeight Then
-                If aw.Row < MaxRow - 1 AndAlso Cells(aw.Row + 2, aw.Col).Windows.Count = 1 AndAlso Cells(aw.Row + 2, aw.Col).Windows(0).Right < Columns(aw.Col + 1).Left + MinHeight Then
+                If aw.Row < MaxRow - 1 AndAlso Cells(aw.Row + 2, aw.Col).Windows.Count = 1 AndAlso Cells(aw.Row + 2, aw.Col).Windows(0).Right < Columns(aw.Col + 1).Left + MinWidth Then
                     ' can extend the window above
                     Dim de As DvWindow = Cells(aw.Row + 2, aw.Col).Windows(0)
                     de.Row = aw.Row + 1
@@ -570,7 +570,7 @@ Namespace TableViews.Windows
                 End If
 
                 ' Try to stretch current cells right till a free cell found
-                If i < MaxCol AndAlso Not Cells(aw.Row, i + 1).IsUsed AndAlso Cells(aw.Row, i).Windows(0).Right > Columns(aw.Col + 1).Left + MinWidth Then
+                If i < MaxCol AndAlso Not Cells(aw.Row, i + 1).IsUsed AndAlso Cells(aw.Row, i).Windows(0).Right > Columns(i + 1).Left + MinWidth Then
                     ' the next right window is too big, can be extended to the right 
                     dw = Cells(aw.Row, i).Windows(0)
                     dw.Col = i + 1
@@ -611,7 +611,7 @@ Namespace TableViews.Windows
 
                     If Not Cells(i, j).IsUsed Then
                         Continue For
-                    ElseIf j < MaxCol AndAlso Not Cells(i, rightCol + 1).IsUsed AndAlso Cells(i, j).Windows(0).Right > Columns(rightCol + 1).Left + MinWidth Then
+                    ElseIf rightCol < MaxCol AndAlso Not Cells(i, rightCol + 1).IsUsed AndAlso Cells(i, j).Windows(0).Right > Columns(rightCol + 1).Left + MinWidth Then
                         Continue For
                     End If
 
@@ -1587,9 +1587,12 @@ Namespace TableViews.Windows
 
                 ' Geometry is written to a window in normal state, so a maximized or minimized
                 ' window is switched back first.
-                If Window.WindowState <> Excel.XlWindowState.xlNormal Then
-                    Window.WindowState = Excel.XlWindowState.xlNormal
-                End If
+                Try
+                    If Window.WindowState <> Excel.XlWindowState.xlNormal Then
+                        Window.WindowState = Excel.XlWindowState.xlNormal
+                    End If
+                Catch ex As Runtime.InteropServices.COMException
+                End Try
 
                 Try
                     ' Moving left sets Left before Width, and moving right sets Width before Left.
