@@ -69,8 +69,7 @@ Namespace Galtario.Data
             If key.Length > 0 Then
                 s.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, key.ToString))
             Else
-                Dim comma As Integer = s.Length - Environment.NewLine.Length - 1
-                If comma >= 0 AndAlso s(comma) = ","c Then s.Remove(comma, 1)
+                RemoveLastColumnComma(s)
             End If
             s.AppendLine(");")
             s.AppendLine()

@@ -69,8 +69,7 @@ Namespace Galtario.Data
             If pkBuilder.Length > 0 Then
                 ddlBuilder.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pkBuilder.ToString))
             Else
-                Dim comma As Integer = ddlBuilder.Length - Environment.NewLine.Length - 1
-                If comma >= 0 AndAlso ddlBuilder(comma) = ","c Then ddlBuilder.Remove(comma, 1)
+                RemoveLastColumnComma(ddlBuilder)
             End If
             ddlBuilder.AppendLine(");")
             ddlBuilder.AppendLine()

@@ -78,10 +78,7 @@ Namespace Galtario.Data
             If (primaryKey.Length > 0) Then
                 sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKey.ToString()))
             Else
-                Dim commaIndex As Integer = sql.Length - Environment.NewLine.Length - 1
-                If (commaIndex >= 0 AndAlso sql(commaIndex) = ","c) Then
-                    sql.Remove(commaIndex, 1)
-                End If
+                RemoveLastColumnComma(sql)
             End If
             sql.AppendLine(");")
             sql.AppendLine()

@@ -63,8 +63,7 @@ Namespace Galtario.Data
 			If pk.Length > 0 Then
 				script.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, pk.ToString()))
 			Else
-				Dim columnTail As String = "," & Environment.NewLine
-				If script.ToString().EndsWith(columnTail, StringComparison.Ordinal) Then script.Remove(script.Length - columnTail.Length, 1)
+				RemoveLastColumnComma(script)
 			End If
 			script.AppendLine(");")
 			script.AppendLine()

@@ -80,10 +80,7 @@ Namespace Galtario.Data
             If PrimaryKey.Length > 0 Then
                 Build.AppendLine(String.Format(CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", PrimaryKey.ToString))
             Else
-                Dim trimAt As Integer = Build.Length - Environment.NewLine.Length - 1
-                If trimAt >= 0 AndAlso Build.Chars(trimAt) = ","c Then
-                    Build.Remove(trimAt, 1)
-                End If
+                RemoveLastColumnComma(Build)
             End If
             Build.AppendLine(");")
             Build.AppendLine()

@@ -97,8 +97,7 @@ Namespace Galtario.Data
                 ret.AppendLine(pkBuilder.ToString())
                 ret.AppendLine("  )")
             Else
-                Dim comma As Integer = ret.Length - Environment.NewLine.Length - 1
-                If comma >= 0 AndAlso ret(comma) = ","c Then ret.Remove(comma, 1)
+                RemoveLastColumnComma(ret)
             End If
             ret.AppendLine(")")
             ret.AppendLine("GO")

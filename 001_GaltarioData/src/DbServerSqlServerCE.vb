@@ -54,8 +54,7 @@ Namespace Galtario.Data
                 script.AppendLine(SqlPrimaryKey.ToString)
                 script.AppendLine(" )")
             Else
-                Dim comma As Integer = script.Length - Environment.NewLine.Length - 1
-                If comma >= 0 AndAlso script(comma) = ","c Then script.Remove(comma, 1)
+                RemoveLastColumnComma(script)
             End If
             script.AppendLine(");")
             script.AppendLine()

@@ -854,6 +854,12 @@ Public Class DbServer
     End Sub
 
 
+	''' <summary>Drops the comma that ends the last column line of a CREATE TABLE script, for a table without a key.</summary>
+	Protected Shared Sub RemoveLastColumnComma(script As StringBuilder)
+		Dim comma As Integer = script.Length - Environment.NewLine.Length - 1
+		If comma >= 0 AndAlso script(comma) = ","c Then script.Remove(comma, 1)
+	End Sub
+
 	''' <summary>The CREATE TABLE script of a new table (after CREATE SCHEMA when isNewSchema, after DROP TABLE when not isNewTable), quoted by ObjectNameFormat and ColumnNameFormat.</summary>
 	Public Overridable Function GenerateCreateTableSql(schema As String, name As String, isNewSchema As Boolean, isNewTable As Boolean, fields As IEnumerable(Of IDbCreateTableFieldInfo), seed As Integer) As String
 		If fields Is Nothing Then Throw New ArgumentNullException("fields")
