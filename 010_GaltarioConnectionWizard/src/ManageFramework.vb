@@ -192,9 +192,9 @@ Public NotInheritable Class ManageFramework
             End If
         Next
         ' Sheets that were not stored in the dictionary because of a duplicate object copy the
-        ' result from the stored entry.
+        ' result from the stored entry. Sheets with no object were not stored and stay not Found.
         For Each sheet In sheetList
-            If Not sheet.Found Then
+            If Not sheet.Found AndAlso Not String.IsNullOrEmpty(sheet.QueryObject) Then
                 With sheetsByObject(sheet.QueryObject)
                     sheet.QueryType = .QueryType
                     sheet.Found = .Found

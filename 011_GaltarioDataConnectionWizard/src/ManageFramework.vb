@@ -134,7 +134,9 @@ Public NotInheritable Class ManageFramework
         Dim foundDictionary As New Dictionary(Of String, DbSheetConfig)(StringComparer.OrdinalIgnoreCase)
         Dim knownSheet As DbSheetConfig
         For Each knownSheet In sheetList
-            foundDictionary(knownSheet.QueryObject) = knownSheet
+            If Not String.IsNullOrEmpty(knownSheet.QueryObject) Then
+                foundDictionary(knownSheet.QueryObject) = knownSheet
+            End If
         Next
         Dim foundObject As DbObjectInfo
         For Each foundObject In loadedList
@@ -148,9 +150,10 @@ Public NotInheritable Class ManageFramework
             End If
         Next
         ' Sheets that lost the key to a duplicate copy the type and found state from the entry
-        ' that holds it, so duplicates report the same result.
+        ' that holds it, so duplicates report the same result. Sheets with no object were not
+        ' stored and stay not found.
         For Each knownSheet In sheetList
-            If Not knownSheet.Found Then
+            If Not knownSheet.Found AndAlso Not String.IsNullOrEmpty(knownSheet.QueryObject) Then
                 With foundDictionary(knownSheet.QueryObject)
                     knownSheet.ObjectType.TypeName = .ObjectType.TypeName
                     knownSheet.Found = .Found

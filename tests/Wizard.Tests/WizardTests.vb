@@ -351,6 +351,14 @@ Public Class WizardTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ManageFramework_ASheetWithNoObjectIsNotFound()
+        Dim c As New DbObjectConnection() With {.ExcelConnectionString = ExcelConnectionString("MySql")}
+        Dim sheets As New List(Of DbSheetConfig) From {New DbSheetConfig With {.SheetName = "Sheet1", .QueryObject = ""}}
+        ManageFramework.UpdateObjectInfoFromDatabase(c, sheets)
+        Assert.False(sheets(0).Found)
+    End Sub
+
     <Theory, InlineData("MySql"), InlineData("PostgreSQL")>
     Public Sub WrongPassword_ShowsTheMessageAndStaysOnThePage(server As String)
         Using w As New Wizard(ConnectDialogMode.ConnectDB)
