@@ -470,8 +470,10 @@ Public Class ParserHtml : Implements IParser
 
   Private Shared Sub CalculateOutput(ByVal parserData As ParserMetadata)
 
-    ' Check if there is only the root table
+    ' Check if there is only the root table: the output is the row number heading alone
     If parserData.Tables.Count < 2 Then
+      parserData.ColumnCount = 1
+      parserData.RowCount = 1
       Return
     End If
 

@@ -71,6 +71,13 @@ Public Class WebDataTests
     End Sub
 
     <Fact>
+    Public Sub GetTextData_HtmlWithoutTable_GivesTheRowNumHeadingAlone()
+        Dim arr(,) As Object = Nothing
+        Assert.Equal(200, WebDataClient.GetTextData("<html><body><p>No data</p></body></html>", arr))
+        Assert.Equal("_RowNum", Dump(arr))
+    End Sub
+
+    <Fact>
     Public Sub ArrayToCsvConverter_WritesHeaderAndQuotedValues()
         Dim arr(,) As Object = {{"_RowNum", 1, 2}, {"Name", "a;b", "c""d"}, {"Qty", 1.5, Nothing}}
         Dim converter As New ArrayToCsvConverter()
