@@ -87,6 +87,8 @@ Friend NotInheritable Class ParserJson : Implements IParser
                     End With
                 Next
             Else
+                ' A page without the next link must not return the link read on the page before.
+                If Not String.IsNullOrEmpty(.NextUrlColumn) Then .Metadata(.NextUrlColumn).LastValue = Nothing
                 ReadData(text, .Metadata, Nothing, Nothing, 0, nextLinks)
                 ' ReDim Preserve can only grow the last dimension, so the columns stay fixed
                 ' from the first page. GetLength(1) already counts the header row, so this
