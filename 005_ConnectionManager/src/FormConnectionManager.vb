@@ -446,12 +446,13 @@ Public Class FormConnectionManager
         Select Case result
             Case MsgBoxResult.Cancel
 
-                ' Only Cancel stops the caller. No discards the changes, and Yes saves before
-                ' going on.
+                ' Cancel stops the caller. No discards the changes, and Yes saves before going
+                ' on (a file never saved through Save As, whose cancel also stops the caller).
                 Return False
             Case MsgBoxResult.Yes
 
-                Me.SaveFile()
+                If String.IsNullOrEmpty(Me.FileName) Then Me.SaveAs() Else Me.SaveFile()
+                If String.IsNullOrEmpty(Me.FileName) Then Return False
 
             Case MsgBoxResult.No
             Case Else

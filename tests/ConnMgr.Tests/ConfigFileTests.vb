@@ -52,6 +52,23 @@ Public Class ConfigFileTests
     End Sub
 
     <Fact>
+    Public Sub NewFile_SavedAtTheNewPrompt_IsSavedAs()
+        Dim file = Ui.ConfigFile("saved-at-prompt.config", "", "")
+        IO.File.Delete(file) ' a name the Save As dialog is given
+        Using ui As New Ui()
+            ui.Click(ui.Form.MenuItemFileNew)
+            ui.Edit(ui.Grid.NewRowIndex, ui.Form.ColumnName, "First")
+            ui.Edit(ui.Grid.NewRowIndex - 1, ui.Form.ColumnConnectionString, "Host=a")
+            ui.Grid.CurrentCell = ui.Grid(1, ui.Grid.NewRowIndex)
+            ui.YesNoCancelAnswer = Windows.Forms.DialogResult.Yes
+            ui.FilePaths.Enqueue(file)
+            ui.Click(ui.Form.MenuItemFileNew)
+            Assert.Empty(ui.Rows())
+        End Using
+        Assert.Equal({"disabledConnectionStrings|First||Host=a"}, Ui.Entries(file))
+    End Sub
+
+    <Fact>
     Public Sub NewRow_TypedWithoutAName_AndSavedAtOnce_IsSavedAsNew()
         Dim file = Ui.ConfigFile("unnamed-row.config", "<add name=""A"" connectionString=""Host=a"" providerName=""Npgsql"" />", "")
         Using ui As New Ui(file)

@@ -4,7 +4,7 @@ Imports ConnectionManager
 
 ''' <summary>
 ''' The main window shown as the program shows it, with a timer that answers what opens modally: message boxes
-''' are recorded and answered (Yes to Yes/No, No to Yes/No/Cancel, else OK), a file dialog gets the path queued
+''' are recorded and answered (Yes to Yes/No, YesNoCancelAnswer to Yes/No/Cancel, else OK), a file dialog gets the path queued
 ''' in FilePaths and its Open/Save button, any other dialog (the wizard, About) runs the next action of Dialogs.
 ''' </summary>
 Friend NotInheritable Class Ui
@@ -13,6 +13,7 @@ Friend NotInheritable Class Ui
     Friend ReadOnly Messages As New List(Of String)
     Friend ReadOnly FilePaths As New Queue(Of String)
     Friend ReadOnly Dialogs As New Queue(Of Action(Of Form))
+    Friend YesNoCancelAnswer As DialogResult = DialogResult.No
     ''' <summary>What the actions of Dialogs threw (the dialog is then closed).</summary>
     Friend ReadOnly Errors As New List(Of Exception)
     Private ReadOnly Running As New HashSet(Of Form)
@@ -125,7 +126,7 @@ Friend NotInheritable Class Ui
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
                 Dim buttons = CType(f.GetType().GetField("msgbox_buttons", flags).GetValue(f), MessageBoxButtons)
-                f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, DialogResult.No, DialogResult.OK))
+                f.DialogResult = If(buttons = MessageBoxButtons.YesNo, DialogResult.Yes, If(buttons = MessageBoxButtons.YesNoCancel, YesNoCancelAnswer, DialogResult.OK))
             ElseIf TypeOf f Is ThreadExceptionDialog Then
                 Errors.Add(New Exception(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text))))
                 f.DialogResult = DialogResult.Abort
