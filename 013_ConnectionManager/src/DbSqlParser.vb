@@ -191,7 +191,7 @@ Public NotInheritable Class DbSqlParser
 						Dim textWithoutDelim As String = textBeforeFrom.Replace(delim, "")
 
 						If delim = "[" Then
-							delim = textWithoutDelim.Replace("]", "")
+							textWithoutDelim = textWithoutDelim.Replace("]", "")
 						End If
 
 						' Test if brackets are odd (reject case).

@@ -20,4 +20,9 @@ Public Class ScriptParserTests
         Assert.Equal({"go", "BEGIN" & Environment.NewLine & "  NULL;" & Environment.NewLine & "END;", "SELECT 1 FROM dual"}, ora.Select(Function(x) x.CommandText))
     End Sub
 
+    <Fact>
+    Public Sub QueryObjectIsTheTableAfterTheFirstFromOutsideBrackets()
+        Assert.Equal("dbo.Orders", DbSqlParser.GetQueryObjectFromCommandText("SELECT [Order Id], Name FROM dbo.Orders WHERE Note = 'sent from us'"))
+    End Sub
+
 End Class
