@@ -167,7 +167,7 @@ Public Class DbObjectConnection
             Dim dsnServer As String = _Provider.DsnServer
             Dim dsnDatabase As String = _Provider.DsnDatabase
             Dim userValue As String = If(String.IsNullOrEmpty(UserName), _Provider.DsnUserName, UserName)
-            Dim passwordValue As String = If(String.IsNullOrEmpty(Password), _Provider.DsnUserName, Password)
+            Dim passwordValue As String = If(String.IsNullOrEmpty(Password), _Provider.DsnPassword, Password)
             Return DbConnectionStrings.DatabaseConnectionString(provider, dsnServer, dsnDatabase, FullFileName, userValue, passwordValue, Extended, Specific, Encrypt, Trust)
         Else
             ' Specific is passed only for the selected provider, because its keys were parsed for

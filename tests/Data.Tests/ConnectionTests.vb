@@ -20,6 +20,27 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
+    Public Sub NuoDbDsnWithoutPassword_TakesTheDsnsPassword()
+        Const Dsn As String = "galtario-nuodb-test"
+        Dim existed = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ODBC") IsNot Nothing
+        Try
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\ODBC Data Sources").SetValue(Dsn, "NuoDB ODBC Driver")
+            Dim k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\" & Dsn)
+            k.SetValue("Server", "h")
+            k.SetValue("UID", "dsnuser")
+            k.SetValue("PWD", "dsnpass")
+            Assert.EndsWith(";PWD=dsnpass;UIC=dsnuser", Connect(Nothing, "DSN=" & Dsn).ConnectionString)
+        Finally
+            If existed Then
+                Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI\ODBC Data Sources", True).DeleteValue(Dsn, False)
+                Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ODBC\ODBC.INI\" & Dsn, False)
+            Else
+                Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\ODBC", False)
+            End If
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SQLiteFileThatCannotBeOpened_GivesSQLitesReason()
         Dim c = Connect("System.Data.SQLite", "Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no-such-folder", "x.sqlite"))
         Assert.Equal(DbExecuteStatus.BadConnectionString, Loader(c).TestConnection(True, 5))
