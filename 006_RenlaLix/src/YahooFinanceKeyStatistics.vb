@@ -242,6 +242,7 @@ Public Class YahooFinanceKeyStatistics
 
 			' move to the next
 			tagEnd = text.IndexOf(">"c, tagStart + 1)
+			If tagEnd < 0 Then Exit While
 			tagStart = text.IndexOf("<"c, tagEnd + 1)
 		End While
 	End Sub

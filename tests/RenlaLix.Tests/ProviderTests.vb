@@ -44,6 +44,12 @@ Public Class ProviderTests
         Assert.Equal("IBM", v("Symbol"))
         Assert.False(v.ContainsKey("Before"))
         Assert.Equal(-1, Fetch(p, Nothing, rc, "MISSING").Count + rc)
+        ' A page cut off inside a tag gives the rows before the cut.
+        For Each cut In {html.LastIndexOf("</table") + 5}
+            Dim t = Task.Run(Function() Fetch(p, html.Substring(0, cut), "CUT"))
+            Assert.True(t.Wait(5000))
+            Assert.Equal(12.5, t.Result("Trailing P/E"))
+        Next
     End Sub
 
     Private Const Chain As String = "{expiry:{y:2015,m:1,d:17},puts:[{cid:""1"",s:""AAPL150117P00100000"",e:""OPRA"",p:""1.50"",c:""0.10"",b:""1.45"",a:""1.55"",oi:""300"",vol:""20"",strike:""100.00"",expiry:""Jan 17, 2015""}]," &
