@@ -190,7 +190,7 @@ Public Class YahooFinanceKeyStatistics
 			End If
 
 			' handle the tag
-			Dim tag As String = text.Substring(tagStart, 4)
+			Dim tag As String = text.Substring(tagStart, Math.Min(4, text.Length - tagStart))
 			If tag = "<td " OrElse _
 			  tag = "<td>" OrElse _
 			  tag = "<th " OrElse _

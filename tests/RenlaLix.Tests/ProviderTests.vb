@@ -45,7 +45,7 @@ Public Class ProviderTests
         Assert.False(v.ContainsKey("Before"))
         Assert.Equal(-1, Fetch(p, Nothing, rc, "MISSING").Count + rc)
         ' A page cut off inside a tag gives the rows before the cut.
-        For Each cut In {html.LastIndexOf("</table") + 5}
+        For Each cut In {html.LastIndexOf("</table") + 5, html.IndexOf("<td>Float") + 3}
             Dim t = Task.Run(Function() Fetch(p, html.Substring(0, cut), "CUT"))
             Assert.True(t.Wait(5000))
             Assert.Equal(12.5, t.Result("Trailing P/E"))
