@@ -304,7 +304,7 @@ Public Class GoogleFinanceOptions
       ' Adding 9 skips the 8 characters of ",strike:" plus the opening quote.
       Dim index As Integer = text.IndexOf(""""c, previousStrikeIndex + 9)
       Dim dblvalue As Double
-      Dim value As String = text.Substring(previousStrikeIndex + 9, index - previousStrikeIndex - 10)
+      Dim value As String = text.Substring(previousStrikeIndex + 9, index - previousStrikeIndex - 9)
       If Double.TryParse(value, dblvalue) AndAlso dblvalue < strike Then
         values.Item("Strike-1") = dblvalue
       End If
@@ -314,7 +314,7 @@ Public Class GoogleFinanceOptions
     If nextStrikeIndex > 0 Then
       Dim index As Integer = text.IndexOf(""""c, nextStrikeIndex + 9)
       Dim dblvalue As Double
-      Dim value As String = text.Substring(nextStrikeIndex + 9, index - nextStrikeIndex - 10)
+      Dim value As String = text.Substring(nextStrikeIndex + 9, index - nextStrikeIndex - 9)
       If Double.TryParse(value, dblvalue) AndAlso dblvalue > strike Then
         values.Item("Strike+1") = dblvalue
       End If

@@ -73,6 +73,10 @@ Public Class ProviderTests
             Assert.Equal(105.0, v("Strike+1"))
             Assert.Null(v("OpenInt")) ' "1,234" is not an XML integer
         Next
+        ' Strikes written without decimals are read whole.
+        Dim whole = Fetch(p, Chain.Replace("strike:""95.00""", "strike:""95""").Replace("strike:""105.00""", "strike:""105"""), "AAPL150117C00100000")
+        Assert.Equal(95.0, whole("Strike-1"))
+        Assert.Equal(105.0, whole("Strike+1"))
         Dim put = Fetch(p, Chain, "AAPL", "2015-01-17", "100", "P")
         Assert.Equal(300, put("OpenInt"))
         Assert.Equal(1.45, put("Bid"))
