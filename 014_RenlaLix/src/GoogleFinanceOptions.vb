@@ -305,7 +305,7 @@ Public Class GoogleFinanceOptions
       Dim index As Integer = text.IndexOf(""""c, previousStrikeIndex + 9)
       Dim dblvalue As Double
       Dim value As String = text.Substring(previousStrikeIndex + 9, index - previousStrikeIndex - 9)
-      If Double.TryParse(value, dblvalue) AndAlso dblvalue < strike Then
+      If Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, dblvalue) AndAlso dblvalue < strike Then
         values.Item("Strike-1") = dblvalue
       End If
     End If
@@ -315,7 +315,7 @@ Public Class GoogleFinanceOptions
       Dim index As Integer = text.IndexOf(""""c, nextStrikeIndex + 9)
       Dim dblvalue As Double
       Dim value As String = text.Substring(nextStrikeIndex + 9, index - nextStrikeIndex - 9)
-      If Double.TryParse(value, dblvalue) AndAlso dblvalue > strike Then
+      If Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, dblvalue) AndAlso dblvalue > strike Then
         values.Item("Strike+1") = dblvalue
       End If
     End If

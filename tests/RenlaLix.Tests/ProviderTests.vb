@@ -77,6 +77,14 @@ Public Class ProviderTests
         Dim whole = Fetch(p, Chain.Replace("strike:""95.00""", "strike:""95""").Replace("strike:""105.00""", "strike:""105"""), "AAPL150117C00100000")
         Assert.Equal(95.0, whole("Strike-1"))
         Assert.Equal(105.0, whole("Strike+1"))
+        ' With a comma as the user's decimal separator, too.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(95.0, Fetch(p, Chain, "AAPL150117C00100000")("Strike-1"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Dim put = Fetch(p, Chain, "AAPL", "2015-01-17", "100", "P")
         Assert.Equal(300, put("OpenInt"))
         Assert.Equal(1.45, put("Bid"))
