@@ -93,7 +93,7 @@ namespace RenlaLix
                                 }
                                 else if (days < 2.0d * 365.0d)
                                 {
-                                    DataDate = DateAndTime.Now.AddDays(-365.0d - 1.0d);
+                                    DataDate = DateAndTime.Now.AddDays(-2.0d * 365.0d - 1.0d);
                                 }
                                 else
                                 {

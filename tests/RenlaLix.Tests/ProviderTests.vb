@@ -123,6 +123,10 @@ Public Class ProviderTests
 
     <Fact>
     Public Sub HistoricalCsvGivesDaysAggregatesAndTradingDays()
+        ' 400 trading days (560 calendar days) are asked for from two years and five days back.
+        Dim p As New YahooFinanceHistoricalCSV(), d = Now.AddDays(-736), k = {"CSVT", "400"}
+        p.GetDataKey(k)
+        Assert.Contains(String.Format("&a={0}&b={1}&c={2}&", d.Month - 1, d.Day, d.Year), p.GetDataUrl(k))
         HistoricalJobs(New YahooFinanceHistoricalCSV(), Csv(), "CSVT")
     End Sub
 
