@@ -80,7 +80,7 @@ Public Class YahooFinanceHistoricalData
                 If days <= 365 Then
                     tradeDate = Now.AddDays(-365)
                 ElseIf days < 730 Then
-                    tradeDate = Now.AddDays(-366)
+                    tradeDate = Now.AddDays(-731)
                 Else
                     tradeDate = Now.AddDays(-days - 1)
                 End If

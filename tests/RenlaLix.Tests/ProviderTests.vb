@@ -132,6 +132,9 @@ Public Class ProviderTests
 
     <Fact>
     Public Sub HistoricalXmlGivesDaysAggregatesAndTradingDays()
+        Dim p As New YahooFinanceHistoricalData(), k = {"XMLT", "400"}
+        p.GetDataKey(k)
+        Assert.Contains("startDate%20%3D%20%22" & Now.AddDays(-736).ToString("yyyy-MM-dd"), p.GetDataUrl(k))
         HistoricalJobs(New YahooFinanceHistoricalData(), Yql(), "XMLT")
     End Sub
 
