@@ -471,7 +471,6 @@ Public Class FormSettings
             ' Maximized.
             If CInt([Default].Item("WindowState")) <> 0 Then
                 form.WindowState = FormWindowState.Maximized
-                Return
             Else
                 form.WindowState = FormWindowState.Normal
                 Dim location As Point = CType([Default].Item("Location"), Point)

@@ -78,6 +78,14 @@ Public Class FormsTests
         Inherits Form
     End Class
 
+    Private Class FormSplitProbe
+        Inherits Form
+        Public ReadOnly Split As New SplitContainer() With {.Name = "Split", .Dock = DockStyle.Fill}
+        Sub New()
+            Controls.Add(Split)
+        End Sub
+    End Class
+
     <Fact>
     Sub FormSettingsSavesAndLoadsFormState()
         ' As a window does it: load the state when it opens, save it when it closes.
@@ -91,6 +99,17 @@ Public Class FormsTests
             FormSettings.LoadFormState(f)
             Assert.Equal(New Size(310, 220), f.Size)
             Assert.Equal(New Point(20, 30), f.Location)
+        End Using
+        ' A maximized window gets its splitter distance back too.
+        Using f As New FormSplitProbe()
+            FormSettings.LoadFormState(f)
+            f.WindowState = FormWindowState.Maximized
+            f.Split.SplitterDistance = 77
+            FormSettings.SaveFormState(f)
+        End Using
+        Using f As New FormSplitProbe()
+            FormSettings.LoadFormState(f)
+            Assert.Equal(77, f.Split.SplitterDistance)
         End Using
     End Sub
 
