@@ -111,6 +111,28 @@ Public Class PublishFrameworkTests
         Query(server, "DROP TABLE jc_named")
     End Sub
 
+    ''' <summary>On PostgreSQL a column of date-times is published as a timestamp, which keeps the times, and a column of
+    ''' dates alone as a date.</summary>
+    <Fact>
+    Public Sub PublishToDB_KeepsTheTimesOfDateTimesAndPublishesDatesAsDates()
+        Query("PostgreSQL", "DROP TABLE IF EXISTS jc_times")
+        Using s As New AddInSession()
+            TypeTable(s, {"id", "at", "day"}, {"1", "2020-01-02 10:30", "2020-01-02"}, {"2", "2020-01-03 08:15", "2020-01-03"})
+            s.OnDialog(Of FormConnect)(
+                Sub(f)
+                    AddInSession.PressButton(f, "ButtonNext")
+                    ConnectPages(f, "PostgreSQL")
+                    AddInSession.PressButton(f, "ButtonNext")
+                    NameExecuteAndFinish(f, "PostgreSQL", "jc_times")
+                End Sub)
+            s.Click("ButtonPublishToDB")
+            Assert.StartsWith("Congratulations!", s.Messages.Single())
+        End Using
+        Assert.Equal({"1 2020-01-02 10:30:00 2020-01-02", "2 2020-01-03 08:15:00 2020-01-03"},
+                     Rows("PostgreSQL", "SELECT id, CAST(at AS varchar), CAST(day AS varchar) FROM jc_times ORDER BY id"))
+        Query("PostgreSQL", "DROP TABLE jc_times")
+    End Sub
+
     ''' <summary>Publish To DB again from a MariaDB table with double and decimal columns, schema and name as offered:
     ''' the script says double and decimal(10,2), and the table is made again with its rows.</summary>
     <Fact>

@@ -338,9 +338,9 @@ Friend NotInheritable Class PublishTable
                 .ExcelDataType = DbExcelType.BooleanType
             ElseIf bIsDate AndAlso Not bIsNumber Then
                 If bIsTime Then
-                    .ExcelDataType = DbExcelType.DateTimeType
-                Else
                     .ExcelDataType = DbExcelType.DateType
+                Else
+                    .ExcelDataType = DbExcelType.DateTimeType
                 End If
             ElseIf bIsNumber Then
                 If iMaxDec = 0 Then
