@@ -476,6 +476,23 @@ Public Class OptionsViewsTests
         End Using
     End Sub
 
+    ''' <summary>The views of an ODBC query table that selects from one table are stored under that table's name.</summary>
+    <Fact>
+    Public Sub TableViewOfAQueryTableIsKeyedByItsTable()
+        Using s As New AddInSession()
+            Dim lo = s.Sheet.ListObjects.Add(Excel.XlListObjectSourceType.xlSrcQuery, "ODBC;DSN=sales", , Excel.XlYesNoGuess.xlYes, s.Sheet.Range("B2"))
+            lo.QueryTable.CommandText = "SELECT * FROM dbo.Sales"
+            s.SelectCell("B3")
+            s.OnDialog(Of Form)(Sub(f)
+                                    TypeName(AddInSession.Ctl(Of ComboBox)(f, "ComboBoxName"), "all")
+                                    AddInSession.PressButton(f, "ButtonOK")
+                                End Sub)
+            s.Click("ButtonSave")
+            Dim data = DirectCast(s.App.ActiveWorkbook.Worksheets("TableViews_Data"), Excel.Worksheet)
+            Assert.Equal("Start Views of [query:dbo.Sales]", CStr(data.Range("A2").Value))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CopyAndInsertRowsCopiesTheSelectedRows()
         Using s As New AddInSession()

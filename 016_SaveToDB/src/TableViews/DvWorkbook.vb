@@ -460,7 +460,7 @@ Namespace TableViews
                 ElseIf InStr(query, "JOIN", CompareMethod.Text) > 0 Then
                     Return Nothing
                 ElseIf InStr(query, " FROM ", CompareMethod.Text) > 0 Then
-                    query = Trim(Mid(query, InStr(query, " FROM ", CompareMethod.Text) + 7))
+                    query = Trim(Mid(query, InStr(query, " FROM ", CompareMethod.Text) + 6))
                     If InStr(query, " WHERE", CompareMethod.Text) > 0 Then
                         query = Trim(Left(query, InStr(query, " WHERE", CompareMethod.Text) - 1))
                     End If
