@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Galtario.ConnectionWizard
 Imports SaveToDB.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
@@ -35,6 +36,34 @@ Public Class PivotTests
         Finally
             Query(server, "DROP TABLE IF EXISTS jf_sales")
         End Try
+    End Sub
+
+    ''' <summary>A table view of a pivot table whose two data fields' Values field is on the rows stores no row field entries
+    ''' for the Values field.</summary>
+    <Fact>
+    Public Sub TableViewOfAPivotTable_SkipsTheValuesFieldOnTheRows()
+        Using s As New AddInSession()
+            s.Type("B2", "fruit") : s.Type("C2", "qty") : s.Type("B3", "apple") : s.Type("C3", "5")
+            Dim wb = CType(s.Sheet.Parent, Excel.Workbook)
+            Dim pt = wb.PivotCaches().Create(Excel.XlPivotTableSourceType.xlDatabase, s.Sheet.Name & "!B2:C3").CreatePivotTable(s.Sheet.Range("E2"))
+            CType(pt.PivotFields("fruit"), Excel.PivotField).Orientation = Excel.XlPivotFieldOrientation.xlRowField
+            pt.AddDataField(pt.PivotFields("qty"), "Sum of qty")
+            pt.AddDataField(pt.PivotFields("qty"), "Count of qty", Excel.XlConsolidationFunction.xlCount)
+            ' Excel lists the Values field among the fields of the axis it is on.
+            pt.DataPivotField.Orientation = Excel.XlPivotFieldOrientation.xlRowField
+            pt.FieldList.Add(pt.DataPivotField)
+            s.SelectCell("E3")
+            s.OnDialog(Of Form)(Sub(f)
+                                    Dim name = AddInSession.Ctl(Of ComboBox)(f, "ComboBoxName")
+                                    name.Text = "v"
+                                    GetType(ComboBox).GetMethod("OnTextUpdate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(name, {EventArgs.Empty})
+                                    AddInSession.PressButton(f, "ButtonOK")
+                                End Sub)
+            s.Click("ButtonSave")
+            Dim stored = CType(CType(wb.Worksheets("TableViews_Data"), Excel.Worksheet).UsedRange.Value, Object(,))
+            Assert.DoesNotContain("Values", Enumerable.Range(1, stored.GetUpperBound(0)).Select(Function(r) CStr(stored(r, 1))))
+            Assert.True(s.Messages.Count = 0, String.Join(" | ", s.Messages))
+        End Using
     End Sub
 
 End Class

@@ -75,6 +75,9 @@ Partial Friend NotInheritable Class ExcelTableFormat
             SavePivotFieldItems(field, dfName, isOlap)
         Next
         For Each field As Excel.PivotField In pt.RowFields
+            ' The data pseudo-field can be among the row fields too; it is skipped as in the column
+            ' fields below.
+            If String.Equals(field.Name, dataFieldName, StringComparison.Ordinal) Then Continue For
             dfName = field.Caption
             SaveObjectProperties(field, Properties.PivotFieldAxisBase, dfName, "", True)
             If isOlap Then
