@@ -256,24 +256,29 @@ Namespace Galtario.Data
             sbFields.Clear()
 
             'Id or first field
-            _field = _fields(idPos)
-            ' The id column always comes first in the list.
-            With _field
-                sbFields.Append(.DataTypeProperties.FormatSelectField(.Name))
-            End With
-
-            'Name or second field
-            If namePos >= 0 Then
-                _field = _fields(namePos)
-                sbFields.Append(", ")
+            If idPos < 0 Then
+                ' No field left to show has a type suitable for select: whole rows, as in SelectQuery.
+                sbFields.Append("*")
+            Else
+                _field = _fields(idPos)
+                ' The id column always comes first in the list.
                 With _field
                     sbFields.Append(.DataTypeProperties.FormatSelectField(.Name))
                 End With
-                ' Results sort on the second column when there is one.
-                sbOrder.AppendFormat(server.ColumnNameFormat, _field.Name)
-            Else
-                ' _field still holds the id field here, so a one-column list sorts on that column.
-                sbOrder.AppendFormat(server.ColumnNameFormat, _field.Name)
+
+                'Name or second field
+                If namePos >= 0 Then
+                    _field = _fields(namePos)
+                    sbFields.Append(", ")
+                    With _field
+                        sbFields.Append(.DataTypeProperties.FormatSelectField(.Name))
+                    End With
+                    ' Results sort on the second column when there is one.
+                    sbOrder.AppendFormat(server.ColumnNameFormat, _field.Name)
+                Else
+                    ' _field still holds the id field here, so a one-column list sorts on that column.
+                    sbOrder.AppendFormat(server.ColumnNameFormat, _field.Name)
+                End If
             End If
 
             'Write the Where part

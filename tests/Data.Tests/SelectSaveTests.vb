@@ -39,6 +39,19 @@ Public Class SelectSaveTests
         Assert.Equal({"apple", "pear"}, name.Values.Select(Function(v) CStr(v.Value)))
     End Sub
 
+    <Fact>
+    Public Sub ValuesQueryWithNoSelectableFieldLeftListsWholeRows()
+        Dim c = Connect("System.Data.SQLite", SqliteCs())
+        Exec(c, "DROP TABLE IF EXISTS sel_blobs")
+        Exec(c, "CREATE TABLE sel_blobs (id INTEGER NOT NULL PRIMARY KEY, pic BLOB)")
+        Exec(c, "INSERT INTO sel_blobs (id, pic) VALUES (1, x'01')")
+        Dim list = Fields(c, "sel_blobs")
+        Dim sql = DbQueryBuilderSelect.SelectValuesQuery(c.Provider.Server, "sel_blobs", list, New Dictionary(Of String, Object) From {{"id", 1}}, list(1))
+        Dim data As Object(,) = New Object(,) {}
+        Assert.True(Loader(c).LoadDataToArray(sql, data), DbLastExecuteStatus.LastMessage)
+        Assert.Equal(2, data.GetLength(1))
+    End Sub
+
     <Theory>
     <InlineData("MySql.Data.MySqlClient", MySqlCs, "SELECT CAST('25:30:00' AS TIME) AS t1, CAST('-01:15:00' AS TIME) AS t2")>
     <InlineData("Npgsql", PgCs, "SELECT INTERVAL '25:30:00' AS t1, INTERVAL '-01:15:00' AS t2")>
