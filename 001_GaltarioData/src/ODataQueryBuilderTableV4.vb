@@ -303,9 +303,6 @@ Public Class ODataQueryBuilderTableV4
         If tableData Is Nothing Then
             Throw New ArgumentNullException("tableData")
         End If
-        If loadedData Is Nothing Then
-            Throw New ArgumentNullException("loadedData")
-        End If
         If IsBatch Then
             UpdateQueryBatch(tableData, tableRow, loadedData, loadedRow)
         Else
@@ -314,9 +311,10 @@ Public Class ODataQueryBuilderTableV4
     End Sub
 
     Private Sub UpdateQueryBatch(tableData(,) As Object, tableRow As Integer, loadedData(,) As Object, loadedRow As Integer)
-        ' Column 2 of the loaded row holds the id that is appended to BaseUri as the entity's
-        ' address. An empty id skips the row: no request is queued and CommandCount is unchanged.
-        Dim id As String = loadedData(loadedRow, 2)
+        ' Column 2 of the loaded row (of the table row without loaded data) holds the id that is
+        ' appended to BaseUri as the entity's address. An empty id skips the row: no request is
+        ' queued and CommandCount is unchanged.
+        Dim id As String = If(loadedData Is Nothing, If(InverseArray, tableData(2, tableRow), tableData(tableRow, 2)), loadedData(loadedRow, 2))
         If String.IsNullOrEmpty(id) Then
             Exit Sub
         End If
@@ -329,7 +327,7 @@ Public Class ODataQueryBuilderTableV4
     End Sub
 
     Private Sub UpdateQuerySingle(tableData(,) As Object, tableRow As Integer, loadedData(,) As Object, loadedRow As Integer)
-        Dim id As String = loadedData(loadedRow, 2)
+        Dim id As String = If(loadedData Is Nothing, If(InverseArray, tableData(2, tableRow), tableData(tableRow, 2)), loadedData(loadedRow, 2))
         If String.IsNullOrEmpty(id) Then
             Exit Sub
         End If
@@ -356,12 +354,13 @@ Public Class ODataQueryBuilderTableV4
             For i As Integer = 0 To Me.FieldBindings.Count - 1
                 Dim binding As FieldBinding = Me.FieldBindings(i)
                 If binding.IsUpdateField Then
-                    ' A field is sent when it has no loaded column (0 means none was found) or
-                    ' when its value differs from the loaded one. Object.Equals compares boxed
-                    ' values, so a Double 1 and an Integer 1 count as different. If nothing
-                    ' differs, a PATCH with an empty body is still queued and counted.
+                    ' A field is sent when there is no loaded data, when it has no loaded column (0
+                    ' means none was found) or when its value differs from the loaded one.
+                    ' Object.Equals compares boxed values, so a Double 1 and an Integer 1 count as
+                    ' different. If nothing differs, a PATCH with an empty body is still queued and
+                    ' counted.
                     Dim value As Object = If(InverseArray, tableData(binding.TableColumn, tableRow), tableData(tableRow, binding.TableColumn))
-                    If binding.LoadedColumn = 0 OrElse Not Object.Equals(value, loadedData(loadedRow, binding.LoadedColumn)) Then
+                    If loadedData Is Nothing OrElse binding.LoadedColumn = 0 OrElse Not Object.Equals(value, loadedData(loadedRow, binding.LoadedColumn)) Then
                         props.Add(New ODataProperty() With {.Name = binding.ColumnName, .Value = ExcelValueToODataValue(value, binding.DataType)})
                     End If
                 End If

@@ -71,4 +71,15 @@ Public Class ODataTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UpdateWithoutLoadedDataPatchesTheRowsOwnEntity()
+        Dim columns As New Dictionary(Of String, Integer) From {{"Name", 3}}
+        Using b As New ODataQueryBuilderTableV4(Nothing, "http://127.0.0.1/svc/", Nothing, "Products", {New DbFieldInfo With {.Name = "Name", .DataType = "Edm.String"}}, columns, columns, True, False)
+            b.UpdateQuery(New Object(,) {{"_RowNum", "ID", "_EditLink", "Name"}, {1, 1, "Products(1)", "plum"}}, 1)
+            Dim query = b.Query()
+            Assert.Contains("PATCH http://127.0.0.1/svc/Products(1)", query)
+            Assert.Contains("plum", query)
+        End Using
+    End Sub
+
 End Class
