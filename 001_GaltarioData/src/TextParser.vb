@@ -251,7 +251,7 @@ Public NotInheritable Class TextParser
             subtotal += subcount
 
             If (stringValue) Then
-                parameters(parameters.Count - 1) &= piece
+                parameters(parameters.Count - 1) &= "," & piece
                 ' artificial one line code
                 If (piece.TrimEnd().EndsWith("""", StringComparison.Ordinal) AndAlso subtotal / 2 = subtotal \ 2) Then
                     subtotal = 0

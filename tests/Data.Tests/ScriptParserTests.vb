@@ -25,4 +25,12 @@ Public Class ScriptParserTests
         Assert.Equal("dbo.Orders", DbSqlParser.GetQueryObjectFromCommandText("SELECT [Order Id], Name FROM dbo.Orders WHERE Note = 'sent from us'"))
     End Sub
 
+    <Fact>
+    Public Sub ProcedureParameterKeepsTheCommaOfItsQuotedValue()
+        Dim name As String = Nothing, parameters As New List(Of String)
+        Dim parse = GetType(DbServer).Assembly.GetType("Galtario.Data.TextParser").GetMethod("ParseProcedureParameters", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Assert.True(CBool(parse.Invoke(Nothing, New Object() {"proc(a ""x,y"", b 2)", name, parameters})))
+        Assert.Equal({"a ""x,y""", " b 2"}, parameters)
+    End Sub
+
 End Class
