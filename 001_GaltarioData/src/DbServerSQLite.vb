@@ -188,10 +188,8 @@ Public Class DbServerSQLite
     DataTypes.AddDataType("smallmoney", DbExcelType.DoubleType, DbType.Decimal, "{0}", ColumnNameFormat, True, bareFormat, "G")
     DataTypes.AddDataType("money", DbExcelType.DoubleType, DbType.Decimal, "{0}", ColumnNameFormat, True, bareFormat, "G")
     DataTypes.AddDataType("currency", DbExcelType.DoubleType, DbType.Decimal, "{0}", ColumnNameFormat, True, bareFormat, "G")
-    ' date and smalldate use "{0}" instead of ColumnNameFormat, so these column names are not
-    ' bracketed.
-    DataTypes.AddDataType("date", DbExcelType.DateType, DbType.Date, "{0}", "{0}", True, quotedFormat, "yyyy-MM-dd")
-    DataTypes.AddDataType("smalldate", DbExcelType.DateType, DbType.Date, "{0}", "{0}", True, quotedFormat, "yyyy-MM-dd")
+    DataTypes.AddDataType("date", DbExcelType.DateType, DbType.Date, "{0}", ColumnNameFormat, True, quotedFormat, "yyyy-MM-dd")
+    DataTypes.AddDataType("smalldate", DbExcelType.DateType, DbType.Date, "{0}", ColumnNameFormat, True, quotedFormat, "yyyy-MM-dd")
     DataTypes.AddDataType("smalldatetime", DbExcelType.DateTimeType, DbType.DateTime, "{0}", ColumnNameFormat, True, quotedFormat, "yyyy-MM-dd HH:mm:ss")
     DataTypes.AddDataType("datetime", DbExcelType.DateTimeType, DbType.DateTime, "{0}", ColumnNameFormat, True, quotedFormat, "yyyy-MM-dd HH:mm:ss.fff")
     DataTypes.AddDataType("timestamp", DbExcelType.DateTimeType, DbType.DateTime, "{0}", ColumnNameFormat, True, quotedFormat, "yyyy-MM-dd HH:mm:ss.fff")

@@ -40,6 +40,18 @@ Public Class SelectSaveTests
     End Sub
 
     <Fact>
+    Public Sub SqliteSelectsDateColumnWhoseNameIsAKeyword()
+        Dim c = Connect("System.Data.SQLite", SqliteCs())
+        Exec(c, "DROP TABLE IF EXISTS sel_dates")
+        Exec(c, "CREATE TABLE sel_dates (id INTEGER NOT NULL PRIMARY KEY, [order] DATE, note TEXT)")
+        Exec(c, "INSERT INTO sel_dates (id, [order], note) VALUES (1, '2024-01-02', 'x')")
+        Dim sql = DbQueryBuilderSelect.SelectQuery(c.Provider.Server, "sel_dates", Fields(c, "sel_dates"), New Dictionary(Of String, Object))
+        Dim data As Object(,) = New Object(,) {}
+        Assert.True(Loader(c).LoadDataToArray(sql, data), DbLastExecuteStatus.LastMessage)
+        Assert.Equal(2, data.GetLength(1))
+    End Sub
+
+    <Fact>
     Public Sub ValuesQueryWithNoSelectableFieldLeftListsWholeRows()
         Dim c = Connect("System.Data.SQLite", SqliteCs())
         Exec(c, "DROP TABLE IF EXISTS sel_blobs")
